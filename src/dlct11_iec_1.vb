@@ -1,0 +1,126 @@
+Module dlct11_iec_1
+    Sub process_dlct11_iec_1(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
+
+
+        Dim c_old As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
+
+
+        ' Forces "." as the decimal separator when sheet numbers become text in the written file;
+        ' the old culture is restored at the end.
+        System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
+
+        Dim b As String, cell_value As String, my_str As String
+        Dim a As String, para_extra As String
+        Dim run_name As String
+
+        ' open Excel
+        Dim xlapp As Microsoft.Office.Interop.Excel.Application
+        xlapp = CreateObject("Excel.Application")
+        xlapp.Visible = False
+        Dim book As Microsoft.Office.Interop.Excel.Workbook = xlapp.Workbooks.Open(excel_go)
+        Dim sheet As Microsoft.Office.Interop.Excel.Worksheet = book.Sheets("DLCT11")
+
+        'open pj
+        b = System.IO.File.ReadAllText(pj_go)
+
+
+        ' One buffer serves all rows, so each row overwrites the previous row's values and unset
+        ' parameters keep template values.
+        my_str = b
+        cell_value = "CALCULATION"
+        para_extra = "14"
+        process_replace_para(my_str, cell_value, para_extra, 1)
+
+
+        'wind model
+        a = 3
+        process_wind_model(my_str, a)
+
+        Dim k As Integer = 11
+
+        run_name = "run_name"
+
+        ' Rows are read from row 11 down; the first blank run name in column 3 ends the loop.
+        While run_name <> ""
+
+
+            run_name = book.Sheets("DLCT11").cells(k, 3).value
+
+
+            If run_name <> "" Then
+
+
+                cell_value = "UBAR"
+                para_extra = book.Sheets("DLCT11").cells(k, 4).value
+                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+
+
+                cell_value = "TI"
+                ' Turns a percent into a fraction, e.g. 16 becomes 0.16.
+                para_extra = book.Sheets("DLCT11").cells(k, 6).value / 100
+                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+
+                cell_value = "TI_V"
+                para_extra = book.Sheets("DLCT11").cells(k, 7).value / 100
+                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+
+                cell_value = "TI_W"
+                para_extra = book.Sheets("DLCT11").cells(k, 8).value / 100
+                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+
+
+                cell_value = "FLINC"
+                ' Scales the sheet value by this factor, e.g. 8 gives about 0.1396.
+                para_extra = book.Sheets("DLCT11").cells(k, 9).value * 0.01745327777777778
+                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+
+                cell_value = "WDIR"
+                para_extra = book.Sheets("DLCT11").cells(k, 10).value * 0.01745327777777778
+                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+
+                cell_value = "WINDF"
+                ' Example: speed 12 and name s1 give W\DLCT\12\s1.wnd under wind_go W.
+                para_extra = wind_go & "\DLCT\" & book.Sheets("DLCT11").cells(k, 4).value & "\" & book.Sheets("DLCT11").cells(k, 11).value & ".wnd"
+                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+
+                cell_value = "WSHEAR"
+                para_extra = book.Sheets("DLCT11").cells(k, 12).value
+                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDV"))
+
+                cell_value = "OUTSTR"
+                para_extra = book.Sheets("DLCT11").cells(k, 13).value
+                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART SIMCON"))
+
+
+                cell_value = "ENDT"
+                para_extra = book.Sheets("DLCT11").cells(k, 14).value
+                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART SIMCON"))
+
+
+                IO.Directory.CreateDirectory(out_go & "\run\DLCT11\" & run_name)
+
+
+
+                ' A repeated run name overwrites the earlier file.
+                System.IO.File.WriteAllText(out_go & "\run\DLCT11\" & run_name & "\" & run_name & ".$PJ", my_str)
+            End If
+
+            k = k + 1
+
+        End While
+
+        ' Keeps Quit from showing a save prompt.
+        xlapp.DisplayAlerts = False
+        xlapp.Quit()
+
+        System.Runtime.InteropServices.Marshal.ReleaseComObject(xlapp)
+        xlapp = Nothing
+        book = Nothing
+        sheet = Nothing
+
+        GC.Collect()
+
+        System.Threading.Thread.CurrentThread.CurrentCulture = c_old
+
+    End Sub
+End Module
