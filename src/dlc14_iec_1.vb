@@ -38,8 +38,8 @@ Module dlc14_iec_1
         IN_out = IN_dtbladed
 
         ' calculation 
-        Call process_replace_para(PJ_out, "CALCULATION", "10")
-        Call process_replace_para(IN_out, "CALCN", "10")
+        Call process_replace_para(PJ_out, "CALCULATION", "10", 1)
+        Call process_replace_para(IN_out, "CALCN", "10", 1)
 
         ' wind model
         dt = 4
