@@ -4,18 +4,10 @@ Public Class ExcelTests
     ' stand-in, and its run files hold those rows' values.
     <Fact>
     Public Sub Run_reads_the_rows_of_a_written_workbook()
-        Dim folder As String = NewFolder()
-        Dim form = NewForm()
-        WriteWorkbook(folder & "/cases.xlsm", New Dictionary(Of String, Dictionary(Of Integer, Object())) From {
-            {"DLC11", New Dictionary(Of Integer, Object()) From {
-                {10, {"", "", "run name", "speed"}},
-                {11, {Nothing, Nothing, "r11", 10, Nothing, 12, 9.6, 6, 8, 0, "s1", 0.2, 0.05, 600}},
-                {12, {Nothing, Nothing, "r12", 14, Nothing, 15, 12, 7.5, 8, 0, "s2", 0.2, 0.05, 600}}}}})
-        form.power_txt.Text = Path.GetFullPath("data/template.$PJ")
-        form.xls_txt.Text = folder & "/cases.xlsm"
-        form.wind_txt.Text = "W:\wind"
-        form.directory_txt.Text = folder
-        RunCases(form, {"dlc11"})
+        Dim folder As String = RunCase("dlc11", New Dictionary(Of String, Dictionary(Of Integer, Object())) From {
+            {"DLC11", Rows(10, {"", "", "run name", "speed"},
+                          {Nothing, Nothing, "r11", 10, Nothing, 12, 9.6, 6, 8, 0, "s1", 0.2, 0.05, 600},
+                          {Nothing, Nothing, "r12", 14, Nothing, 15, 12, 7.5, 8, 0, "s2", 0.2, 0.05, 600})}})
         Dim pj As String = File.ReadAllText(folder & "/run/DLC11/r12/r12.$PJ")
         Dim dtbladed As String = File.ReadAllText(folder & "/run/DLC11/r12/dtbladed.IN")
         Assert.Contains("UBAR" & vbTab & vbTab & "14" & vbCrLf, pj)

@@ -62,6 +62,35 @@ Public Module TestForm
         Assert.Equal(1, Answer(Sub() form.go_btn.PerformClick()))
     End Sub
 
+    ' Runs the case of label as a user does, with every template text box on the test data's
+    ' template pair data/[template].$PJ and .IN, a workbook of sheets, the wind folder W:\wind and
+    ' the earthquake folder E:\eqk. Returns the output folder, which holds run\[DLC].
+    Public Function RunCase(ByVal label As String, ByVal sheets As Dictionary(Of String, Dictionary(Of Integer, Object())), Optional ByVal template As String = "template", Optional ByVal iec_3 As Boolean = False, Optional ByVal swt As Boolean = False, Optional ByVal typhoon As Boolean = False, Optional ByVal bladed As String = "") As String
+        Dim folder As String = NewFolder()
+        Dim form = NewForm()
+        WriteWorkbook(folder & "/cases.xlsm", sheets)
+        For Each txt In New TextBox() {form.power_txt, form.idling_txt, form.parked_txt, form.iced_txt}
+            txt.Text = Path.GetFullPath("data/" & template & ".$PJ")
+        Next
+        form.xls_txt.Text = folder & "/cases.xlsm"
+        form.wind_txt.Text = "W:\wind"
+        form.eqk_txt.Text = "E:\eqk"
+        form.directory_txt.Text = folder
+        form.cb_dtbladed.Text = bladed
+        RunCases(form, {label}, iec_3, swt, typhoon)
+        form.Close()
+        Return folder
+    End Function
+
+    ' A sheet's rows by number, from row first on.
+    Public Function Rows(ByVal first As Integer, ParamArray ByVal values()() As Object) As Dictionary(Of Integer, Object())
+        Dim sheet As New Dictionary(Of Integer, Object())
+        For i = 0 To values.Length - 1
+            sheet(first + i) = values(i)
+        Next
+        Return sheet
+    End Function
+
     ' Writes an .xlsx workbook: for each sheet, its rows by number, each row's cells from column 1
     ' (Nothing leaves a cell empty).
     Public Sub WriteWorkbook(ByVal file As String, ByVal sheets As Dictionary(Of String, Dictionary(Of Integer, Object())))
