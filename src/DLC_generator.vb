@@ -111,6 +111,7 @@ Public Class DLC_generator
         clb_dlc.Items.Clear()
         ' Fails if txt_runin is empty or the folder does not exist.
         file_temp = IO.Directory.GetDirectories(runin_dir)
+        Array.Sort(file_temp)
         For i = 0 To file_temp.Length - 1
             ' Keeps only the folder name by cutting the root plus one backslash. For example,
             ' "C:\runs\dlc11" with root "C:\runs" gives "dlc11". A root ending in a backslash
@@ -164,7 +165,8 @@ Public Class DLC_generator
                 ' Each subfolder of a checked DLC folder becomes one run. An empty DLC folder
                 ' gives a file with only the header and footer.
                 file_temp = IO.Directory.GetDirectories(runin + "\" & clb_dlc.Items(i))
-                ' Run ids follow the order that GetDirectories returns.
+                ' Run ids follow the order of the run folders' names.
+                Array.Sort(file_temp)
                 For index_Run = 0 To file_temp.Length - 1
                     index_str = job_run
                     ' The Integer counter is turned into text by the Replace call.
