@@ -248,7 +248,7 @@ Module DLC81_a_iec_3
                 Call process_replace_para(tx_pj_out, para_name, para_value, tx_pj_out.IndexOf("MSTART SIMCON"))
                 Call process_replace_para(tx_in_out, para_name, para_value, tx_in_out.IndexOf("MSTART SIMCON"))
                 '2.9 output path and run name
-                Call process_replace_para(tx_in_out, "PATH", out_go & "\run\81_a\" & run_name, 1)
+                Call process_replace_para(tx_in_out, "PATH", out_go & "\run\DLC81_a\" & run_name, 1)
                 Call process_replace_para(tx_in_out, "RUNNAME", run_name, 1)
                 ' CreateDirectory does nothing if the folder already exists. WriteAllText then
                 ' overwrites any earlier files of the same run name.
