@@ -72,6 +72,25 @@ Public Class FormTests
         Assert.Equal({True, False, False, True, True, True, True, True, True}, Inputs(form))
     End Sub
 
+    ' Run hands a checked case the template of its own text box: dlc91 takes the iced one, and the
+    ' other template boxes name no file.
+    <Fact>
+    Public Sub Run_gives_a_case_its_own_template_and_paths()
+        Dim folder As String = NewFolder()
+        Dim form = NewForm()
+        WriteWorkbook(folder & "/cases.xlsx", New Dictionary(Of String, Dictionary(Of Integer, Object())) From {
+            {"DLC91", Rows(11, {Nothing, Nothing, "r1", 42, Nothing, 11, 9, 6, 8, 10, "s1", 0.2, 30, 630})}})
+        For Each txt In New TextBox() {form.power_txt, form.idling_txt, form.parked_txt}
+            txt.Text = folder & "/missing.$PJ"
+        Next
+        form.iced_txt.Text = Path.GetFullPath("data/iec_1_idling.$PJ")
+        form.xls_txt.Text = folder & "/cases.xlsx"
+        form.wind_txt.Text = "W:\wind"
+        form.directory_txt.Text = folder
+        RunCases(form, {"dlc91"})
+        Assert.Contains("WINDF" & vbTab & "W:\wind\DLC12(91_95)\42\s1.wnd", File.ReadAllText(folder & "/run/DLC91/r1/r1.$PJ"))
+    End Sub
+
     <Fact>
     Public Sub A_browse_dialog_left_with_Cancel_keeps_the_path()
         Dim form = NewForm()
