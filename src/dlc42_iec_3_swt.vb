@@ -36,7 +36,7 @@ Module dlc42_iec_3_swt
         new_str = "10"
         ' These settings are made once before the loop, so every case shares them.
         Call process_replace_para(pj_str, pattern_str, new_str, 1)
-        Dim wind_type As String = 4
+        Dim wind_type As String = 3
         Call process_wind_model(pj_str, wind_type)
         Call process_wave_model(pj_str, 0)
         Call process_current_model(pj_str)
@@ -151,8 +151,8 @@ Module dlc42_iec_3_swt
                 new_str = ExcelBk.Sheets("DLC42").cells(count, 21).value
                 Call process_tide_update(pj_str, pattern_str, new_str)
 
-                'DIRSTRT
-                pattern_str = "DIRSTRT"
+                'WDIR
+                pattern_str = "WDIR"
                 new_str = ExcelBk.Sheets("DLC42").cells(count, 23).value * (3.14159 / 180)
                 Call process_replace_para(pj_str, pattern_str, new_str, pj_str.IndexOf("MSTART WINDSEL"))
 
