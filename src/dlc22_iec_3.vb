@@ -65,7 +65,6 @@ Module dlc22_iec_3
         process_current_model_in(newtext)
         process_tide_model_in(newtext)
 
-        pj_temp = pj_in_temp
         oldsource = newtext
 
         ' Run rows start at row 15. Some settings are read from fixed cells above that row and are
