@@ -227,7 +227,7 @@ Module dlc13_iec_3
                 process_replace_para(tmp_in_string_ws, my_para, my_value, tmp_in_string_ws.IndexOf("MSTART SIMCON"))
                 ' PATH and RUNNAME are set only in the .IN file. The .$PJ file is left unchanged
                 ' for these two keys.
-                process_replace_para(tmp_in_string_ws, "PATH", out_go & "\run\DLC13\" & run_name_value, 1)
+                process_replace_para(tmp_in_string_ws, "PATH", out_go & "\run\DLC13_" & workbook.Sheets("DLC13").cells(9, 13).value & "\" & run_name_value, 1)
                 process_replace_para(tmp_in_string_ws, "RUNNAME", run_name_value, 1)
                 ' The folder name uses the fixed cell M9 plus the run name. CreateDirectory also
                 ' creates any missing parent folders and does nothing if the folder already

@@ -67,7 +67,7 @@ Public Class IecThreePowerATests
                 Dim wind As String = If(label = "dlc11", "DLC11", "DLC12(13_72)")
                 For Each row In {New Object() {"r1", 10, 0.12, 2.5, 1.2, 30, 600}, New Object() {"r2", 14, 0.15, 3.5, -0.8, 60, 660}}
                     Dim run As String = row(0)
-                    paths(folder, run, dlc)
+                    paths(folder, run, folder)
                     both(folder, run, "UBAR" & vbTab & vbTab & row(1))
                     both(folder, run, "TI" & vbTab & vbTab & Num(row(2)))
                     both(folder, run, "FLINC" & vbTab & vbTab & Num(8 * f))
