@@ -27,7 +27,7 @@ Module dlc42_iec_1_swt
         para_value = "10"
         process_replace_para(pj_txt_c, para_name, para_value, 1)
 
-        tmp_str = 4
+        tmp_str = 3
         process_wind_model(pj_txt_c, tmp_str)
 
         dlc_cnt = 11
@@ -69,8 +69,8 @@ Module dlc42_iec_1_swt
                 process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
 
                 para_name = "WINDF"
-                para_value = wind_go & "\DLC16(21_22_24_42_51)\" & xl_wb.Sheets("DLC13").cells(dlc_cnt, 4).value & "\" & _
-                xl_wb.Sheets("DLC13").cells(dlc_cnt, 11).value & ".wnd"
+                para_value = wind_go & "\DLC16(21_22_24_42_51)\" & xl_wb.Sheets("DLC42").cells(dlc_cnt, 4).value & "\" & _
+                xl_wb.Sheets("DLC42").cells(dlc_cnt, 11).value & ".wnd"
                 process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
 
                 para_name = "WSHEAR"
