@@ -184,9 +184,8 @@ Module dlc21_iec_1_swt
                                 my_str_index = InStr(my_txt.IndexOf("MSTART PITCHFAIL"), my_txt, "FAILRATE") - 1
                                 my_str_index_2 = InStr(my_str_index, my_txt, vbCrLf)
                                 my_txt = my_txt.Remove(my_str_index, my_str_index_2 - my_str_index - 1)
-                                ' my_value still holds "R,M,M" from the PFAIL step, so FAILRATE is
-                                ' written with that same text.
-                                my_txt = my_txt.Insert(my_str_index, "FAILRATE" & vbTab & " " & my_value)
+                                my_value = EXwb.Sheets("DLC21").cells(my_count, 17).value * (3.14159 / 180)
+                                my_txt = my_txt.Insert(my_str_index, "FAILRATE" & vbTab & " " & my_value & ", " & my_value & ", " & my_value)
 
 
                                 my_para = "FAILTIME"

@@ -138,12 +138,14 @@ Public Class IecOnePowerATests
                          "\nFAULTENABLED\tTrue\nFAULTTIME\t 20\nFAULTVAL\t 6\n", Initial("P_FaultPitchRunawayRate", Rad(8)))
             Case "dlc21_swt"
                 c.Sheets("DLC21") = Rows(11, Row("r1", 10, 12, 9, 6, 8, 30, "s1", 0.2, 0.05, 10, 600, "a"),
-                                         Row("r2", 14, 15, 11, 7, 4, 60, "s2", 0.14, 0.1, 20, 700, "b", 8))
+                                         Row("r2", 14, 15, 11, 7, 4, 60, "s2", 0.14, 0.1, 20, 700, "b", 8),
+                                         Row("r3", 14, 15, 11, 7, 4, 60, "s2", 0.14, 0.1, 30, 700, "d", 8))
                 c.Expect("DLC21/r1/r1.$PJ", "\nUBAR\t\t10\n", "\nFLINC\t\t" & Rad5(8) & "\n", "\nWINDF\tW:\wind\DLC13(21_22_24_51)\10\s1.wnd\n",
                          "\nTIMER1::Threshold\t 10\nTIMER1::Output\tStopCommand=60\n", "\nPFAIL\tN,N,N\n")
                 Dim rate As String = Rad5(8)
                 c.Expect("DLC21/r2/r2.$PJ", "\nUBAR\t\t14\n", "\nENDT\t 700\n", "\nPFAIL\tR,M,M\n", "\nFAILTIME\t 20\nRECOV\t -1, 0, 0\nFAILRATE\t " & rate & ", " & rate & ", " & rate & "\n",
                          "\nTIMEON\t -1\nTIME\t 2\nTIMEVAL\t 20.25\n", "\nTIMER1::Threshold\t 0\n")
+                c.Expect("DLC21/r3/r3.$PJ", "\nPFAIL\tR,M,M\n", "\nFAILTIME\t 30\nRECOV\t -1, -1, -1\nFAILRATE\t " & rate & ", " & rate & ", " & rate & "\n")
             Case "dlc21a"
                 ' 13 azimuth, 14 output start, 15 fault time, 16 end.
                 c.Sheets("DLC21a") = Rows(11, Row("r1", 10, 12, 9, 6, 8, 30, "s1", 0.2, 90, 0.05, 10, 600),
