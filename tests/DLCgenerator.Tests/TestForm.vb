@@ -65,7 +65,7 @@ Public Module TestForm
     ' Runs the case of label as a user does, with every template text box on the test data's
     ' template pair data/[template].$PJ and .IN, a workbook of sheets, the wind folder W:\wind and
     ' the earthquake folder E:\eqk. Returns the output folder, which holds run\[DLC].
-    Public Function RunCase(ByVal label As String, ByVal sheets As Dictionary(Of String, Dictionary(Of Integer, Object())), Optional ByVal template As String = "template", Optional ByVal iec_3 As Boolean = False, Optional ByVal swt As Boolean = False, Optional ByVal typhoon As Boolean = False, Optional ByVal bladed As String = "") As String
+    Public Function RunCase(ByVal label As String, ByVal sheets As Dictionary(Of String, Dictionary(Of Integer, Object())), ByVal template As String, Optional ByVal iec_3 As Boolean = False, Optional ByVal swt As Boolean = False, Optional ByVal typhoon As Boolean = False, Optional ByVal bladed As String = "") As String
         Dim folder As String = NewFolder()
         Dim form = NewForm()
         WriteWorkbook(folder & "/cases.xlsm", sheets)
