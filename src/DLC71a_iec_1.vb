@@ -22,174 +22,177 @@ Module DLC71a_iec_1
         Dim row_in_excel As Integer
 
         Dim xlapp As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application")
-        xlapp.Visible = False
-        Dim xlwb As Microsoft.Office.Interop.Excel.Workbook = xlapp.Workbooks.Open(excel_go)
-        Dim xlwssheet As Worksheet = CType(xlwb.Sheets("DLC71a"), Microsoft.Office.Interop.Excel.Worksheet)
+        Try
+            xlapp.Visible = False
+            Dim xlwb As Microsoft.Office.Interop.Excel.Workbook = xlapp.Workbooks.Open(excel_go)
+            Dim xlwssheet As Worksheet = CType(xlwb.Sheets("DLC71a"), Microsoft.Office.Interop.Excel.Worksheet)
 
-        Proj_models = System.IO.File.ReadAllText(pj_go)
-        old_name = Proj_models
-        Dim Proj_models_in_before As String
-        ' The input file path swaps the last three characters of the project path for "IN", so
-        ' "base.$PJ" becomes "base.IN".
-        Proj_models_in_before = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
-        Proj_models_in = System.IO.File.ReadAllText(Proj_models_in_before)
-        old_name_in = Proj_models_in
-
-        line_proj_in = "CALCULATION"
-
-        read_in_line = "14"
-
-        process_replace_para(old_name, line_proj_in, read_in_line, 1)
-
-        line_proj_in = "CALCN"
-
-        read_in_line = "14"
-
-        process_replace_para(old_name_in, line_proj_in, read_in_line, 1)
-
-        Dim wind_model As String = 3
-
-        process_wind_model(old_name, wind_model)
-
-
-        process_wind_model_in(old_name_in, wind_model)
-        ' These copies, with the calculation type and wind model already set, are the template
-        ' that each row starts again from.
-        Proj_models = old_name
-        Proj_models_in = old_name_in
-
-        row_in_excel = 11
-        read_line = "run_name"
-
-        ' read_line starts non-empty so the loop is entered. Rows are read from row 11 and stop at
-        ' the first empty run name in column 3, so rows after a gap are skipped.
-        Do While read_line <> ""
-
-            read_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 3).value
-
-
+            Proj_models = System.IO.File.ReadAllText(pj_go)
             old_name = Proj_models
+            Dim Proj_models_in_before As String
+            ' The input file path swaps the last three characters of the project path for "IN", so
+            ' "base.$PJ" becomes "base.IN".
+            Proj_models_in_before = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
+            Proj_models_in = System.IO.File.ReadAllText(Proj_models_in_before)
             old_name_in = Proj_models_in
-            If read_line <> "" Then
 
-                line_proj_in = "UBAR"
+            line_proj_in = "CALCULATION"
 
-                read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 4).value
+            read_in_line = "14"
 
+            process_replace_para(old_name, line_proj_in, read_in_line, 1)
 
-                ' The search starts at the WINDSEL block so the key found is the one inside that
-                ' block.
-                process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDSEL"))
-                process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDSEL"))
+            line_proj_in = "CALCN"
 
-                line_proj_in = "TI"
+            read_in_line = "14"
 
-                ' Turbulence is entered as a percentage, so 12 becomes 0.12.
-                read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 6).value / 100
+            process_replace_para(old_name_in, line_proj_in, read_in_line, 1)
 
+            Dim wind_model As String = 3
 
-                process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDSEL"))
-                process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDSEL"))
-
-                line_proj_in = "TI_V"
-
-                read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 7).value / 100
+            process_wind_model(old_name, wind_model)
 
 
-                process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDSEL"))
-                process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDSEL"))
+            process_wind_model_in(old_name_in, wind_model)
+            ' These copies, with the calculation type and wind model already set, are the template
+            ' that each row starts again from.
+            Proj_models = old_name
+            Proj_models_in = old_name_in
 
-                line_proj_in = "TI_W"
+            row_in_excel = 11
+            read_line = "run_name"
 
-                read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 8).value / 100
+            ' read_line starts non-empty so the loop is entered. Rows are read from row 11 and stop at
+            ' the first empty run name in column 3, so rows after a gap are skipped.
+            Do While read_line <> ""
 
-
-                process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDSEL"))
-                process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDSEL"))
-
-                line_proj_in = "FLINC"
-
-                ' Degrees become radians, so 8 becomes 8 * 3.14159 / 180 = 0.13963.
-                read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 9).value * (3.14159 / 180)
-
-
-                process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDSEL"))
-                process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDSEL"))
-
-                line_proj_in = "WDIR"
-
-                read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 10).value * (3.14159 / 180)
+                read_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 3).value
 
 
-                process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDSEL"))
-                process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDSEL"))
+                old_name = Proj_models
+                old_name_in = Proj_models_in
+                If read_line <> "" Then
 
-                line_proj_in = "WINDF"
+                    line_proj_in = "UBAR"
 
-                ' Column 4 is both the mean wind speed and the folder name, giving
-                ' wind_go\DLC63(71_82)\<speed>\<column 11>.wnd.
-                read_in_line = wind_go & "\DLC63(71_82)\" & xlwb.Sheets("DLC71a").cells(row_in_excel, 4).value & "\" & xlwb.Sheets("DLC71a").cells(row_in_excel, 11).value & ".wnd"
-
-
-                process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDSEL"))
-                process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDSEL"))
-
-                line_proj_in = "WSHEAR"
-
-                read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 12).value
+                    read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 4).value
 
 
-                process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDV"))
-                process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDV"))
+                    ' The search starts at the WINDSEL block so the key found is the one inside that
+                    ' block.
+                    process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDSEL"))
+
+                    line_proj_in = "TI"
+
+                    ' Turbulence is entered as a percentage, so 12 becomes 0.12.
+                    read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 6).value / 100
 
 
-                line_proj_in = "OUTSTR"
+                    process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDSEL"))
 
-                read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 14).value
+                    line_proj_in = "TI_V"
 
-
-                process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART SIMCON"))
-                process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART SIMCON"))
-
-                line_proj_in = "ENDT"
-
-                read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 15).value
+                    read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 7).value / 100
 
 
-                process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART SIMCON"))
-                process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART SIMCON"))
+                    process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDSEL"))
 
-                ' The seized pitch angle in column 13 is converted to radians, and ", 0, 0" is
-                ' appended after it.
-                read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 13).value * (3.14159 / 180) & ", 0, 0"
+                    line_proj_in = "TI_W"
 
-                process_pitch_seizure(old_name, read_in_line)
-                process_pitch_seizure_in(old_name_in, read_in_line)
+                    read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 8).value / 100
 
-                ' Only the .IN file receives the output path and run name.
-                process_replace_para(old_name_in, "PATH", out_go & "\run\DLC71a\" & read_line, 1)
-                process_replace_para(old_name_in, "RUNNAME", read_line, 1)
 
-                System.IO.Directory.CreateDirectory(out_go & "\run\DLC71a\" & read_line)
+                    process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDSEL"))
 
-                System.IO.File.WriteAllText(out_go & "\run\DLC71a\" & read_line & "\" & read_line & ".$PJ", old_name)
-                System.IO.File.WriteAllText(out_go & "\run\DLC71a\" & read_line & "\" & "dtbladed.IN", old_name_in)
+                    line_proj_in = "FLINC"
 
-            End If
+                    ' Degrees become radians, so 8 becomes 8 * 3.14159 / 180 = 0.13963.
+                    read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 9).value * (3.14159 / 180)
 
-            row_in_excel = row_in_excel + 1
 
-        Loop
+                    process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDSEL"))
 
-        ' Alerts are turned off so Quit does not prompt about the workbook.
-        xlapp.DisplayAlerts = False
-        xlapp.Quit()
+                    line_proj_in = "WDIR"
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(xlapp)
+                    read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 10).value * (3.14159 / 180)
 
-        GC.Collect()
 
-        Thread.CurrentThread.CurrentCulture = oldCI
+                    process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDSEL"))
+
+                    line_proj_in = "WINDF"
+
+                    ' Column 4 is both the mean wind speed and the folder name, giving
+                    ' wind_go\DLC63(71_82)\<speed>\<column 11>.wnd.
+                    read_in_line = wind_go & "\DLC63(71_82)\" & xlwb.Sheets("DLC71a").cells(row_in_excel, 4).value & "\" & xlwb.Sheets("DLC71a").cells(row_in_excel, 11).value & ".wnd"
+
+
+                    process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDSEL"))
+
+                    line_proj_in = "WSHEAR"
+
+                    read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 12).value
+
+
+                    process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART WINDV"))
+                    process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART WINDV"))
+
+
+                    line_proj_in = "OUTSTR"
+
+                    read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 14).value
+
+
+                    process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART SIMCON"))
+                    process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART SIMCON"))
+
+                    line_proj_in = "ENDT"
+
+                    read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 15).value
+
+
+                    process_replace_para(old_name, line_proj_in, read_in_line, old_name.IndexOf("MSTART SIMCON"))
+                    process_replace_para(old_name_in, line_proj_in, read_in_line, old_name_in.IndexOf("MSTART SIMCON"))
+
+                    ' The seized pitch angle in column 13 is converted to radians, and ", 0, 0" is
+                    ' appended after it.
+                    read_in_line = xlwb.Sheets("DLC71a").cells(row_in_excel, 13).value * (3.14159 / 180) & ", 0, 0"
+
+                    process_pitch_seizure(old_name, read_in_line)
+                    process_pitch_seizure_in(old_name_in, read_in_line)
+
+                    ' Only the .IN file receives the output path and run name.
+                    process_replace_para(old_name_in, "PATH", out_go & "\run\DLC71a\" & read_line, 1)
+                    process_replace_para(old_name_in, "RUNNAME", read_line, 1)
+
+                    System.IO.Directory.CreateDirectory(out_go & "\run\DLC71a\" & read_line)
+
+                    System.IO.File.WriteAllText(out_go & "\run\DLC71a\" & read_line & "\" & read_line & ".$PJ", old_name)
+                    System.IO.File.WriteAllText(out_go & "\run\DLC71a\" & read_line & "\" & "dtbladed.IN", old_name_in)
+
+                End If
+
+                row_in_excel = row_in_excel + 1
+
+            Loop
+
+        Finally
+            ' Alerts are turned off so Quit does not prompt about the workbook.
+            xlapp.DisplayAlerts = False
+            xlapp.Quit()
+
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(xlapp)
+
+            GC.Collect()
+
+            Thread.CurrentThread.CurrentCulture = oldCI
+        End Try
     End Sub
 
 End Module

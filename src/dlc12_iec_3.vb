@@ -17,158 +17,161 @@ Module dlc12_iec_3
         Dim CPARAB As String
         Dim num As Integer
         Dim ex As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application") '--open the application
-        ex.Visible = False
-        Dim wb As Microsoft.Office.Interop.Excel.Workbook = ex.Workbooks.Open(excel_go)
-        Dim sht As Microsoft.Office.Interop.Excel.Worksheet = wb.Sheets("DLC12")
-        PJ_txt = System.IO.File.ReadAllText(pj_go)
-        PJ_txt_new = PJ_txt
-        ' This drops the last three characters of the project path, such as "$PJ", so "base.$PJ"
-        ' becomes "base.IN".
-        in_go = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
-        IN_txt = System.IO.File.ReadAllText(in_go)
-        IN_txt_new = IN_txt
-        CPARAA = "CALCULATION"
-        CPARAC = "10"
-        Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, 1)
-        Call process_caltulation_type(PJ_txt_new, CPARAC)
-        CPARAA = "CALCN"
-        CPARAC = "10"
-        Call process_replace_para(IN_txt_new, CPARAA, CPARAC, 1)
-        Call process_caltulation_type(IN_txt_new, CPARAC)
-        CPARAB = CStr(3)
-        Call process_wind_model(PJ_txt_new, CPARAB)
-        Call process_wind_model_in(IN_txt_new, CPARAB)
-        Call process_wave_model(PJ_txt_new, 0)
-        Call process_wave_model_in(IN_txt_new, 0)
-        Call process_current_model(PJ_txt_new)
-        Call process_current_model_in(IN_txt_new)
-        Call process_tide_model(PJ_txt_new)
-        Call process_tide_model_in(IN_txt_new)
-        ' From here the base texts hold the settings common to every run: calculation type 10,
-        ' wind model 3, and the wave, current and tide models.
-        PJ_txt = PJ_txt_new
-        IN_txt = IN_txt_new
-        ' Run rows begin at sheet row 15.
-        num = 15
-        f_name = "run_name"
-
-        ' f_name starts non-empty only so the loop is entered. The loop stops at the first row
-        ' whose column 3 is blank, and that blank row writes nothing.
-        Do While Not f_name = ""
-            f_name = wb.Sheets("DLC12").cells(num, 3).value
-            ' Each row starts again from the shared base text, so values written for one run never
-            ' carry into the next.
+        Try
+            ex.Visible = False
+            Dim wb As Microsoft.Office.Interop.Excel.Workbook = ex.Workbooks.Open(excel_go)
+            Dim sht As Microsoft.Office.Interop.Excel.Worksheet = wb.Sheets("DLC12")
+            PJ_txt = System.IO.File.ReadAllText(pj_go)
             PJ_txt_new = PJ_txt
+            ' This drops the last three characters of the project path, such as "$PJ", so "base.$PJ"
+            ' becomes "base.IN".
+            in_go = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
+            IN_txt = System.IO.File.ReadAllText(in_go)
             IN_txt_new = IN_txt
-            Call process_run_name(PJ_txt_new, f_name)
-            Call process_run_name(IN_txt_new, f_name)
-            If Not f_name = "" Then
-                CPARAA = "UBAR"
-                CPARAC = wb.Sheets("DLC12").cells(num, 4).value
-                ' The search starts at the block header, so the key found and replaced is the one
-                ' inside that block rather than an earlier key of the same name.
-                Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
+            CPARAA = "CALCULATION"
+            CPARAC = "10"
+            Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, 1)
+            Call process_caltulation_type(PJ_txt_new, CPARAC)
+            CPARAA = "CALCN"
+            CPARAC = "10"
+            Call process_replace_para(IN_txt_new, CPARAA, CPARAC, 1)
+            Call process_caltulation_type(IN_txt_new, CPARAC)
+            CPARAB = CStr(3)
+            Call process_wind_model(PJ_txt_new, CPARAB)
+            Call process_wind_model_in(IN_txt_new, CPARAB)
+            Call process_wave_model(PJ_txt_new, 0)
+            Call process_wave_model_in(IN_txt_new, 0)
+            Call process_current_model(PJ_txt_new)
+            Call process_current_model_in(IN_txt_new)
+            Call process_tide_model(PJ_txt_new)
+            Call process_tide_model_in(IN_txt_new)
+            ' From here the base texts hold the settings common to every run: calculation type 10,
+            ' wind model 3, and the wave, current and tide models.
+            PJ_txt = PJ_txt_new
+            IN_txt = IN_txt_new
+            ' Run rows begin at sheet row 15.
+            num = 15
+            f_name = "run_name"
 
-                CPARAA = "TI"
-                ' The sheet gives turbulence intensity in percent, and the file takes a fraction.
-                ' For example, 12 becomes 0.12.
-                CPARAC = wb.Sheets("DLC12").cells(num, 6).value / 100
-                Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
+            ' f_name starts non-empty only so the loop is entered. The loop stops at the first row
+            ' whose column 3 is blank, and that blank row writes nothing.
+            Do While Not f_name = ""
+                f_name = wb.Sheets("DLC12").cells(num, 3).value
+                ' Each row starts again from the shared base text, so values written for one run never
+                ' carry into the next.
+                PJ_txt_new = PJ_txt
+                IN_txt_new = IN_txt
+                Call process_run_name(PJ_txt_new, f_name)
+                Call process_run_name(IN_txt_new, f_name)
+                If Not f_name = "" Then
+                    CPARAA = "UBAR"
+                    CPARAC = wb.Sheets("DLC12").cells(num, 4).value
+                    ' The search starts at the block header, so the key found and replaced is the one
+                    ' inside that block rather than an earlier key of the same name.
+                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
 
-                CPARAA = "TI_V"
-                CPARAC = wb.Sheets("DLC12").cells(num, 7).value / 100
-                Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
+                    CPARAA = "TI"
+                    ' The sheet gives turbulence intensity in percent, and the file takes a fraction.
+                    ' For example, 12 becomes 0.12.
+                    CPARAC = wb.Sheets("DLC12").cells(num, 6).value / 100
+                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
 
-                CPARAA = "TI_W"
-                CPARAC = wb.Sheets("DLC12").cells(num, 8).value / 100
-                Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
+                    CPARAA = "TI_V"
+                    CPARAC = wb.Sheets("DLC12").cells(num, 7).value / 100
+                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
 
-                CPARAA = "FLINC"
-                ' Angles in the sheet are in degrees, and the file takes radians. For example, 8 *
-                ' 3.14159 / 180 is about 0.1396.
-                CPARAC = wb.Sheets("DLC12").cells(num, 9).value * (3.14159 / 180)
-                Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
+                    CPARAA = "TI_W"
+                    CPARAC = wb.Sheets("DLC12").cells(num, 8).value / 100
+                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
 
-                CPARAA = "WINDF"
-                ' The wind file is found in a subfolder named by the mean wind speed in column 4,
-                ' using the file name in column 10.
-                CPARAC = wind_go & "\DLC12(13_72)\" & wb.Sheets("DLC12").cells(num, 4).value & "\" & wb.Sheets("DLC12").cells(num, 10).value & ".wnd"
-                Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
+                    CPARAA = "FLINC"
+                    ' Angles in the sheet are in degrees, and the file takes radians. For example, 8 *
+                    ' 3.14159 / 180 is about 0.1396.
+                    CPARAC = wb.Sheets("DLC12").cells(num, 9).value * (3.14159 / 180)
+                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
 
-                CPARAA = "WSHEAR"
-                CPARAC = wb.Sheets("DLC12").cells(num, 11).value
-                Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDV"))
-                Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDV"))
+                    CPARAA = "WINDF"
+                    ' The wind file is found in a subfolder named by the mean wind speed in column 4,
+                    ' using the file name in column 10.
+                    CPARAC = wind_go & "\DLC12(13_72)\" & wb.Sheets("DLC12").cells(num, 4).value & "\" & wb.Sheets("DLC12").cells(num, 10).value & ".wnd"
+                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
 
-                CPARAA = "IDUM"
-                CPARAC = wb.Sheets("DLC12").cells(num, 12).value
-                Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WAVE"))
-                Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WAVE"))
+                    CPARAA = "WSHEAR"
+                    CPARAC = wb.Sheets("DLC12").cells(num, 11).value
+                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDV"))
+                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDV"))
 
-                CPARAA = "HS"
-                CPARAC = wb.Sheets("DLC12").cells(num, 13).value
-                Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WAVE"))
-                Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WAVE"))
+                    CPARAA = "IDUM"
+                    CPARAC = wb.Sheets("DLC12").cells(num, 12).value
+                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WAVE"))
 
-                CPARAA = "TP"
-                CPARAC = wb.Sheets("DLC12").cells(num, 14).value
-                Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WAVE"))
-                Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WAVE"))
+                    CPARAA = "HS"
+                    CPARAC = wb.Sheets("DLC12").cells(num, 13).value
+                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WAVE"))
 
-                CPARAA = "GAMMA"
-                CPARAC = wb.Sheets("DLC12").cells(num, 15).value
-                Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WAVE"))
-                Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WAVE"))
+                    CPARAA = "TP"
+                    CPARAC = wb.Sheets("DLC12").cells(num, 14).value
+                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WAVE"))
 
-                CPARAA = "TIDE"
-                CPARAC = wb.Sheets("DLC12").cells(num, 16).value
-                Call process_tide_update(PJ_txt_new, CPARAA, CPARAC)
-                Call process_tide_update_in(IN_txt_new, CPARAA, CPARAC)
+                    CPARAA = "GAMMA"
+                    CPARAC = wb.Sheets("DLC12").cells(num, 15).value
+                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WAVE"))
 
-                CPARAA = "WDIR"
-                CPARAC = wb.Sheets("DLC12").cells(num, 18).value * (3.14159 / 180)
-                Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
+                    CPARAA = "TIDE"
+                    CPARAC = wb.Sheets("DLC12").cells(num, 16).value
+                    Call process_tide_update(PJ_txt_new, CPARAA, CPARAC)
+                    Call process_tide_update_in(IN_txt_new, CPARAA, CPARAC)
 
-                CPARAA = "MUW"
-                CPARAC = wb.Sheets("DLC12").cells(num, 19).value * (3.14159 / 180)
-                Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WAVE"))
-                Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WAVE"))
+                    CPARAA = "WDIR"
+                    CPARAC = wb.Sheets("DLC12").cells(num, 18).value * (3.14159 / 180)
+                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
 
-                CPARAA = "OUTSTR"
-                CPARAC = wb.Sheets("DLC12").cells(num, 20).value
-                Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART SIMCON"))
-                Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART SIMCON"))
+                    CPARAA = "MUW"
+                    CPARAC = wb.Sheets("DLC12").cells(num, 19).value * (3.14159 / 180)
+                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WAVE"))
 
-                CPARAA = "ENDT"
-                CPARAC = wb.Sheets("DLC12").cells(num, 21).value
-                Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART SIMCON"))
-                Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART SIMCON"))
+                    CPARAA = "OUTSTR"
+                    CPARAC = wb.Sheets("DLC12").cells(num, 20).value
+                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART SIMCON"))
+                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART SIMCON"))
 
-                ' The output path and run name are set only in the input file.
-                Call process_replace_para(IN_txt_new, "PATH", out_go & "\run\DLC12\" & f_name, 1)
-                Call process_replace_para(IN_txt_new, "RUNNAME", f_name, 1)
+                    CPARAA = "ENDT"
+                    CPARAC = wb.Sheets("DLC12").cells(num, 21).value
+                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART SIMCON"))
+                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART SIMCON"))
 
-                ' Each run gets its own folder. Writing again to an existing folder overwrites its
-                ' two files.
-                System.IO.Directory.CreateDirectory(out_go & "\run\DLC12\" & f_name)
-                System.IO.File.WriteAllText(out_go & "\run\DLC12\" & f_name & "\" & f_name & ".$PJ", PJ_txt_new)
-                System.IO.File.WriteAllText(out_go & "\run\DLC12\" & f_name & "\dtbladed.IN", IN_txt_new)
+                    ' The output path and run name are set only in the input file.
+                    Call process_replace_para(IN_txt_new, "PATH", out_go & "\run\DLC12\" & f_name, 1)
+                    Call process_replace_para(IN_txt_new, "RUNNAME", f_name, 1)
 
-            End If
-            num = num + 1
-        Loop
-        ' Alerts are turned off so that Quit closes the unsaved workbook without a prompt.
-        ex.DisplayAlerts = False
-        ex.Quit()
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(ex)
-        System.GC.Collect()
-        Threading.Thread.CurrentThread.CurrentCulture = old_pc
+                    ' Each run gets its own folder. Writing again to an existing folder overwrites its
+                    ' two files.
+                    System.IO.Directory.CreateDirectory(out_go & "\run\DLC12\" & f_name)
+                    System.IO.File.WriteAllText(out_go & "\run\DLC12\" & f_name & "\" & f_name & ".$PJ", PJ_txt_new)
+                    System.IO.File.WriteAllText(out_go & "\run\DLC12\" & f_name & "\dtbladed.IN", IN_txt_new)
+
+                End If
+                num = num + 1
+            Loop
+        Finally
+            ' Alerts are turned off so that Quit closes the unsaved workbook without a prompt.
+            ex.DisplayAlerts = False
+            ex.Quit()
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(ex)
+            System.GC.Collect()
+            Threading.Thread.CurrentThread.CurrentCulture = old_pc
+        End Try
     End Sub
 End Module

@@ -34,238 +34,241 @@ Module dlc14_iec_3
 
         Dim LibXls As Microsoft.Office.Interop.Excel.Application
         LibXls = CreateObject("Excel.Application")
-        LibXls.Visible = False
-        Dim Mbook As Microsoft.Office.Interop.Excel.Workbook = _
-                LibXls.Workbooks.Open(excel_go)
-        Dim MySheet As Microsoft.Office.Interop.Excel.Worksheet
-        MySheet = Mbook.Sheets("DLC14")
+        Try
+            LibXls.Visible = False
+            Dim Mbook As Microsoft.Office.Interop.Excel.Workbook = _
+                    LibXls.Workbooks.Open(excel_go)
+            Dim MySheet As Microsoft.Office.Interop.Excel.Worksheet
+            MySheet = Mbook.Sheets("DLC14")
 
-        pj_text = System.IO.File.ReadAllText(pj_go)
-        data = pj_text
-
-        ' The last three characters of the path are replaced with "IN". For example,
-        ' "C:\p\base.$PJ" becomes "C:\p\base.IN".
-        in_file = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
-        in_text = System.IO.File.ReadAllText(in_file)
-        formerdata = in_text
-
-        ' The same fixed settings are applied to both texts, because the project file and its
-        ' input file must agree.
-        tablename = "CALCULATION"
-        tablevalue = "10"
-        Call process_replace_para(data, tablename, tablevalue, 1)
-        Call process_caltulation_type(data, tablevalue)
-
-        tablename = "CALCN"
-        tablevalue = "10"
-        Call process_replace_para(formerdata, tablename, tablevalue, 1)
-        Call process_caltulation_type(formerdata, tablevalue)
-
-        wind_model = 4
-        Call process_wind_model(data, wind_model)
-        Call process_wind_model_in(formerdata, wind_model)
-        Call process_wave_model(data, 0)
-        Call process_wave_model_in(formerdata, 0)
-        Call process_current_model(data)
-        Call process_current_model_in(formerdata)
-        Call process_tide_model(data)
-        Call process_tide_model_in(formerdata)
-        ' These copies are the per-run templates that every loop pass restores.
-        pj_text = data
-        in_text = formerdata
-
-        ' Runs are read from row 15 down, with column 3 holding the run name. The loop stops at
-        ' the first row whose name cell is blank. datastr starts non-empty only so that the first
-        ' row gets read.
-        sim_number = 15
-        datastr = "run_name"
-        Do While datastr <> ""
-            datastr = Mbook.Sheets("DLC14").cells(sim_number, 3).value
-
-            ' Each run starts again from the fixed-settings text saved above, so a value written
-            ' for one run cannot carry into the next.
+            pj_text = System.IO.File.ReadAllText(pj_go)
             data = pj_text
+
+            ' The last three characters of the path are replaced with "IN". For example,
+            ' "C:\p\base.$PJ" becomes "C:\p\base.IN".
+            in_file = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
+            in_text = System.IO.File.ReadAllText(in_file)
             formerdata = in_text
 
-            Call process_run_name(data, datastr)
-            Call process_run_name(formerdata, datastr)
+            ' The same fixed settings are applied to both texts, because the project file and its
+            ' input file must agree.
+            tablename = "CALCULATION"
+            tablevalue = "10"
+            Call process_replace_para(data, tablename, tablevalue, 1)
+            Call process_caltulation_type(data, tablevalue)
 
-            If datastr <> "" Then
-                tablename = "WSSTRT"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 4).value
-                ' Searching from the section marker makes the replacement land on the key inside
-                ' that section, not on a same-named key earlier in the file.
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+            tablename = "CALCN"
+            tablevalue = "10"
+            Call process_replace_para(formerdata, tablename, tablevalue, 1)
+            Call process_caltulation_type(formerdata, tablevalue)
 
-                tablename = "WSAMP"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 5).value
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+            wind_model = 4
+            Call process_wind_model(data, wind_model)
+            Call process_wind_model_in(formerdata, wind_model)
+            Call process_wave_model(data, 0)
+            Call process_wave_model_in(formerdata, 0)
+            Call process_current_model(data)
+            Call process_current_model_in(formerdata)
+            Call process_tide_model(data)
+            Call process_tide_model_in(formerdata)
+            ' These copies are the per-run templates that every loop pass restores.
+            pj_text = data
+            in_text = formerdata
 
-                tablename = "DIRAMP"
-                ' Degree values from the sheet are scaled to radians before writing. For example,
-                ' 30 becomes about 0.5236.
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 6).value * 0.01745327777777777777777777777778
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+            ' Runs are read from row 15 down, with column 3 holding the run name. The loop stops at
+            ' the first row whose name cell is blank. datastr starts non-empty only so that the first
+            ' row gets read.
+            sim_number = 15
+            datastr = "run_name"
+            Do While datastr <> ""
+                datastr = Mbook.Sheets("DLC14").cells(sim_number, 3).value
 
-                tablename = "WSTYPE"
-                tablevalue = "H"
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                ' Each run starts again from the fixed-settings text saved above, so a value written
+                ' for one run cannot carry into the next.
+                data = pj_text
+                formerdata = in_text
 
-                tablename = "DIRTYPE"
-                tablevalue = "H"
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                Call process_run_name(data, datastr)
+                Call process_run_name(formerdata, datastr)
 
-                tablename = "WSTIMEP"
-                ' Column 8 feeds both WSTIMEP and DIRTIMEP, so wind speed and direction always
-                ' share the same period.
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 8).value
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                If datastr <> "" Then
+                    tablename = "WSSTRT"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 4).value
+                    ' Searching from the section marker makes the replacement land on the key inside
+                    ' that section, not on a same-named key earlier in the file.
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
 
-                tablename = "DIRTIMEP"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 8).value
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    tablename = "WSAMP"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 5).value
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
 
-                tablename = "WSSTIME"
-                ' Column 9 likewise sets the start time for both speed and direction.
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 9).value
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    tablename = "DIRAMP"
+                    ' Degree values from the sheet are scaled to radians before writing. For example,
+                    ' 30 becomes about 0.5236.
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 6).value * 0.01745327777777777777777777777778
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
 
-                tablename = "DIRSTIME"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 9).value
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    tablename = "WSTYPE"
+                    tablevalue = "H"
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
 
-                tablename = "FLINC"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 10).value * 0.01745327777777777777777777777778
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    tablename = "DIRTYPE"
+                    tablevalue = "H"
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
 
-                tablename = "WSHEAR"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 11).value
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDV"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDV"))
+                    tablename = "WSTIMEP"
+                    ' Column 8 feeds both WSTIMEP and DIRTIMEP, so wind speed and direction always
+                    ' share the same period.
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 8).value
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
 
-                ' The initial azimuth from column 12 is also converted to radians.
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 12).value * 0.01745327777777777777777777777778
-                Call process_azimuth_initial(data, tablevalue)
-                Call process_azimuth_initial_in(formerdata, tablevalue)
+                    tablename = "DIRTIMEP"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 8).value
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
 
-                tablename = "IDUM"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 13).value
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WAVE"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WAVE"))
+                    tablename = "WSSTIME"
+                    ' Column 9 likewise sets the start time for both speed and direction.
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 9).value
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
 
-                tablename = "HS"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 14).value
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WAVE"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WAVE"))
+                    tablename = "DIRSTIME"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 9).value
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
 
-                tablename = "TP"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 15).value
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WAVE"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WAVE"))
+                    tablename = "FLINC"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 10).value * 0.01745327777777777777777777777778
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
 
-                tablename = "GAMMA"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 16).value
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WAVE"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WAVE"))
+                    tablename = "WSHEAR"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 11).value
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDV"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDV"))
 
-                tablename = "ICURRW"
-                tablevalue = "1"
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
+                    ' The initial azimuth from column 12 is also converted to radians.
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 12).value * 0.01745327777777777777777777777778
+                    Call process_azimuth_initial(data, tablevalue)
+                    Call process_azimuth_initial_in(formerdata, tablevalue)
 
-                tablename = "NSVEL"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 17).value
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
+                    tablename = "IDUM"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 13).value
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WAVE"))
 
-                tablename = "NSDEPTH"
-                ' Depth comes from the fixed cell at row 10, column 13, not from the run's row, so
-                ' every run gets the same depth.
-                tablevalue = Mbook.Sheets("DLC14").cells(10, 13).value
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
+                    tablename = "HS"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 14).value
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WAVE"))
 
-                tablename = "ICURRN"
-                tablevalue = "1"
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
+                    tablename = "TP"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 15).value
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WAVE"))
 
-                tablename = "NSCURRN"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 18).value
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
+                    tablename = "GAMMA"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 16).value
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WAVE"))
 
-                tablename = "TIDE"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 19).value
-                ' Tide is written through its own update routines rather than a plain key
-                ' replacement.
-                Call process_tide_update(data, tablename, tablevalue)
-                Call process_tide_update_in(formerdata, tablename, tablevalue)
+                    tablename = "ICURRW"
+                    tablevalue = "1"
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
 
-                tablename = "DIRSTRT"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 21).value * 0.01745327777777777777777777777778
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    tablename = "NSVEL"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 17).value
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
 
-                tablename = "MUW"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 22).value * 0.01745327777777777777777777777778
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WAVE"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WAVE"))
+                    tablename = "NSDEPTH"
+                    ' Depth comes from the fixed cell at row 10, column 13, not from the run's row, so
+                    ' every run gets the same depth.
+                    tablevalue = Mbook.Sheets("DLC14").cells(10, 13).value
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
 
-                tablename = "MUCW"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 23).value * 0.01745327777777777777777777777778
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
+                    tablename = "ICURRN"
+                    tablevalue = "1"
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
 
-                tablename = "MUCN"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 24).value * 0.01745327777777777777777777777778
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
+                    tablename = "NSCURRN"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 18).value
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
 
-                tablename = "OUTSTR"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 25).value
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART SIMCON"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART SIMCON"))
+                    tablename = "TIDE"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 19).value
+                    ' Tide is written through its own update routines rather than a plain key
+                    ' replacement.
+                    Call process_tide_update(data, tablename, tablevalue)
+                    Call process_tide_update_in(formerdata, tablename, tablevalue)
 
-                tablename = "ENDT"
-                tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 26).value
-                Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART SIMCON"))
-                Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART SIMCON"))
+                    tablename = "DIRSTRT"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 21).value * 0.01745327777777777777777777777778
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
 
-                ' PATH and RUNNAME are set only in the companion input text. The project text gets
-                ' the run name through process_run_name.
-                Call process_replace_para(formerdata, "PATH", out_go & "\run\DLC14\" & datastr, 1)
-                Call process_replace_para(formerdata, "RUNNAME", datastr, 1)
+                    tablename = "MUW"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 22).value * 0.01745327777777777777777777777778
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WAVE"))
 
-                ' The folder is created first because WriteAllText does not create missing
-                ' directories. Two rows with the same name write to the same folder, and the later
-                ' row overwrites the earlier one's files.
-                System.IO.Directory.CreateDirectory(out_go & "\run\DLC14\" & datastr)
-                System.IO.File.WriteAllText(out_go & "\run\DLC14\" & datastr & "\" & datastr & ".$PJ", data)
-                System.IO.File.WriteAllText(out_go & "\run\DLC14\" & datastr & "\" & "dtbladed.IN", formerdata)
-            End If
-            sim_number = sim_number + 1
-        Loop
+                    tablename = "MUCW"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 23).value * 0.01745327777777777777777777777778
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
 
-        ' Alerts are turned off so that Quit does not wait on a save prompt from the hidden Excel
-        ' instance.
-        LibXls.DisplayAlerts = False
-        LibXls.Quit()
-        ' The COM object is released and a collection is forced so that the Excel process can
-        ' exit.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(LibXls)
-        GC.Collect()
-        Thread.CurrentThread.CurrentCulture = ci
+                    tablename = "MUCN"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 24).value * 0.01745327777777777777777777777778
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
+
+                    tablename = "OUTSTR"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 25).value
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART SIMCON"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART SIMCON"))
+
+                    tablename = "ENDT"
+                    tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 26).value
+                    Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART SIMCON"))
+                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART SIMCON"))
+
+                    ' PATH and RUNNAME are set only in the companion input text. The project text gets
+                    ' the run name through process_run_name.
+                    Call process_replace_para(formerdata, "PATH", out_go & "\run\DLC14\" & datastr, 1)
+                    Call process_replace_para(formerdata, "RUNNAME", datastr, 1)
+
+                    ' The folder is created first because WriteAllText does not create missing
+                    ' directories. Two rows with the same name write to the same folder, and the later
+                    ' row overwrites the earlier one's files.
+                    System.IO.Directory.CreateDirectory(out_go & "\run\DLC14\" & datastr)
+                    System.IO.File.WriteAllText(out_go & "\run\DLC14\" & datastr & "\" & datastr & ".$PJ", data)
+                    System.IO.File.WriteAllText(out_go & "\run\DLC14\" & datastr & "\" & "dtbladed.IN", formerdata)
+                End If
+                sim_number = sim_number + 1
+            Loop
+
+        Finally
+            ' Alerts are turned off so that Quit does not wait on a save prompt from the hidden Excel
+            ' instance.
+            LibXls.DisplayAlerts = False
+            LibXls.Quit()
+            ' The COM object is released and a collection is forced so that the Excel process can
+            ' exit.
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(LibXls)
+            GC.Collect()
+            Thread.CurrentThread.CurrentCulture = ci
+        End Try
     End Sub
 
 End Module

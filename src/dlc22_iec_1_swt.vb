@@ -17,206 +17,210 @@ Module dlc22_iec_1_swt
         'Open excel, and open create .$pj file
         Dim objApp As Microsoft.Office.Interop.Excel.Application
         objApp = CreateObject("Excel.Application")
-        objApp.Visible = False
         Dim objBook As Microsoft.Office.Interop.Excel.Workbook
-        objBook = objApp.Workbooks.Open(excel_go)
         Dim objSheet As Microsoft.Office.Interop.Excel.Worksheet
-        objSheet = objBook.Sheets("DLC22")
+        Try
+            objApp.Visible = False
+            objBook = objApp.Workbooks.Open(excel_go)
+            objSheet = objBook.Sheets("DLC22")
 
-        output_temp = IO.File.ReadAllText(pj_go)
-        para_name = output_temp
-        para_value_temp = "CALCULATION"
-        Para_value = "10"
-        'Call function 1: Replace $pj global parameter
-        Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, 1)
-        wind_model = 3
-        Call dlc_p.process_wind_model(para_name, wind_model)
-        ' Run rows start at sheet row 11.
-        n = 11
-        run_name = "run_name"
-        ' This holds the template after the CALCULATION and wind model edits, so the shared setup
-        ' is done once per workbook rather than once per run.
-        output_temp = para_name
-
-        ' The seed value only gets the loop started. The loop ends at the first row whose column 3
-        ' is empty, so a blank row in the middle of the sheet cuts off every run below it.
-        While run_name <> ""
-            run_name = objBook.Sheets("DLC22").cells(n, 3).value
-            ' Each run starts again from the template with only the global edits applied. Without
-            ' this reset, one run's fault settings would carry into the next run.
+            output_temp = IO.File.ReadAllText(pj_go)
             para_name = output_temp
-            'output excel cell value
-            If run_name <> "" Then
-                'call function 1: simulation time value
-                para_value_temp = "UBAR"
-                Para_value = objBook.Sheets("DLC22").cells(n, 4).value
-                ' Each search starts at the index of its section header, so a parameter name that
-                ' appears in several sections is set in the intended section.
-                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
+            para_value_temp = "CALCULATION"
+            Para_value = "10"
+            'Call function 1: Replace $pj global parameter
+            Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, 1)
+            wind_model = 3
+            Call dlc_p.process_wind_model(para_name, wind_model)
+            ' Run rows start at sheet row 11.
+            n = 11
+            run_name = "run_name"
+            ' This holds the template after the CALCULATION and wind model edits, so the shared setup
+            ' is done once per workbook rather than once per run.
+            output_temp = para_name
 
-                'call function 1: turbulence level value
-                para_value_temp = "TI"
-                ' Turbulence is entered in percent and written as a fraction, for example 16
-                ' becomes 0.16.
-                Para_value = objBook.Sheets("DLC22").cells(n, 6).value / 100
-                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
+            ' The seed value only gets the loop started. The loop ends at the first row whose column 3
+            ' is empty, so a blank row in the middle of the sheet cuts off every run below it.
+            While run_name <> ""
+                run_name = objBook.Sheets("DLC22").cells(n, 3).value
+                ' Each run starts again from the template with only the global edits applied. Without
+                ' this reset, one run's fault settings would carry into the next run.
+                para_name = output_temp
+                'output excel cell value
+                If run_name <> "" Then
+                    'call function 1: simulation time value
+                    para_value_temp = "UBAR"
+                    Para_value = objBook.Sheets("DLC22").cells(n, 4).value
+                    ' Each search starts at the index of its section header, so a parameter name that
+                    ' appears in several sections is set in the intended section.
+                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
 
-                para_value_temp = "TI_V"
-                Para_value = objBook.Sheets("DLC22").cells(n, 7).value / 100
-                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
+                    'call function 1: turbulence level value
+                    para_value_temp = "TI"
+                    ' Turbulence is entered in percent and written as a fraction, for example 16
+                    ' becomes 0.16.
+                    Para_value = objBook.Sheets("DLC22").cells(n, 6).value / 100
+                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
 
-                para_value_temp = "TI_W"
-                Para_value = objBook.Sheets("DLC22").cells(n, 8).value / 100
-                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
+                    para_value_temp = "TI_V"
+                    Para_value = objBook.Sheets("DLC22").cells(n, 7).value / 100
+                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
 
-                'call function 1: avg. inclination angle value and yaw error
-                para_value_temp = "FLINC"
-                ' Degrees are converted to radians with 3.14159/180, for example 8 degrees gives
-                ' about 0.1396.
-                Para_value = objBook.Sheets("DLC22").cells(n, 9).value * (3.14159 / 180)
-                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
+                    para_value_temp = "TI_W"
+                    Para_value = objBook.Sheets("DLC22").cells(n, 8).value / 100
+                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
 
-                para_value_temp = "WDIR"
-                Para_value = objBook.Sheets("DLC22").cells(n, 10).value * (3.14159 / 180)
-                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
+                    'call function 1: avg. inclination angle value and yaw error
+                    para_value_temp = "FLINC"
+                    ' Degrees are converted to radians with 3.14159/180, for example 8 degrees gives
+                    ' about 0.1396.
+                    Para_value = objBook.Sheets("DLC22").cells(n, 9).value * (3.14159 / 180)
+                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
 
-                'call function 1: wind file created name
-                para_value_temp = "WINDF"
-                ' The wind file path comes from the mean wind speed (column 4) and the file name
-                ' (column 11), for example wind_go\DLC13(21_22_24_51)\12\name.wnd.
-                Para_value = wind_go & "\DLC13(21_22_24_51)\" & objBook.Sheets("DLC22").cells(n, 4).value & "\" & objBook.Sheets("DLC22").cells(n, 11).value & ".wnd"
-                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
+                    para_value_temp = "WDIR"
+                    Para_value = objBook.Sheets("DLC22").cells(n, 10).value * (3.14159 / 180)
+                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
 
-                'call function 1: shear type
-                para_value_temp = "WSHEAR"
-                Para_value = objBook.Sheets("DLC22").cells(n, 12).value
-                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDV"))
+                    'call function 1: wind file created name
+                    para_value_temp = "WINDF"
+                    ' The wind file path comes from the mean wind speed (column 4) and the file name
+                    ' (column 11), for example wind_go\DLC13(21_22_24_51)\12\name.wnd.
+                    Para_value = wind_go & "\DLC13(21_22_24_51)\" & objBook.Sheets("DLC22").cells(n, 4).value & "\" & objBook.Sheets("DLC22").cells(n, 11).value & ".wnd"
+                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
 
-                'TIMER1 output
-                para_value_temp = "OUTSTR"
-                Para_value = objBook.Sheets("DLC22").cells(n, 13).value
-                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART SIMCON"))
+                    'call function 1: shear type
+                    para_value_temp = "WSHEAR"
+                    Para_value = objBook.Sheets("DLC22").cells(n, 12).value
+                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDV"))
 
-                para_value_temp = "ENDT"
-                Para_value = objBook.Sheets("DLC22").cells(n, 15).value
-                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART SIMCON"))
+                    'TIMER1 output
+                    para_value_temp = "OUTSTR"
+                    Para_value = objBook.Sheets("DLC22").cells(n, 13).value
+                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART SIMCON"))
 
-                ' Column 16 picks the fault case: a, b, c or d. Any other value writes only the
-                ' common wind, shear and timing settings.
-                If objBook.Sheets("DLC22").cells(n, 16).value = "a" Then
-                    para_value_temp = "TIMER1::Threshold"
-                    Para_value = objBook.Sheets("DLC22").cells(n, 14).value
-                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("Subcomponent parameters"))
+                    para_value_temp = "ENDT"
+                    Para_value = objBook.Sheets("DLC22").cells(n, 15).value
+                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART SIMCON"))
 
-                    para_value_temp = "TIMER1::Output"
-                    Para_value = "StopCommand=60"
-                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("Subcomponent parameters"))
-
-                    para_value_temp = "GEN_OVRSPD::Threshold"
-                    Para_value = "1920"
-                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("Subcomponent parameters"))
-
-                    para_value_temp = "GEN_OVRSPD::Output"
-                    Para_value = "StopCommand=10"
-                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("Subcomponent parameters"))
-
-                Else
-                    If objBook.Sheets("DLC22").cells(n, 16).value = "b" Then
-                        ' The pitch seizure edit runs before FAILTIME, which is searched from
-                        ' MSTART PITCHFAIL onward.
-                        Call dlc_p.process_pitch_spseizure(para_name)
-                        para_value_temp = "FAILTIME"
-                        Para_value = objBook.Sheets("DLC22").cells(n, 14).value
-                        Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART PITCHFAIL"))
-
+                    ' Column 16 picks the fault case: a, b, c or d. Any other value writes only the
+                    ' common wind, shear and timing settings.
+                    If objBook.Sheets("DLC22").cells(n, 16).value = "a" Then
                         para_value_temp = "TIMER1::Threshold"
-                        ' The stop timer fires half a second after the pitch failure, for example
-                        ' a failure at 10 gives a threshold of 10.5.
-                        Para_value = objBook.Sheets("DLC22").cells(n, 14).value + 0.5
+                        Para_value = objBook.Sheets("DLC22").cells(n, 14).value
                         Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("Subcomponent parameters"))
 
                         para_value_temp = "TIMER1::Output"
+                        Para_value = "StopCommand=60"
+                        Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("Subcomponent parameters"))
+
+                        para_value_temp = "GEN_OVRSPD::Threshold"
+                        Para_value = "1920"
+                        Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("Subcomponent parameters"))
+
+                        para_value_temp = "GEN_OVRSPD::Output"
                         Para_value = "StopCommand=10"
                         Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("Subcomponent parameters"))
+
                     Else
-                        If objBook.Sheets("DLC22").cells(n, 16).value = "c" Then
-                            'call function 1: DIRPATE value
-                            para_value_temp = "DIRRATE"
-                            Para_value = objBook.Sheets("DLC22").cells(n, 17).value * (3.14159 / 180)
-                            Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
+                        If objBook.Sheets("DLC22").cells(n, 16).value = "b" Then
+                            ' The pitch seizure edit runs before FAILTIME, which is searched from
+                            ' MSTART PITCHFAIL onward.
+                            Call dlc_p.process_pitch_spseizure(para_name)
+                            para_value_temp = "FAILTIME"
+                            Para_value = objBook.Sheets("DLC22").cells(n, 14).value
+                            Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART PITCHFAIL"))
+
+                            para_value_temp = "TIMER1::Threshold"
+                            ' The stop timer fires half a second after the pitch failure, for example
+                            ' a failure at 10 gives a threshold of 10.5.
+                            Para_value = objBook.Sheets("DLC22").cells(n, 14).value + 0.5
+                            Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("Subcomponent parameters"))
+
+                            para_value_temp = "TIMER1::Output"
+                            Para_value = "StopCommand=10"
+                            Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("Subcomponent parameters"))
                         Else
-                            'call function 1: Clutch slip
-                            If objBook.Sheets("DLC22").cells(n, 16).value = "d" Then
-                                para_value_temp = "SLIPCLUTCH"
-                                Para_value = "1"
-                                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART DTRAIN"))
+                            If objBook.Sheets("DLC22").cells(n, 16).value = "c" Then
+                                'call function 1: DIRPATE value
+                                para_value_temp = "DIRRATE"
+                                Para_value = objBook.Sheets("DLC22").cells(n, 17).value * (3.14159 / 180)
+                                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART WINDSEL"))
+                            Else
+                                'call function 1: Clutch slip
+                                If objBook.Sheets("DLC22").cells(n, 16).value = "d" Then
+                                    para_value_temp = "SLIPCLUTCH"
+                                    Para_value = "1"
+                                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART DTRAIN"))
 
-                                para_value_temp = "SLIPCLUTCHFRICTION"
-                                ' Rows 3 to 8 of column 20 are fixed cells shared by every case d
-                                ' run, not values taken from the current row.
-                                Para_value = objBook.Sheets("DLC22").cells(3, 20).value
-                                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART DTRAIN"))
+                                    para_value_temp = "SLIPCLUTCHFRICTION"
+                                    ' Rows 3 to 8 of column 20 are fixed cells shared by every case d
+                                    ' run, not values taken from the current row.
+                                    Para_value = objBook.Sheets("DLC22").cells(3, 20).value
+                                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART DTRAIN"))
 
-                                para_value_temp = "SLIPCLUTCHSTICTION"
-                                Para_value = objBook.Sheets("DLC22").cells(4, 20).value
-                                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART DTRAIN"))
+                                    para_value_temp = "SLIPCLUTCHSTICTION"
+                                    Para_value = objBook.Sheets("DLC22").cells(4, 20).value
+                                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART DTRAIN"))
 
-                                para_value_temp = "OPSTP"
-                                Para_value = objBook.Sheets("DLC22").cells(5, 20).value
-                                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART SIMCON"))
+                                    para_value_temp = "OPSTP"
+                                    Para_value = objBook.Sheets("DLC22").cells(5, 20).value
+                                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART SIMCON"))
 
-                                para_value_temp = "TLOGBUF"
-                                Para_value = objBook.Sheets("DLC22").cells(6, 20).value
-                                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART SIMCON"))
+                                    para_value_temp = "TLOGBUF"
+                                    Para_value = objBook.Sheets("DLC22").cells(6, 20).value
+                                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART SIMCON"))
 
-                                para_value_temp = "MINSTP"
-                                Para_value = objBook.Sheets("DLC22").cells(7, 20).value
-                                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART SIMCON"))
+                                    para_value_temp = "MINSTP"
+                                    Para_value = objBook.Sheets("DLC22").cells(7, 20).value
+                                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART SIMCON"))
 
-                                para_value_temp = "MAXSTP"
-                                Para_value = objBook.Sheets("DLC22").cells(8, 20).value
-                                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART SIMCON"))
+                                    para_value_temp = "MAXSTP"
+                                    Para_value = objBook.Sheets("DLC22").cells(8, 20).value
+                                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART SIMCON"))
 
-                                'call function 1: gen_short
-                                para_value_temp = "SHORTCIRC"
-                                Para_value = "1"
-                                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART GENFAIL"))
+                                    'call function 1: gen_short
+                                    para_value_temp = "SHORTCIRC"
+                                    Para_value = "1"
+                                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART GENFAIL"))
 
-                                para_value_temp = "SCFAILTIME"
-                                Para_value = objBook.Sheets("DLC22").cells(n, 14).value
-                                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART GENFAIL"))
+                                    para_value_temp = "SCFAILTIME"
+                                    Para_value = objBook.Sheets("DLC22").cells(n, 14).value
+                                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART GENFAIL"))
 
-                                para_value_temp = "GENSCFILE"
-                                ' The file name is written inside single quotes.
-                                Para_value = "'" & objBook.Sheets("DLC22").cells(n, 17).value & "'"
-                                Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART GENFAIL"))
+                                    para_value_temp = "GENSCFILE"
+                                    ' The file name is written inside single quotes.
+                                    Para_value = "'" & objBook.Sheets("DLC22").cells(n, 17).value & "'"
+                                    Call dlc_p.process_replace_para(para_name, para_value_temp, Para_value, para_name.IndexOf("MSTART GENFAIL"))
 
-                                'call function 1: supervisor turn off 
-                                Para_value = objBook.Sheets("DLC22").cells(n, 13).value
-                                Call dlc_p.process_supervisor_on(para_name, Para_value)
+                                    'call function 1: supervisor turn off 
+                                    Para_value = objBook.Sheets("DLC22").cells(n, 13).value
+                                    Call dlc_p.process_supervisor_on(para_name, Para_value)
+                                End If
                             End If
                         End If
                     End If
+                    ' CreateDirectory does nothing if the folder already exists. Two rows with the
+                    ' same run name write to the same path, and the later row overwrites the earlier
+                    ' one.
+                    System.IO.Directory.CreateDirectory(out_go & "\run\DLC22\" & run_name)
+                    System.IO.File.WriteAllText(out_go & "\run\DLC22\" & run_name & "\" & run_name & ".$PJ", para_name)
                 End If
-                ' CreateDirectory does nothing if the folder already exists. Two rows with the
-                ' same run name write to the same path, and the later row overwrites the earlier
-                ' one.
-                System.IO.Directory.CreateDirectory(out_go & "\run\DLC22\" & run_name)
-                System.IO.File.WriteAllText(out_go & "\run\DLC22\" & run_name & "\" & run_name & ".$PJ", para_name)
-            End If
-            n = n + 1
-        End While
+                n = n + 1
+            End While
 
 
-        objApp.Quit()
-        ' The COM reference is released and a collection is forced so the hidden Excel process can
-        ' exit after Quit.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objApp)
-        objApp = Nothing
-        objBook = Nothing
-        objSheet = Nothing
-        System.GC.Collect()
+        Finally
+            objApp.DisplayAlerts = False
+            objApp.Quit()
+            ' The COM reference is released and a collection is forced so the hidden Excel process can
+            ' exit after Quit.
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(objApp)
+            objApp = Nothing
+            objBook = Nothing
+            objSheet = Nothing
+            System.GC.Collect()
 
-        System.Threading.Thread.CurrentThread.CurrentCulture = backup_culture
+            System.Threading.Thread.CurrentThread.CurrentCulture = backup_culture
+        End Try
     End Sub
 End Module

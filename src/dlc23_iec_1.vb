@@ -19,141 +19,144 @@ Public Sub process_dlc23_iec_1(pj_go As String, excel_go As String, out_go As St
 
     Dim xlApp As Excel.Application
     xlApp = CreateObject("Excel.Application")
-    xlApp.Visible = False
+    Try
+        xlApp.Visible = False
 
-    Dim xlWorkBook As Excel.Workbook
-    xlWorkBook = xlApp.Workbooks.Open(excel_go)
-    Dim xlWorkSheet As Excel.Worksheet
-    xlWorkSheet = xlWorkBook.Sheets("DLC23")
+        Dim xlWorkBook As Excel.Workbook
+        xlWorkBook = xlApp.Workbooks.Open(excel_go)
+        Dim xlWorkSheet As Excel.Worksheet
+        xlWorkSheet = xlWorkBook.Sheets("DLC23")
 
-    pj = IO.File.ReadAllText(pj_go)
-    pj_run_t = pj
-    ' Swaps the last three characters of the project path for "IN", e.g. "C:\base.$PJ" becomes
-    ' "C:\base.IN".
-    pj_in_path = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
-    pj_in = IO.File.ReadAllText(pj_in_path)
-    txt_mes = pj_in
-
-    para_repl = "CALCULATION"
-    value_repl = "10"
-    process_replace_para(pj_run_t, para_repl, value_repl, 1)
-
-    para_repl = "CALCN"
-    value_repl = "10"
-    process_replace_para(txt_mes, para_repl, value_repl, 1)
-
-    wind_type = 4
-    process_wind_model(pj_run_t, wind_type)
-    process_wind_model_in(txt_mes, wind_type)
-
-    'Read _EXCEL sheet_ row by row, starting at row 11
-    column_i = 11
-    run_name = "run_name"
-    ' pj and pj_in now hold the edits shared by all runs. Each run starts again from these copies,
-    ' so one row's values never carry over into the next.
-    pj = pj_run_t
-    pj_in = txt_mes
-    ' The placeholder name only lets the loop start. The loop stops at the first row whose column
-    ' 3 is empty. An empty cell gives Nothing, which VB compares equal to "".
-    Do While run_name <> ""
-        ' column_i is used as the row number here, and columns 3 to 18 hold one run's values.
-        run_name = xlWorkBook.Sheets("DLC23").cells(column_i, 3).value
-
+        pj = IO.File.ReadAllText(pj_go)
         pj_run_t = pj
+        ' Swaps the last three characters of the project path for "IN", e.g. "C:\base.$PJ" becomes
+        ' "C:\base.IN".
+        pj_in_path = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
+        pj_in = IO.File.ReadAllText(pj_in_path)
         txt_mes = pj_in
 
-        If run_name <> "" Then
-            para_repl = "WSSTRT"
-            value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 4).value
-            ' The search starts at the section marker, so the key inside that block is the one
-            ' replaced, not an earlier key with the same name.
-            process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
-            process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
+        para_repl = "CALCULATION"
+        value_repl = "10"
+        process_replace_para(pj_run_t, para_repl, value_repl, 1)
 
-            para_repl = "WSAMP"
-            value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 8).value
-            process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
-            process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
+        para_repl = "CALCN"
+        value_repl = "10"
+        process_replace_para(txt_mes, para_repl, value_repl, 1)
 
-            para_repl = "WSTYPE"
-            value_repl = "X"
-            process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
-            process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
+        wind_type = 4
+        process_wind_model(pj_run_t, wind_type)
+        process_wind_model_in(txt_mes, wind_type)
 
-            para_repl = "WSTIMEP"
-            value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 10).value
-            process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
-            process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
+        'Read _EXCEL sheet_ row by row, starting at row 11
+        column_i = 11
+        run_name = "run_name"
+        ' pj and pj_in now hold the edits shared by all runs. Each run starts again from these copies,
+        ' so one row's values never carry over into the next.
+        pj = pj_run_t
+        pj_in = txt_mes
+        ' The placeholder name only lets the loop start. The loop stops at the first row whose column
+        ' 3 is empty. An empty cell gives Nothing, which VB compares equal to "".
+        Do While run_name <> ""
+            ' column_i is used as the row number here, and columns 3 to 18 hold one run's values.
+            run_name = xlWorkBook.Sheets("DLC23").cells(column_i, 3).value
 
-            para_repl = "WSSTIME"
-            value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 11).value
-            process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
-            process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
+            pj_run_t = pj
+            txt_mes = pj_in
 
-            para_repl = "FLINC"
-            ' The sheet value is scaled before writing, e.g. 30 gives about 0.523598.
-            value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 12).value * 0.01745327777777778
-            process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
-            process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
+            If run_name <> "" Then
+                para_repl = "WSSTRT"
+                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 4).value
+                ' The search starts at the section marker, so the key inside that block is the one
+                ' replaced, not an earlier key with the same name.
+                process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
+                process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
 
-            para_repl = "DIRSTRT"
-            value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 13).value * 0.01745327777777778
-            process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
-            process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
+                para_repl = "WSAMP"
+                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 8).value
+                process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
+                process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
 
-            para_repl = "WSHEAR"
-            value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 14).value
-            process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDV"))
-            process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDV"))
+                para_repl = "WSTYPE"
+                value_repl = "X"
+                process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
+                process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
 
-            value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 15).value * 0.01745327777777778
-            process_azimuth_initial(pj_run_t, value_repl)
-            process_azimuth_initial_in(txt_mes, value_repl)
+                para_repl = "WSTIMEP"
+                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 10).value
+                process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
+                process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
 
-            ' The project file gets TIMEON and TIMEVAL. The input file gets the same stop time
-            ' through process_estop_in.
-            para_repl = "TIMEON"
-            value_repl = "-1"
-            process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART SAFETYSYSTEM"))
+                para_repl = "WSSTIME"
+                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 11).value
+                process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
+                process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
 
-            para_repl = "TIMEVAL"
-            value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 16).value
-            process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART SAFETYSYSTEM"))
-            process_estop_in(txt_mes, value_repl)
+                para_repl = "FLINC"
+                ' The sheet value is scaled before writing, e.g. 30 gives about 0.523598.
+                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 12).value * 0.01745327777777778
+                process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
+                process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
 
-            para_repl = "OUTSTR"
-            value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 17).value
-            process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART SIMCON"))
-            process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART SIMCON"))
+                para_repl = "DIRSTRT"
+                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 13).value * 0.01745327777777778
+                process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
+                process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
 
-            para_repl = "ENDT"
-            value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 18).value
-            process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART SIMCON"))
-            process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART SIMCON"))
+                para_repl = "WSHEAR"
+                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 14).value
+                process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDV"))
+                process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDV"))
 
-            ' The input file points its output at the run's own folder.
-            process_replace_para(txt_mes, "PATH", out_go + "\run\DLC23\" + run_name, 1)
-            process_replace_para(txt_mes, "RUNNAME", run_name, 1)
+                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 15).value * 0.01745327777777778
+                process_azimuth_initial(pj_run_t, value_repl)
+                process_azimuth_initial_in(txt_mes, value_repl)
 
-            ' This creates any missing parent folders. WriteAllText overwrites files from an
-            ' earlier run with the same name.
-            System.IO.Directory.CreateDirectory(out_go + "\run\DLC23\" + run_name)
-            IO.File.WriteAllText(out_go & "\run\DLC23\" & run_name & "\" & run_name & ".$PJ", pj_run_t)
-            IO.File.WriteAllText(out_go & "\run\DLC23\" & run_name & "\dtbladed.IN", txt_mes)
+                ' The project file gets TIMEON and TIMEVAL. The input file gets the same stop time
+                ' through process_estop_in.
+                para_repl = "TIMEON"
+                value_repl = "-1"
+                process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART SAFETYSYSTEM"))
 
-        End If
-        column_i = column_i + 1
+                para_repl = "TIMEVAL"
+                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 16).value
+                process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART SAFETYSYSTEM"))
+                process_estop_in(txt_mes, value_repl)
 
-    Loop
+                para_repl = "OUTSTR"
+                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 17).value
+                process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART SIMCON"))
+                process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART SIMCON"))
 
-    ' The workbook is never saved, so alerts are turned off to let Quit close Excel without a
-    ' prompt.
-    xlApp.DisplayAlerts = False
-    xlApp.Quit()
-    System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
-    System.GC.Collect()
+                para_repl = "ENDT"
+                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 18).value
+                process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART SIMCON"))
+                process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART SIMCON"))
 
-    System.Threading.Thread.CurrentThread.CurrentCulture = myculture
+                ' The input file points its output at the run's own folder.
+                process_replace_para(txt_mes, "PATH", out_go + "\run\DLC23\" + run_name, 1)
+                process_replace_para(txt_mes, "RUNNAME", run_name, 1)
+
+                ' This creates any missing parent folders. WriteAllText overwrites files from an
+                ' earlier run with the same name.
+                System.IO.Directory.CreateDirectory(out_go + "\run\DLC23\" + run_name)
+                IO.File.WriteAllText(out_go & "\run\DLC23\" & run_name & "\" & run_name & ".$PJ", pj_run_t)
+                IO.File.WriteAllText(out_go & "\run\DLC23\" & run_name & "\dtbladed.IN", txt_mes)
+
+            End If
+            column_i = column_i + 1
+
+        Loop
+
+    Finally
+        ' The workbook is never saved, so alerts are turned off to let Quit close Excel without a
+        ' prompt.
+        xlApp.DisplayAlerts = False
+        xlApp.Quit()
+        System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp)
+        System.GC.Collect()
+
+        System.Threading.Thread.CurrentThread.CurrentCulture = myculture
+    End Try
 End Sub
 
 End Module

@@ -22,104 +22,107 @@ Module dlc31_iec_1
         Dim cell_i As Integer
         Dim run_name As String
         app_excel = CreateObject("Excel.Application")
-        app_excel.Visible = False
-        excel_workbook = app_excel.Workbooks.Open(excel_go)
-        excel_worksheet = excel_workbook.Sheets("DLC31")
-        sr_pj_text = System.IO.File.ReadAllText(pj_go)
-        sr_pj_text_tmp = sr_pj_text
-        ' The companion file's path swaps the last three characters for "IN", e.g. "base.$PJ"
-        ' becomes "base.IN".
-        file_name_IN = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
-        sr_IN_text = System.IO.File.ReadAllText(file_name_IN)
-        sr_IN_text_tmp = sr_IN_text
-        para_rf_pj = "CALCULATION"
-        para_rf_IN = "13"
-        call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, 1)
-        para_rf_pj = "CALCN"
-        para_rf_IN = "13"
-        call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, 1)
-        dim wind_model as String
-        wind_model = 1
-        call process_wind_model(sr_pj_text_tmp, wind_model)
-        call process_wind_model_in(sr_IN_text_tmp, wind_model)
-        ' Column P, rows 3 and 4, feed the start-up model. The row-4 value goes from degrees to
-        ' radians, e.g. 10 gives about 0.17453.
-        call process_startup_model(sr_pj_text_tmp, excel_workbook.Sheets("DLC31").cells(3,16).value, excel_workbook.Sheets("DLC31").cells(4,16).value * (3.14159 / 180))
-        call process_startup_model_in(sr_IN_text_tmp, excel_workbook.Sheets("DLC31").cells(3,16).value, excel_workbook.Sheets("DLC31").cells(4,16).value * (3.14159 / 180))
-
-        ' Everything set above becomes the base text shared by all runs.
-        sr_pj_text = sr_pj_text_tmp
-        sr_IN_text = sr_IN_text_tmp
-
-        cell_i = 11
-        run_name = "run_name"
-        ' The seed value only lets the loop start. The loop ends at the first row whose column C
-        ' is empty.
-        Do While run_name <> ""
-
-            run_name = excel_workbook.Sheets("DLC31").cells(cell_i, 3).value
-
-            ' Each row starts again from the base, so one case's values cannot carry into the
-            ' next.
+        Try
+            app_excel.Visible = False
+            excel_workbook = app_excel.Workbooks.Open(excel_go)
+            excel_worksheet = excel_workbook.Sheets("DLC31")
+            sr_pj_text = System.IO.File.ReadAllText(pj_go)
             sr_pj_text_tmp = sr_pj_text
+            ' The companion file's path swaps the last three characters for "IN", e.g. "base.$PJ"
+            ' becomes "base.IN".
+            file_name_IN = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
+            sr_IN_text = System.IO.File.ReadAllText(file_name_IN)
             sr_IN_text_tmp = sr_IN_text
+            para_rf_pj = "CALCULATION"
+            para_rf_IN = "13"
+            call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, 1)
+            para_rf_pj = "CALCN"
+            para_rf_IN = "13"
+            call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, 1)
+            dim wind_model as String
+            wind_model = 1
+            call process_wind_model(sr_pj_text_tmp, wind_model)
+            call process_wind_model_in(sr_IN_text_tmp, wind_model)
+            ' Column P, rows 3 and 4, feed the start-up model. The row-4 value goes from degrees to
+            ' radians, e.g. 10 gives about 0.17453.
+            call process_startup_model(sr_pj_text_tmp, excel_workbook.Sheets("DLC31").cells(3,16).value, excel_workbook.Sheets("DLC31").cells(4,16).value * (3.14159 / 180))
+            call process_startup_model_in(sr_IN_text_tmp, excel_workbook.Sheets("DLC31").cells(3,16).value, excel_workbook.Sheets("DLC31").cells(4,16).value * (3.14159 / 180))
 
-            If run_name <> "" Then
-                para_rf_pj = "USPD"
-                para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 4).value
-                ' The search starts at the index of the MSTART marker of the section that holds
-                ' the key.
-                call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
-                call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART WINDSEL"))
+            ' Everything set above becomes the base text shared by all runs.
+            sr_pj_text = sr_pj_text_tmp
+            sr_IN_text = sr_IN_text_tmp
 
-                para_rf_pj = "FLINC"
-                ' Inclination and direction are entered in degrees and written in radians.
-                para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 5).value * (3.14159 / 180)
-                call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
-                call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART WINDSEL"))
+            cell_i = 11
+            run_name = "run_name"
+            ' The seed value only lets the loop start. The loop ends at the first row whose column C
+            ' is empty.
+            Do While run_name <> ""
 
-                para_rf_pj = "WDIR"
-                para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 6).value * (3.14159 / 180)
-                call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
-                call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART WINDSEL"))
+                run_name = excel_workbook.Sheets("DLC31").cells(cell_i, 3).value
 
-                para_rf_pj = "WSHEAR"
-                para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 7).value
-                call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDV"))
-                call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART WINDV"))
+                ' Each row starts again from the base, so one case's values cannot carry into the
+                ' next.
+                sr_pj_text_tmp = sr_pj_text
+                sr_IN_text_tmp = sr_IN_text
 
-                para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 8).value
-                call process_supervisor_on(sr_pj_text_tmp, para_rf_IN)
-                call process_supervisor_on(sr_IN_text_tmp, para_rf_IN)
+                If run_name <> "" Then
+                    para_rf_pj = "USPD"
+                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 4).value
+                    ' The search starts at the index of the MSTART marker of the section that holds
+                    ' the key.
+                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
+                    call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART WINDSEL"))
 
-                para_rf_pj = "OUTSTR"
-                para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 9).value
-                call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
-                call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART SIMCON"))
+                    para_rf_pj = "FLINC"
+                    ' Inclination and direction are entered in degrees and written in radians.
+                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 5).value * (3.14159 / 180)
+                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
+                    call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART WINDSEL"))
 
-                para_rf_pj = "ENDT"
-                para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 10).value
-                call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
-                call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART SIMCON"))
+                    para_rf_pj = "WDIR"
+                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 6).value * (3.14159 / 180)
+                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
+                    call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART WINDSEL"))
 
-                ' Only the .IN file gets the output path and run name.
-                call process_replace_para(sr_IN_text_tmp, "PATH", out_go + "\run\DLC31\" + run_name, 1)
-                call process_replace_para(sr_IN_text_tmp, "RUNNAME", run_name, 1)
+                    para_rf_pj = "WSHEAR"
+                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 7).value
+                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDV"))
+                    call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART WINDV"))
 
-                System.IO.Directory.CreateDirectory(out_go + "\run\DLC31\" + run_name)
-                System.IO.File.WriteAllText(out_go + "\run\DLC31\" + run_name + "\" + run_name + ".$PJ", sr_pj_text_tmp)
-                System.IO.File.WriteAllText(out_go + "\run\DLC31\" + run_name + "\dtbladed.IN", sr_IN_text_tmp)
+                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 8).value
+                    call process_supervisor_on(sr_pj_text_tmp, para_rf_IN)
+                    call process_supervisor_on(sr_IN_text_tmp, para_rf_IN)
 
-            End If
-            cell_i = cell_i + 1
+                    para_rf_pj = "OUTSTR"
+                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 9).value
+                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
+                    call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART SIMCON"))
 
-        Loop
-        ' This stops Excel from holding Quit on a save prompt.
-        app_excel.DisplayAlerts = False
-        app_excel.Quit()
-        ' Releasing the COM object lets the hidden Excel process exit.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(app_excel)
-        GC.Collect()
-        System.Threading.Thread.CurrentThread.CurrentCulture = current
+                    para_rf_pj = "ENDT"
+                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 10).value
+                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
+                    call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART SIMCON"))
+
+                    ' Only the .IN file gets the output path and run name.
+                    call process_replace_para(sr_IN_text_tmp, "PATH", out_go + "\run\DLC31\" + run_name, 1)
+                    call process_replace_para(sr_IN_text_tmp, "RUNNAME", run_name, 1)
+
+                    System.IO.Directory.CreateDirectory(out_go + "\run\DLC31\" + run_name)
+                    System.IO.File.WriteAllText(out_go + "\run\DLC31\" + run_name + "\" + run_name + ".$PJ", sr_pj_text_tmp)
+                    System.IO.File.WriteAllText(out_go + "\run\DLC31\" + run_name + "\dtbladed.IN", sr_IN_text_tmp)
+
+                End If
+                cell_i = cell_i + 1
+
+            Loop
+        Finally
+            ' This stops Excel from holding Quit on a save prompt.
+            app_excel.DisplayAlerts = False
+            app_excel.Quit()
+            ' Releasing the COM object lets the hidden Excel process exit.
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(app_excel)
+            GC.Collect()
+            System.Threading.Thread.CurrentThread.CurrentCulture = current
+        End Try
     End Sub
 End Module

@@ -21,85 +21,89 @@ Module dlc31_iec_1_swt
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
         app_excel = CreateObject("Excel.Application")
-        app_excel.Visible = False
-        excel_workbook = app_excel.Workbooks.Open(excel_go)
-        excel_worksheet = excel_workbook.Sheets("DLC31")
+        Try
+            app_excel.Visible = False
+            excel_workbook = app_excel.Workbooks.Open(excel_go)
+            excel_worksheet = excel_workbook.Sheets("DLC31")
 
-        sr_pj_text = System.IO.File.ReadAllText(pj_go)
-        sr_pj_text_tmp = sr_pj_text
+            sr_pj_text = System.IO.File.ReadAllText(pj_go)
+            sr_pj_text_tmp = sr_pj_text
 
-        para_rf_pj = "CALCULATION"
-        para_rf_IN = "10"
-        call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, 1)
+            para_rf_pj = "CALCULATION"
+            para_rf_IN = "10"
+            call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, 1)
 
-        wind_model = 1
-        call process_wind_model(sr_pj_text_tmp, wind_model)
+            wind_model = 1
+            call process_wind_model(sr_pj_text_tmp, wind_model)
 
-        ' The timer settings are written once, before the loop, so every run gets them.
-        para_rf_pj = "TIMER1::Threshold"
-        para_rf_IN = "60"
-        call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
+            ' The timer settings are written once, before the loop, so every run gets them.
+            para_rf_pj = "TIMER1::Threshold"
+            para_rf_IN = "60"
+            call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
 
-        para_rf_pj = "TIMER1::Output"
-        ' The CR LF pair makes this value span two lines: TIMER1's output, then a new
-        ' TIMER2::Input line.
-        para_rf_IN = "StopCommand=50" + Chr(13) + Chr(10) + "TIMER2::Input                               SimulationPhase"
-        call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
+            para_rf_pj = "TIMER1::Output"
+            ' The CR LF pair makes this value span two lines: TIMER1's output, then a new
+            ' TIMER2::Input line.
+            para_rf_IN = "StopCommand=50" + Chr(13) + Chr(10) + "TIMER2::Input                               SimulationPhase"
+            call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
 
-        para_rf_pj = "TIMER2::Threshold"
-        para_rf_IN = "2.0"
-        call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
+            para_rf_pj = "TIMER2::Threshold"
+            para_rf_IN = "2.0"
+            call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
 
-        para_rf_pj = "TIMER2::Output"
-        para_rf_IN = "StopCommand=0"
-        call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
+            para_rf_pj = "TIMER2::Output"
+            para_rf_IN = "StopCommand=0"
+            call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
 
-        cell_i = 11
-        run_name = "run_name"
-        ' The working text is not reset between rows, so each row edits the previous row's result.
-        ' Any key one row sets must therefore be set by every row.
-        Do While run_name <> ""
+            cell_i = 11
+            run_name = "run_name"
+            ' The working text is not reset between rows, so each row edits the previous row's result.
+            ' Any key one row sets must therefore be set by every row.
+            Do While run_name <> ""
 
-            ' The loop stops at the first row from 11 on whose column C is empty.
-            run_name = excel_workbook.Sheets("DLC31").cells(cell_i, 3).value
-            If run_name <> "" Then
-                para_rf_pj = "USPD"
-                para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 4).value
-                call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
+                ' The loop stops at the first row from 11 on whose column C is empty.
+                run_name = excel_workbook.Sheets("DLC31").cells(cell_i, 3).value
+                If run_name <> "" Then
+                    para_rf_pj = "USPD"
+                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 4).value
+                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
 
-                para_rf_pj = "FLINC"
-                ' Degrees to radians, e.g. 8 gives about 0.13963.
-                para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 5).value * (3.14159 / 180)
-                call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
+                    para_rf_pj = "FLINC"
+                    ' Degrees to radians, e.g. 8 gives about 0.13963.
+                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 5).value * (3.14159 / 180)
+                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
 
-                para_rf_pj = "WDIR"
-                para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 6).value * (3.14159 / 180)
-                call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
+                    para_rf_pj = "WDIR"
+                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 6).value * (3.14159 / 180)
+                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
 
-                para_rf_pj = "WSHEAR"
-                para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 7).value
-                call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDV"))
+                    para_rf_pj = "WSHEAR"
+                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 7).value
+                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDV"))
 
-                para_rf_pj = "OUTSTR"
-                para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 9).value
-                call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
+                    para_rf_pj = "OUTSTR"
+                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 9).value
+                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
 
-                para_rf_pj = "ENDT"
-                para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 10).value
-                call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
+                    para_rf_pj = "ENDT"
+                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 10).value
+                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
 
-                System.IO.Directory.CreateDirectory(out_go + "\run\DLC31\" + run_name)
-                System.IO.File.WriteAllText(out_go + "\run\DLC31\" + run_name + "\" + run_name + ".$PJ", sr_pj_text_tmp)
+                    System.IO.Directory.CreateDirectory(out_go + "\run\DLC31\" + run_name)
+                    System.IO.File.WriteAllText(out_go + "\run\DLC31\" + run_name + "\" + run_name + ".$PJ", sr_pj_text_tmp)
 
-            End If
-            cell_i = cell_i + 1
-        Loop
-        app_excel.Quit()
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(app_excel)
-        app_excel = Nothing
-        excel_workbook = Nothing
-        excel_worksheet = Nothing
-        GC.Collect()
-        System.Threading.Thread.CurrentThread.CurrentCulture = current
+                End If
+                cell_i = cell_i + 1
+            Loop
+        Finally
+            app_excel.DisplayAlerts = False
+            app_excel.Quit()
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(app_excel)
+            app_excel = Nothing
+            excel_workbook = Nothing
+            excel_worksheet = Nothing
+            GC.Collect()
+            System.Threading.Thread.CurrentThread.CurrentCulture = current
+        End Try
     End Sub
 End Module

@@ -13,131 +13,134 @@ Module dlc32_iec_1
         Dim count As Integer
 
         Dim app As Excel.Application = CreateObject("Excel.Application")
-        app.Visible = False
-        Dim workbook As Excel.Workbook = app.Workbooks.Open(excel_go)
-        Dim xlsheet As Excel.Worksheet
-        xlsheet = workbook.Sheets("DLC32")
+        Try
+            app.Visible = False
+            Dim workbook As Excel.Workbook = app.Workbooks.Open(excel_go)
+            Dim xlsheet As Excel.Worksheet
+            xlsheet = workbook.Sheets("DLC32")
 
-        text = System.IO.File.ReadAllText(pj_go)
-        massage = text
-
-        ' Swaps the last three characters of the project path for "IN", so "C:\m\T.$PJ" reads
-        ' "C:\m\T.IN".
-        path_in = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
-        text_in = System.IO.File.ReadAllText(path_in)
-        massage_in = text_in
-
-        parameter = "CALCULATION"
-        para_value = "13"
-        process_replace_para(massage, parameter, para_value, 1)
-
-        parameter = "CALCN"
-        para_value = "13"
-        process_replace_para(massage_in, parameter, para_value, 1)
-
-        wind_model = 3
-        process_wind_model(massage, wind_model)
-        process_wind_model_in(massage_in, wind_model)
-
-        ' 0.01745327777777778 is about pi/180 and converts degrees to radians, so 8 degrees
-        ' becomes about 0.1396.
-        process_startup_model(massage, workbook.Sheets("DLC32").cells(3, 16).value, workbook.Sheets("DLC32").cells(4, 16).value * 0.01745327777777778)
-        process_startup_model_in(massage_in, workbook.Sheets("DLC32").cells(3, 16).value, workbook.Sheets("DLC32").cells(4, 16).value * 0.01745327777777778)
-
-        ' These hold the edits shared by every run, and each row starts again from them so one
-        ' run's values never carry into the next.
-        text = massage
-        text_in = massage_in
-
-        ' Run rows start at row 11. The placeholder name only lets the loop start, and the first
-        ' empty name cell in column 3 ends it, since an empty cell compares equal to "".
-        count = 11
-        runname = "run_name"
-        Do While runname <> ""
-            runname = workbook.Sheets("DLC32").cells(count, 3).value
+            text = System.IO.File.ReadAllText(pj_go)
             massage = text
+
+            ' Swaps the last three characters of the project path for "IN", so "C:\m\T.$PJ" reads
+            ' "C:\m\T.IN".
+            path_in = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
+            text_in = System.IO.File.ReadAllText(path_in)
             massage_in = text_in
-            If runname <> "" Then
-                parameter = "UBAR"
-                para_value = workbook.Sheets("DLC32").cells(count, 4).value
-                ' Searching from the WINDSEL block start edits that block's entry, not an earlier
-                ' key with the same name.
-                process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDSEL"))
-                process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDSEL"))
 
-                parameter = "TI"
-                ' Turbulence is entered in percent, so 12 becomes 0.12.
-                para_value = workbook.Sheets("DLC32").cells(count, 6).value / 100
-                process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDSEL"))
-                process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDSEL"))
+            parameter = "CALCULATION"
+            para_value = "13"
+            process_replace_para(massage, parameter, para_value, 1)
 
-                parameter = "TI_V"
-                para_value = workbook.Sheets("DLC32").cells(count, 7).value / 100
-                process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDSEL"))
-                process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDSEL"))
+            parameter = "CALCN"
+            para_value = "13"
+            process_replace_para(massage_in, parameter, para_value, 1)
 
-                parameter = "TI_W"
-                para_value = workbook.Sheets("DLC32").cells(count, 8).value / 100
-                process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDSEL"))
-                process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDSEL"))
+            wind_model = 3
+            process_wind_model(massage, wind_model)
+            process_wind_model_in(massage_in, wind_model)
 
-                parameter = "FLINC"
-                para_value = workbook.Sheets("DLC32").cells(count, 9).value * 0.01745327777777778
-                process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDSEL"))
-                process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDSEL"))
+            ' 0.01745327777777778 is about pi/180 and converts degrees to radians, so 8 degrees
+            ' becomes about 0.1396.
+            process_startup_model(massage, workbook.Sheets("DLC32").cells(3, 16).value, workbook.Sheets("DLC32").cells(4, 16).value * 0.01745327777777778)
+            process_startup_model_in(massage_in, workbook.Sheets("DLC32").cells(3, 16).value, workbook.Sheets("DLC32").cells(4, 16).value * 0.01745327777777778)
 
-                parameter = "WDIR"
-                para_value = workbook.Sheets("DLC32").cells(count, 10).value * 0.01745327777777778
-                process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDSEL"))
-                process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDSEL"))
+            ' These hold the edits shared by every run, and each row starts again from them so one
+            ' run's values never carry into the next.
+            text = massage
+            text_in = massage_in
 
-                parameter = "WINDF"
-                ' The wind file sits in a subfolder named by the column 4 wind speed, for example
-                ' wind_go\DLC13(21_22_24_51)\10\name.wnd.
-                para_value = wind_go & "\DLC13(21_22_24_51)\" & workbook.Sheets("DLC32").cells(count, 4).value & "\" & workbook.Sheets("DLC32").cells(count, 11).value & ".wnd"
-                process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDSEL"))
-                process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDSEL"))
+            ' Run rows start at row 11. The placeholder name only lets the loop start, and the first
+            ' empty name cell in column 3 ends it, since an empty cell compares equal to "".
+            count = 11
+            runname = "run_name"
+            Do While runname <> ""
+                runname = workbook.Sheets("DLC32").cells(count, 3).value
+                massage = text
+                massage_in = text_in
+                If runname <> "" Then
+                    parameter = "UBAR"
+                    para_value = workbook.Sheets("DLC32").cells(count, 4).value
+                    ' Searching from the WINDSEL block start edits that block's entry, not an earlier
+                    ' key with the same name.
+                    process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDSEL"))
 
-                parameter = "WSHEAR"
-                para_value = workbook.Sheets("DLC32").cells(count, 12).value
-                process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDV"))
-                process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDV"))
+                    parameter = "TI"
+                    ' Turbulence is entered in percent, so 12 becomes 0.12.
+                    para_value = workbook.Sheets("DLC32").cells(count, 6).value / 100
+                    process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDSEL"))
 
-                para_value = workbook.Sheets("DLC32").cells(count, 13).value
+                    parameter = "TI_V"
+                    para_value = workbook.Sheets("DLC32").cells(count, 7).value / 100
+                    process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDSEL"))
 
-                process_supervisor_on(massage, para_value)
+                    parameter = "TI_W"
+                    para_value = workbook.Sheets("DLC32").cells(count, 8).value / 100
+                    process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDSEL"))
 
-                process_supervisor_on(massage_in, para_value)
+                    parameter = "FLINC"
+                    para_value = workbook.Sheets("DLC32").cells(count, 9).value * 0.01745327777777778
+                    process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDSEL"))
 
-                parameter = "OUTSTR"
-                para_value = workbook.Sheets("DLC32").cells(count, 14).value
-                process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART SIMCON"))
-                process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART SIMCON"))
+                    parameter = "WDIR"
+                    para_value = workbook.Sheets("DLC32").cells(count, 10).value * 0.01745327777777778
+                    process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDSEL"))
 
-                parameter = "ENDT"
-                para_value = workbook.Sheets("DLC32").cells(count, 15).value
-                process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART SIMCON"))
-                process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART SIMCON"))
+                    parameter = "WINDF"
+                    ' The wind file sits in a subfolder named by the column 4 wind speed, for example
+                    ' wind_go\DLC13(21_22_24_51)\10\name.wnd.
+                    para_value = wind_go & "\DLC13(21_22_24_51)\" & workbook.Sheets("DLC32").cells(count, 4).value & "\" & workbook.Sheets("DLC32").cells(count, 11).value & ".wnd"
+                    process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDSEL"))
 
-                ' Only the .IN file gets the output path and run name.
-                process_replace_para(massage_in, "PATH", out_go + "\run\DLC32\" + runname, 1)
-                process_replace_para(massage_in, "RUNNAME", runname, 1)
-                ' A repeated run name reuses the folder, and the later row overwrites both files.
-                IO.Directory.CreateDirectory(out_go + "\run\DLC32\" + runname)
-                IO.File.WriteAllText(out_go + "\run\DLC32\" + runname + "\" + runname + ".$PJ", massage)
-                IO.File.WriteAllText(out_go + "\run\DLC32\" + runname + "\" + "dtbladed.IN", massage_in)
+                    parameter = "WSHEAR"
+                    para_value = workbook.Sheets("DLC32").cells(count, 12).value
+                    process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART WINDV"))
+                    process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART WINDV"))
 
-            End If
+                    para_value = workbook.Sheets("DLC32").cells(count, 13).value
 
-            count = count + 1
-        Loop
+                    process_supervisor_on(massage, para_value)
 
-        ' With alerts off, Quit closes the workbook without a save prompt.
-        app.DisplayAlerts = False
-        app.Quit()
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(app)
-        GC.Collect()
-        System.Threading.Thread.CurrentThread.CurrentCulture = myCulture
+                    process_supervisor_on(massage_in, para_value)
+
+                    parameter = "OUTSTR"
+                    para_value = workbook.Sheets("DLC32").cells(count, 14).value
+                    process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART SIMCON"))
+                    process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART SIMCON"))
+
+                    parameter = "ENDT"
+                    para_value = workbook.Sheets("DLC32").cells(count, 15).value
+                    process_replace_para(massage, parameter, para_value, massage.IndexOf("MSTART SIMCON"))
+                    process_replace_para(massage_in, parameter, para_value, massage_in.IndexOf("MSTART SIMCON"))
+
+                    ' Only the .IN file gets the output path and run name.
+                    process_replace_para(massage_in, "PATH", out_go + "\run\DLC32\" + runname, 1)
+                    process_replace_para(massage_in, "RUNNAME", runname, 1)
+                    ' A repeated run name reuses the folder, and the later row overwrites both files.
+                    IO.Directory.CreateDirectory(out_go + "\run\DLC32\" + runname)
+                    IO.File.WriteAllText(out_go + "\run\DLC32\" + runname + "\" + runname + ".$PJ", massage)
+                    IO.File.WriteAllText(out_go + "\run\DLC32\" + runname + "\" + "dtbladed.IN", massage_in)
+
+                End If
+
+                count = count + 1
+            Loop
+
+        Finally
+            ' With alerts off, Quit closes the workbook without a save prompt.
+            app.DisplayAlerts = False
+            app.Quit()
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(app)
+            GC.Collect()
+            System.Threading.Thread.CurrentThread.CurrentCulture = myCulture
+        End Try
 
     End Sub
 

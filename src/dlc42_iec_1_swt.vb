@@ -16,103 +16,107 @@ Module dlc42_iec_1_swt
         Dim xl_app As Excel.Application = CreateObject("Excel.Application")
         Dim xl_wb As Excel.Workbook
         Dim xl_ws As Excel.Worksheet
+        Try
 
-        xl_app.Visible = False
-        xl_wb = xl_app.Workbooks.Open(excel_go)
-        xl_ws = xl_wb.Sheets("DLC42")
-        pj_txt = IO.File.ReadAllText(pj_go)
-        pj_txt_c = pj_txt
+            xl_app.Visible = False
+            xl_wb = xl_app.Workbooks.Open(excel_go)
+            xl_ws = xl_wb.Sheets("DLC42")
+            pj_txt = IO.File.ReadAllText(pj_go)
+            pj_txt_c = pj_txt
 
-        para_name = "CALCULATION"
-        para_value = "10"
-        process_replace_para(pj_txt_c, para_name, para_value, 1)
+            para_name = "CALCULATION"
+            para_value = "10"
+            process_replace_para(pj_txt_c, para_name, para_value, 1)
 
-        tmp_str = 3
-        process_wind_model(pj_txt_c, tmp_str)
+            tmp_str = 3
+            process_wind_model(pj_txt_c, tmp_str)
 
-        dlc_cnt = 11
-        para_value_c = "run_name"
+            dlc_cnt = 11
+            para_value_c = "run_name"
 
-        ' Rows are read from row 11 down and the loop stops at the first row with an empty column
-        ' C. The start value only makes the first check pass.
-        Do Until para_value_c = ""
-            para_value_c = xl_wb.Sheets("DLC42").cells(dlc_cnt, 3).value
+            ' Rows are read from row 11 down and the loop stops at the first row with an empty column
+            ' C. The start value only makes the first check pass.
+            Do Until para_value_c = ""
+                para_value_c = xl_wb.Sheets("DLC42").cells(dlc_cnt, 3).value
 
-            If para_value_c <> "" Then
-                para_name = "UBAR"
-                para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 4).value
-                ' Each search starts at its section marker, so a same-named key in another section
-                ' is left alone.
-                process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
+                If para_value_c <> "" Then
+                    para_name = "UBAR"
+                    para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 4).value
+                    ' Each search starts at its section marker, so a same-named key in another section
+                    ' is left alone.
+                    process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
 
-                para_name = "TI"
-                ' Columns 6 to 8 hold percentages: 15 in the sheet is written as 0.15.
-                para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 6).value / 100
-                process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
+                    para_name = "TI"
+                    ' Columns 6 to 8 hold percentages: 15 in the sheet is written as 0.15.
+                    para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 6).value / 100
+                    process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
 
-                para_name = "TI_V"
-                para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 7).value / 100
-                process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
+                    para_name = "TI_V"
+                    para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 7).value / 100
+                    process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
 
-                para_name = "TI_W"
-                para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 8).value / 100
-                process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
+                    para_name = "TI_W"
+                    para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 8).value / 100
+                    process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
 
-                para_name = "FLINC"
-                ' The column 9 value is scaled by 0.01745327777777778, so 10 in the sheet becomes
-                ' about 0.1745.
-                para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 9).value * 0.01745327777777778
-                process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
+                    para_name = "FLINC"
+                    ' The column 9 value is scaled by 0.01745327777777778, so 10 in the sheet becomes
+                    ' about 0.1745.
+                    para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 9).value * 0.01745327777777778
+                    process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
 
-                para_name = "WDIR"
-                para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 10).value * 0.01745327777777778
-                process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
+                    para_name = "WDIR"
+                    para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 10).value * 0.01745327777777778
+                    process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
 
-                para_name = "WINDF"
-                para_value = wind_go & "\DLC16(21_22_24_42_51)\" & xl_wb.Sheets("DLC42").cells(dlc_cnt, 4).value & "\" & _
-                xl_wb.Sheets("DLC42").cells(dlc_cnt, 11).value & ".wnd"
-                process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
+                    para_name = "WINDF"
+                    para_value = wind_go & "\DLC16(21_22_24_42_51)\" & xl_wb.Sheets("DLC42").cells(dlc_cnt, 4).value & "\" & _
+                    xl_wb.Sheets("DLC42").cells(dlc_cnt, 11).value & ".wnd"
+                    process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDSEL"))
 
-                para_name = "WSHEAR"
-                para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 12).value
-                process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDV"))
-
-
-                para_name = "TIMER1::Threshold"
-                para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 16).value
-                process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("Subcomponent parameters"))
-                para_name = "TIMER1::Output"
-                para_value = "StopCommand=50"
-                process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("Subcomponent parameters"))
-                para_name = "OUTSTR"
-                para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 17).value
-                process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART SIMCON"))
-
-                para_name = "ENDT"
-                para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 18).value
-                process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART SIMCON"))
+                    para_name = "WSHEAR"
+                    para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 12).value
+                    process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART WINDV"))
 
 
-                ' Column C is the run name and names both the folder and the file. An existing
-                ' folder is reused and an existing file is overwritten.
-                IO.Directory.CreateDirectory(out_go & "\run\DLC42\" & para_value_c)
-                IO.File.WriteAllText(out_go & "\run\DLC42\" & para_value_c & "\" & para_value_c & ".$PJ", pj_txt_c)
+                    para_name = "TIMER1::Threshold"
+                    para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 16).value
+                    process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("Subcomponent parameters"))
+                    para_name = "TIMER1::Output"
+                    para_value = "StopCommand=50"
+                    process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("Subcomponent parameters"))
+                    para_name = "OUTSTR"
+                    para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 17).value
+                    process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART SIMCON"))
 
-            End If
-                dlc_cnt = dlc_cnt + 1
-        Loop
-
-        xl_app.Quit()
-
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(xl_app)
-        xl_app = Nothing
-        xl_wb = Nothing
-        xl_ws = Nothing
-        GC.Collect()
+                    para_name = "ENDT"
+                    para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 18).value
+                    process_replace_para(pj_txt_c, para_name, para_value, pj_txt_c.IndexOf("MSTART SIMCON"))
 
 
-        ' Put back the culture saved on entry.
-        System.Threading.Thread.CurrentThread.CurrentCulture = myculture
+                    ' Column C is the run name and names both the folder and the file. An existing
+                    ' folder is reused and an existing file is overwritten.
+                    IO.Directory.CreateDirectory(out_go & "\run\DLC42\" & para_value_c)
+                    IO.File.WriteAllText(out_go & "\run\DLC42\" & para_value_c & "\" & para_value_c & ".$PJ", pj_txt_c)
+
+                End If
+                    dlc_cnt = dlc_cnt + 1
+            Loop
+
+        Finally
+            xl_app.DisplayAlerts = False
+            xl_app.Quit()
+
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(xl_app)
+            xl_app = Nothing
+            xl_wb = Nothing
+            xl_ws = Nothing
+            GC.Collect()
+
+
+            ' Put back the culture saved on entry.
+            System.Threading.Thread.CurrentThread.CurrentCulture = myculture
+        End Try
 
     End Sub
 End Module

@@ -23,120 +23,123 @@ Module dlc91_iec_1
         Dim run_name As String
 
         Dim app As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application")
+        Try
 
-        app.Visible = False
-        Dim book As Microsoft.Office.Interop.Excel.Workbook
-        Dim sheet As Microsoft.Office.Interop.Excel.Worksheet
-        book = app.Workbooks.Open(excel_go)
-        sheet = book.Sheets("DLC91")
+            app.Visible = False
+            Dim book As Microsoft.Office.Interop.Excel.Workbook
+            Dim sheet As Microsoft.Office.Interop.Excel.Worksheet
+            book = app.Workbooks.Open(excel_go)
+            sheet = book.Sheets("DLC91")
 
-        'copy for out main
-        tim = System.IO.File.ReadAllText(pj_go)
-        dff = tim
-        'copy for DTbladed.IN
-        dff2_file = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
-        tim2 = System.IO.File.ReadAllText(dff2_file)
-        dff2 = tim2
+            'copy for out main
+            tim = System.IO.File.ReadAllText(pj_go)
+            dff = tim
+            'copy for DTbladed.IN
+            dff2_file = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
+            tim2 = System.IO.File.ReadAllText(dff2_file)
+            dff2 = tim2
 
-        para = "CALCULATION"
-        value = 10
-        process_replace_para(dff, para, value, 1)
+            para = "CALCULATION"
+            value = 10
+            process_replace_para(dff, para, value, 1)
 
-        para = "CALCN"
-        value = 10
-        process_replace_para(dff2, para, value, 1)
+            para = "CALCN"
+            value = 10
+            process_replace_para(dff2, para, value, 1)
 
-        w_mod = 3
+            w_mod = 3
 
-        process_wind_model(dff, w_mod)
-        process_wind_model_in(dff2, w_mod)
+            process_wind_model(dff, w_mod)
+            process_wind_model_in(dff2, w_mod)
 
-        ' Data starts at spreadsheet row 11. The loop stops at the first row whose run name in
-        ' column 3 is blank.
-        l = 11
-        run_name = "run_name"
+            ' Data starts at spreadsheet row 11. The loop stops at the first row whose run name in
+            ' column 3 is blank.
+            l = 11
+            run_name = "run_name"
 
-        While run_name <> ""
-            run_name = book.Sheets("DLC91").cells(l, 3).value
-            If run_name <> "" Then
+            While run_name <> ""
+                run_name = book.Sheets("DLC91").cells(l, 3).value
+                If run_name <> "" Then
 
-                para = "UBAR"
-                value = book.Sheets("DLC91").cells(l, 4).value
-                ' Searching from the section marker picks this section's parameter, not a
-                ' parameter of the same name elsewhere in the file.
-                process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
-                process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
+                    para = "UBAR"
+                    value = book.Sheets("DLC91").cells(l, 4).value
+                    ' Searching from the section marker picks this section's parameter, not a
+                    ' parameter of the same name elsewhere in the file.
+                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
 
-                para = "TI"
-                ' The sheet holds percent, and the file takes a fraction, e.g. 16 becomes 0.16.
-                value = book.Sheets("DLC91").cells(l, 6).value / 100
-                process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
-                process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
+                    para = "TI"
+                    ' The sheet holds percent, and the file takes a fraction, e.g. 16 becomes 0.16.
+                    value = book.Sheets("DLC91").cells(l, 6).value / 100
+                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
 
-                para = "TI_V"
-                value = book.Sheets("DLC91").cells(l, 7).value / 100
-                process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
-                process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
+                    para = "TI_V"
+                    value = book.Sheets("DLC91").cells(l, 7).value / 100
+                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
 
-                para = "TI_W"
-                value = book.Sheets("DLC91").cells(l, 8).value / 100
-                process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
-                process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
+                    para = "TI_W"
+                    value = book.Sheets("DLC91").cells(l, 8).value / 100
+                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
 
-                para = "FLINC"
-                ' Degrees to radians, e.g. 8 * (3.14159 / 180) ≈ 0.1396.
-                value = book.Sheets("DLC91").cells(l, 9).value * (3.14159 / 180)
-                process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
-                process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
+                    para = "FLINC"
+                    ' Degrees to radians, e.g. 8 * (3.14159 / 180) ≈ 0.1396.
+                    value = book.Sheets("DLC91").cells(l, 9).value * (3.14159 / 180)
+                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
 
-                para = "WDIR"
-                value = book.Sheets("DLC91").cells(l, 10).value * (3.14159 / 180)
-                process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
-                process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
+                    para = "WDIR"
+                    value = book.Sheets("DLC91").cells(l, 10).value * (3.14159 / 180)
+                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
 
-                para = "WINDF"
-                ' The wind file sits in a folder named after the wind speed in column 4, e.g.
-                ' wind_go\DLC12(91_95)\11\seed1.wnd.
-                value = wind_go & "\DLC12(91_95)\" & book.Sheets("DLC91").cells(l, 4).value & "\" & book.Sheets("DLC91").cells(l, 11).value & ".wnd"
-                process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
-                process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
+                    para = "WINDF"
+                    ' The wind file sits in a folder named after the wind speed in column 4, e.g.
+                    ' wind_go\DLC12(91_95)\11\seed1.wnd.
+                    value = wind_go & "\DLC12(91_95)\" & book.Sheets("DLC91").cells(l, 4).value & "\" & book.Sheets("DLC91").cells(l, 11).value & ".wnd"
+                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
 
-                para = "WSHEAR"
-                value = book.Sheets("DLC91").cells(l, 12).value
-                process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDV"))
-                process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDV"))
+                    para = "WSHEAR"
+                    value = book.Sheets("DLC91").cells(l, 12).value
+                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDV"))
+                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDV"))
 
-                para = "OUTSTR"
-                value = book.Sheets("DLC91").cells(l, 13).value
-                process_replace_para(dff, para, value, dff.IndexOf("MSTART SIMCON"))
-                process_replace_para(dff2, para, value, dff2.IndexOf("MSTART SIMCON"))
+                    para = "OUTSTR"
+                    value = book.Sheets("DLC91").cells(l, 13).value
+                    process_replace_para(dff, para, value, dff.IndexOf("MSTART SIMCON"))
+                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART SIMCON"))
 
-                para = "ENDT"
-                value = book.Sheets("DLC91").cells(l, 14).value
-                process_replace_para(dff, para, value, dff.IndexOf("MSTART SIMCON"))
-                process_replace_para(dff2, para, value, dff2.IndexOf("MSTART SIMCON"))
+                    para = "ENDT"
+                    value = book.Sheets("DLC91").cells(l, 14).value
+                    process_replace_para(dff, para, value, dff.IndexOf("MSTART SIMCON"))
+                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART SIMCON"))
 
-                ' PATH and RUNNAME are set only in the input file.
-                process_replace_para(dff2, "PATH", out_go & "\run\DLC91\" & run_name, 1)
-                process_replace_para(dff2, "RUNNAME", run_name, 1)
+                    ' PATH and RUNNAME are set only in the input file.
+                    process_replace_para(dff2, "PATH", out_go & "\run\DLC91\" & run_name, 1)
+                    process_replace_para(dff2, "RUNNAME", run_name, 1)
 
-                System.IO.Directory.CreateDirectory(out_go & "\run\DLC91\" & run_name)
+                    System.IO.Directory.CreateDirectory(out_go & "\run\DLC91\" & run_name)
 
-                ' An existing run folder's files are overwritten.
-                System.IO.File.WriteAllText(out_go & "\run\DLC91\" & run_name & "\" & run_name & ".$PJ", dff)
-                System.IO.File.WriteAllText(out_go & "\run\DLC91\" & run_name & "\" & "dtbladed.IN", dff2)
-            End If
-            l = l + 1
-        End While
+                    ' An existing run folder's files are overwritten.
+                    System.IO.File.WriteAllText(out_go & "\run\DLC91\" & run_name & "\" & run_name & ".$PJ", dff)
+                    System.IO.File.WriteAllText(out_go & "\run\DLC91\" & run_name & "\" & "dtbladed.IN", dff2)
+                End If
+                l = l + 1
+            End While
 
-        ' Turning alerts off keeps Quit from stopping on a save prompt for the opened workbook.
-        app.DisplayAlerts = False
-        app.Quit()
-        Runtime.InteropServices.Marshal.ReleaseComObject(app)
-        GC.Collect()
+        Finally
+            ' Turning alerts off keeps Quit from stopping on a save prompt for the opened workbook.
+            app.DisplayAlerts = False
+            app.Quit()
+            Runtime.InteropServices.Marshal.ReleaseComObject(app)
+            GC.Collect()
 
-        'Reset Language to whatever
-        System.Threading.Thread.CurrentThread.CurrentCulture = savedCultureInfo
+            'Reset Language to whatever
+            System.Threading.Thread.CurrentThread.CurrentCulture = savedCultureInfo
+        End Try
 
     End Sub
 End Module

@@ -16,111 +16,116 @@ Module dlct11_iec_1
         ' open Excel
         Dim xlapp As Microsoft.Office.Interop.Excel.Application
         xlapp = CreateObject("Excel.Application")
-        xlapp.Visible = False
-        Dim book As Microsoft.Office.Interop.Excel.Workbook = xlapp.Workbooks.Open(excel_go)
-        Dim sheet As Microsoft.Office.Interop.Excel.Worksheet = book.Sheets("DLCT11")
+        Dim book As Microsoft.Office.Interop.Excel.Workbook
+        Dim sheet As Microsoft.Office.Interop.Excel.Worksheet
+        Try
+            xlapp.Visible = False
+            book = xlapp.Workbooks.Open(excel_go)
+            sheet = book.Sheets("DLCT11")
 
-        'open pj
-        b = System.IO.File.ReadAllText(pj_go)
-
-
-        ' One buffer serves all rows, so each row overwrites the previous row's values and unset
-        ' parameters keep template values.
-        my_str = b
-        cell_value = "CALCULATION"
-        para_extra = "14"
-        process_replace_para(my_str, cell_value, para_extra, 1)
+            'open pj
+            b = System.IO.File.ReadAllText(pj_go)
 
 
-        'wind model
-        a = 3
-        process_wind_model(my_str, a)
-
-        Dim k As Integer = 11
-
-        run_name = "run_name"
-
-        ' Rows are read from row 11 down; the first blank run name in column 3 ends the loop.
-        While run_name <> ""
+            ' One buffer serves all rows, so each row overwrites the previous row's values and unset
+            ' parameters keep template values.
+            my_str = b
+            cell_value = "CALCULATION"
+            para_extra = "14"
+            process_replace_para(my_str, cell_value, para_extra, 1)
 
 
-            run_name = book.Sheets("DLCT11").cells(k, 3).value
+            'wind model
+            a = 3
+            process_wind_model(my_str, a)
+
+            Dim k As Integer = 11
+
+            run_name = "run_name"
+
+            ' Rows are read from row 11 down; the first blank run name in column 3 ends the loop.
+            While run_name <> ""
 
 
-            If run_name <> "" Then
+                run_name = book.Sheets("DLCT11").cells(k, 3).value
 
 
-                cell_value = "UBAR"
-                para_extra = book.Sheets("DLCT11").cells(k, 4).value
-                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+                If run_name <> "" Then
 
 
-                cell_value = "TI"
-                ' Turns a percent into a fraction, e.g. 16 becomes 0.16.
-                para_extra = book.Sheets("DLCT11").cells(k, 6).value / 100
-                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
-
-                cell_value = "TI_V"
-                para_extra = book.Sheets("DLCT11").cells(k, 7).value / 100
-                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
-
-                cell_value = "TI_W"
-                para_extra = book.Sheets("DLCT11").cells(k, 8).value / 100
-                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+                    cell_value = "UBAR"
+                    para_extra = book.Sheets("DLCT11").cells(k, 4).value
+                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
 
 
-                cell_value = "FLINC"
-                ' Scales the sheet value by this factor, e.g. 8 gives about 0.1396.
-                para_extra = book.Sheets("DLCT11").cells(k, 9).value * 0.01745327777777778
-                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+                    cell_value = "TI"
+                    ' Turns a percent into a fraction, e.g. 16 becomes 0.16.
+                    para_extra = book.Sheets("DLCT11").cells(k, 6).value / 100
+                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
 
-                cell_value = "WDIR"
-                para_extra = book.Sheets("DLCT11").cells(k, 10).value * 0.01745327777777778
-                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+                    cell_value = "TI_V"
+                    para_extra = book.Sheets("DLCT11").cells(k, 7).value / 100
+                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
 
-                cell_value = "WINDF"
-                ' Example: speed 12 and name s1 give W\DLCT\12\s1.wnd under wind_go W.
-                para_extra = wind_go & "\DLCT\" & book.Sheets("DLCT11").cells(k, 4).value & "\" & book.Sheets("DLCT11").cells(k, 11).value & ".wnd"
-                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
-
-                cell_value = "WSHEAR"
-                para_extra = book.Sheets("DLCT11").cells(k, 12).value
-                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDV"))
-
-                cell_value = "OUTSTR"
-                para_extra = book.Sheets("DLCT11").cells(k, 13).value
-                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART SIMCON"))
+                    cell_value = "TI_W"
+                    para_extra = book.Sheets("DLCT11").cells(k, 8).value / 100
+                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
 
 
-                cell_value = "ENDT"
-                para_extra = book.Sheets("DLCT11").cells(k, 14).value
-                process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART SIMCON"))
+                    cell_value = "FLINC"
+                    ' Scales the sheet value by this factor, e.g. 8 gives about 0.1396.
+                    para_extra = book.Sheets("DLCT11").cells(k, 9).value * 0.01745327777777778
+                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+
+                    cell_value = "WDIR"
+                    para_extra = book.Sheets("DLCT11").cells(k, 10).value * 0.01745327777777778
+                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+
+                    cell_value = "WINDF"
+                    ' Example: speed 12 and name s1 give W\DLCT\12\s1.wnd under wind_go W.
+                    para_extra = wind_go & "\DLCT\" & book.Sheets("DLCT11").cells(k, 4).value & "\" & book.Sheets("DLCT11").cells(k, 11).value & ".wnd"
+                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+
+                    cell_value = "WSHEAR"
+                    para_extra = book.Sheets("DLCT11").cells(k, 12).value
+                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDV"))
+
+                    cell_value = "OUTSTR"
+                    para_extra = book.Sheets("DLCT11").cells(k, 13).value
+                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART SIMCON"))
 
 
-                IO.Directory.CreateDirectory(out_go & "\run\DLCT11\" & run_name)
+                    cell_value = "ENDT"
+                    para_extra = book.Sheets("DLCT11").cells(k, 14).value
+                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART SIMCON"))
+
+
+                    IO.Directory.CreateDirectory(out_go & "\run\DLCT11\" & run_name)
 
 
 
-                ' A repeated run name overwrites the earlier file.
-                System.IO.File.WriteAllText(out_go & "\run\DLCT11\" & run_name & "\" & run_name & ".$PJ", my_str)
-            End If
+                    ' A repeated run name overwrites the earlier file.
+                    System.IO.File.WriteAllText(out_go & "\run\DLCT11\" & run_name & "\" & run_name & ".$PJ", my_str)
+                End If
 
-            k = k + 1
+                k = k + 1
 
-        End While
+            End While
 
-        ' Keeps Quit from showing a save prompt.
-        xlapp.DisplayAlerts = False
-        xlapp.Quit()
+        Finally
+            ' Keeps Quit from showing a save prompt.
+            xlapp.DisplayAlerts = False
+            xlapp.Quit()
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(xlapp)
-        xlapp = Nothing
-        book = Nothing
-        sheet = Nothing
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(xlapp)
+            xlapp = Nothing
+            book = Nothing
+            sheet = Nothing
 
-        GC.Collect()
+            GC.Collect()
 
-        System.Threading.Thread.CurrentThread.CurrentCulture = c_old
+            System.Threading.Thread.CurrentThread.CurrentCulture = c_old
+        End Try
 
     End Sub
 End Module

@@ -14,112 +14,117 @@ Module dlct12_iec_1
         Dim xl_line As Integer
 
         Dim objApp_xl As Microsoft.Office.Interop.Excel.Application = CType(CreateObject("Excel.Application"), Microsoft.Office.Interop.Excel.Application)
+        Dim objBook_xl As Microsoft.Office.Interop.Excel.Workbook
+        Dim objSheet_xl As Microsoft.Office.Interop.Excel.Worksheet
+        Try
 
-        objApp_xl.Visible = False
+            objApp_xl.Visible = False
 
-        Dim objBook_xl As Microsoft.Office.Interop.Excel.Workbook = objApp_xl.Workbooks.Open(excel_go)
-        Dim objSheet_xl As Microsoft.Office.Interop.Excel.Worksheet = objBook_xl.Sheets("DLCT12")
-
-
-        pj = System.IO.File.ReadAllText(pj_go)
-        pj_box = pj
-
-        'Default spectrum parameters
-        ans1 = "CALCULATION"
-        ans2 = "14"
-        dlc_p.process_replace_para(pj_box, ans1, ans2, 1)
-
-        'Default wind sampling method
-        dlc_p.process_wind_model(pj_box, 3)
-
-        xl_line = 11
-
-        run_name = "run_name"
-
-        ' Rows are read from row 11 down until the first empty run name in column 3. A blank row
-        ' stops the loop, so later rows are never read.
-        While run_name <> ""
-
-            run_name = objBook_xl.Sheets("DLCT12").cells(xl_line, 3).value
-            If run_name <> "" Then
-
-                'spectrum parameters 
-                ans1 = "UBAR"
-                ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 4).value
-                ' The search starts at the WINDSEL section so that UBAR is replaced there rather
-                ' than at an earlier match.
-                dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
-
-                ans1 = "TI"
-                ' The sheet holds percent, the project takes a fraction, e.g. 12 becomes 0.12.
-                ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 6).value / 100
-                dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
-
-                ans1 = "TI_V"
-                ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 7).value / 100
-                dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
-
-                ans1 = "TI_W"
-                ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 8).value / 100
-                dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
-
-                'wind direction
-                ans1 = "FLINC"
-                ' Converts degrees to radians, e.g. 90 * 0.0174533 ≈ 1.5708.
-                ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 9).value * 0.01745327777777778
-                dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
-
-                ans1 = "WDIR"
-                ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 10).value * 0.01745327777777778
-                dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
-
-                'wind file name
-                ans1 = "WINDF"
-                ' Wind files are grouped in a folder named by the column 4 wind speed, e.g.
-                ' wind_go\DLCT\11\<column 11>.wnd.
-                ans2 = wind_go & "\DLCT\" & objBook_xl.Sheets("DLCT12").cells(xl_line, 4).value & "\" & objBook_xl.Sheets("DLCT12").cells(xl_line, 11).value & ".wnd"
-                dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
+            objBook_xl = objApp_xl.Workbooks.Open(excel_go)
+            objSheet_xl = objBook_xl.Sheets("DLCT12")
 
 
-                ans1 = "WSHEAR"
-                ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 12).value
-                dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDV"))
+            pj = System.IO.File.ReadAllText(pj_go)
+            pj_box = pj
 
-                ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 13).value * 0.01745327777777778 & ", 0, 0"
-                dlc_p.process_pitch_seizure(pj_box, ans2)
+            'Default spectrum parameters
+            ans1 = "CALCULATION"
+            ans2 = "14"
+            dlc_p.process_replace_para(pj_box, ans1, ans2, 1)
 
-                'output channel
-                ans1 = "OUTSTR"
-                ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 14).value
-                dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART SIMCON"))
+            'Default wind sampling method
+            dlc_p.process_wind_model(pj_box, 3)
 
-                'simulation time
-                ans1 = "ENDT"
-                ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 15).value
-                dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART SIMCON"))
+            xl_line = 11
 
-                'create project file for each case
-                IO.Directory.CreateDirectory(out_go & "\run\DLCT12\" & run_name)
-                ' A repeated run name overwrites the earlier case's project file.
-                IO.File.WriteAllText(out_go & "\run\DLCT12\" & run_name & "\" & run_name & ".$PJ", pj_box)
+            run_name = "run_name"
 
-            End If
+            ' Rows are read from row 11 down until the first empty run name in column 3. A blank row
+            ' stops the loop, so later rows are never read.
+            While run_name <> ""
 
-            xl_line += 1
+                run_name = objBook_xl.Sheets("DLCT12").cells(xl_line, 3).value
+                If run_name <> "" Then
 
-        End While
+                    'spectrum parameters 
+                    ans1 = "UBAR"
+                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 4).value
+                    ' The search starts at the WINDSEL section so that UBAR is replaced there rather
+                    ' than at an earlier match.
+                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
 
-        ' Without this, Quit could stop on a save prompt for the opened workbook.
-        objApp_xl.DisplayAlerts = False
-        objApp_xl.Quit()
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(objApp_xl)
+                    ans1 = "TI"
+                    ' The sheet holds percent, the project takes a fraction, e.g. 12 becomes 0.12.
+                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 6).value / 100
+                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
 
-        objApp_xl = Nothing
-        objBook_xl = Nothing
-        objSheet_xl = Nothing
-        GC.Collect()
+                    ans1 = "TI_V"
+                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 7).value / 100
+                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
 
-        System.Threading.Thread.CurrentThread.CurrentCulture = cult
+                    ans1 = "TI_W"
+                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 8).value / 100
+                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
+
+                    'wind direction
+                    ans1 = "FLINC"
+                    ' Converts degrees to radians, e.g. 90 * 0.0174533 ≈ 1.5708.
+                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 9).value * 0.01745327777777778
+                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
+
+                    ans1 = "WDIR"
+                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 10).value * 0.01745327777777778
+                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
+
+                    'wind file name
+                    ans1 = "WINDF"
+                    ' Wind files are grouped in a folder named by the column 4 wind speed, e.g.
+                    ' wind_go\DLCT\11\<column 11>.wnd.
+                    ans2 = wind_go & "\DLCT\" & objBook_xl.Sheets("DLCT12").cells(xl_line, 4).value & "\" & objBook_xl.Sheets("DLCT12").cells(xl_line, 11).value & ".wnd"
+                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
+
+
+                    ans1 = "WSHEAR"
+                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 12).value
+                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDV"))
+
+                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 13).value * 0.01745327777777778 & ", 0, 0"
+                    dlc_p.process_pitch_seizure(pj_box, ans2)
+
+                    'output channel
+                    ans1 = "OUTSTR"
+                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 14).value
+                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART SIMCON"))
+
+                    'simulation time
+                    ans1 = "ENDT"
+                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 15).value
+                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART SIMCON"))
+
+                    'create project file for each case
+                    IO.Directory.CreateDirectory(out_go & "\run\DLCT12\" & run_name)
+                    ' A repeated run name overwrites the earlier case's project file.
+                    IO.File.WriteAllText(out_go & "\run\DLCT12\" & run_name & "\" & run_name & ".$PJ", pj_box)
+
+                End If
+
+                xl_line += 1
+
+            End While
+
+        Finally
+            ' Without this, Quit could stop on a save prompt for the opened workbook.
+            objApp_xl.DisplayAlerts = False
+            objApp_xl.Quit()
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(objApp_xl)
+
+            objApp_xl = Nothing
+            objBook_xl = Nothing
+            objSheet_xl = Nothing
+            GC.Collect()
+
+            System.Threading.Thread.CurrentThread.CurrentCulture = cult
+        End Try
     End Sub
 
 

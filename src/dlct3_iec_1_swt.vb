@@ -12,130 +12,136 @@ Module dlct3_iec_1_swt
         Dim cell_r As Integer
 
         Dim xlapp As Excel.Application = CreateObject("Excel.Application")
-        xlapp.Visible = False
-        Dim xwkbk As Excel.Workbook = xlapp.Workbooks.Open(excel_go)
+        Dim xwkbk As Excel.Workbook
+        Dim xwksht As Excel.Worksheet
+        Try
+            xlapp.Visible = False
+            xwkbk = xlapp.Workbooks.Open(excel_go)
 
-        Dim xwksht As Excel.Worksheet = xlapp.Sheets("DLCT3")
+            xwksht = xlapp.Sheets("DLCT3")
 
-        t = System.IO.File.ReadAllText(pj_go)
+            t = System.IO.File.ReadAllText(pj_go)
 
-        ' The same text is edited for every row rather than restarting from the template. Each row
-        ' overwrites all the parameters below.
-        t_out = t
+            ' The same text is edited for every row rather than restarting from the template. Each row
+            ' overwrites all the parameters below.
+            t_out = t
 
-        para = "CALCULATION"
-        P_value = "10"
-        call process_replace_para(t_out, para, P_value, 1)
+            para = "CALCULATION"
+            P_value = "10"
+            call process_replace_para(t_out, para, P_value, 1)
 
-        windmodel = 4
-        call process_wind_model(t_out, windmodel)
+            windmodel = 4
+            call process_wind_model(t_out, windmodel)
 
-        ' Run data begins at sheet row 11.
-        cell_r = 11
+            ' Run data begins at sheet row 11.
+            cell_r = 11
         
-        cell_c = "run_name"
+            cell_c = "run_name"
         
-        ' The seed value only lets the first pass run. The first row with an empty run name in
-        ' column 3 ends the loop, so any rows below a blank one are never read.
-        While cell_c <> ""
-            cell_c = xwkbk.Sheets("DLCT3").cells(cell_r, 3).value
+            ' The seed value only lets the first pass run. The first row with an empty run name in
+            ' column 3 ends the loop, so any rows below a blank one are never read.
+            While cell_c <> ""
+                cell_c = xwkbk.Sheets("DLCT3").cells(cell_r, 3).value
 
-            If cell_c <> "" Then
-                para = "WSSTRT"
-                P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 4).value
-                ' The search starts at the section header so that only the parameter inside that
-                ' section is replaced.
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
+                If cell_c <> "" Then
+                    para = "WSSTRT"
+                    P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 4).value
+                    ' The search starts at the section header so that only the parameter inside that
+                    ' section is replaced.
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
 
-                para = "WSAMP"
-                P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 5).value
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
+                    para = "WSAMP"
+                    P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 5).value
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
 
-                para = "DIRAMP"
-                ' Example: 30 degrees becomes about 0.5236 rad.
-                P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 6).value * 0.01745327777777778 'from degree to radian
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
+                    para = "DIRAMP"
+                    ' Example: 30 degrees becomes about 0.5236 rad.
+                    P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 6).value * 0.01745327777777778 'from degree to radian
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
 
-                para = "WSTYPE"
-                P_value = "H"
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
+                    para = "WSTYPE"
+                    P_value = "H"
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
 
-                para = "DIRTYPE"
-                P_value = "H"
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
+                    para = "DIRTYPE"
+                    P_value = "H"
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
 
-                para = "WSTIMEP"
-                P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 8).value
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
+                    para = "WSTIMEP"
+                    P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 8).value
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
 
-                ' Wind speed and direction transients share the period in column 8 and the start
-                ' time in column 9.
-                para = "DIRTIMEP"
-                P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 8).value
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
+                    ' Wind speed and direction transients share the period in column 8 and the start
+                    ' time in column 9.
+                    para = "DIRTIMEP"
+                    P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 8).value
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
 
-                para = "WSSTIME"
-                P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 9).value
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
+                    para = "WSSTIME"
+                    P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 9).value
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
                 
-                para = "DIRSTIME"
-                P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 9).value
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
+                    para = "DIRSTIME"
+                    P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 9).value
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
 
-                para = "FLINC"
-                P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 10).value * 0.01745327777777778 'from degree to radian
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
+                    para = "FLINC"
+                    P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 10).value * 0.01745327777777778 'from degree to radian
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
 
-                para = "DIRSTRT"
-                P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 11).value * 0.01745327777777778 'from degree to radian
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
+                    para = "DIRSTRT"
+                    P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 11).value * 0.01745327777777778 'from degree to radian
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDSEL"))
 
-                para = "WSHEAR"
-                P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 12).value
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDV"))
+                    para = "WSHEAR"
+                    P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 12).value
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART WINDV"))
 
-                P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 13).value * 0.01745327777777778 'from degree to radian
-                call process_azimuth_initial(t_out, P_value)
+                    P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 13).value * 0.01745327777777778 'from degree to radian
+                    call process_azimuth_initial(t_out, P_value)
 
-                para = "TIMER1::Threshold"
-                P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 14).value
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("Subcomponent parameters"))
+                    para = "TIMER1::Threshold"
+                    P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 14).value
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("Subcomponent parameters"))
 
-                para = "TIMER1::Output"
-                P_value = "StopCommand=50"
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("Subcomponent parameters"))
+                    para = "TIMER1::Output"
+                    P_value = "StopCommand=50"
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("Subcomponent parameters"))
 
-                para = "OUTSTR"
-                P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 15).value
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART SIMCON"))
+                    para = "OUTSTR"
+                    P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 15).value
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART SIMCON"))
 
-                para = "ENDT"
-                P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 16).value
-                call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART SIMCON"))
+                    para = "ENDT"
+                    P_value = xwkbk.Sheets("DLCT3").cells(cell_r, 16).value
+                    call process_replace_para(t_out, para, P_value, t_out.IndexOf("MSTART SIMCON"))
 
-                ' The run name is used as both the folder name and the file name. A repeated name
-                ' overwrites the earlier run's file.
-                System.IO.Directory.CreateDirectory(out_go & "\run\DLCT3\" & cell_c)
+                    ' The run name is used as both the folder name and the file name. A repeated name
+                    ' overwrites the earlier run's file.
+                    System.IO.Directory.CreateDirectory(out_go & "\run\DLCT3\" & cell_c)
 
-                System.IO.File.WriteAllText(out_go & "\run\DLCT3\" & cell_c & "\" & cell_c & ".$PJ", t_out)
-            End If
+                    System.IO.File.WriteAllText(out_go & "\run\DLCT3\" & cell_c & "\" & cell_c & ".$PJ", t_out)
+                End If
 
-            cell_r = cell_r + 1
-        End While
+                cell_r = cell_r + 1
+            End While
 
-        ' The COM object is released after Quit so that no Excel process is left running.
-        xlapp.Quit()
+        Finally
+            ' The COM object is released after Quit so that no Excel process is left running.
+            xlapp.DisplayAlerts = False
+            xlapp.Quit()
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(xlapp)
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(xlapp)
 
-        xlapp = Nothing
+            xlapp = Nothing
 
-        xwkbk = Nothing
+            xwkbk = Nothing
 
-        xwksht = Nothing
+            xwksht = Nothing
 
-        GC.Collect()
+            GC.Collect()
 
-        System.Threading.Thread.CurrentThread.CurrentCulture = culture_old
+            System.Threading.Thread.CurrentThread.CurrentCulture = culture_old
+        End Try
     End Sub
 End Module

@@ -22,120 +22,123 @@ Module dlct5_iec_1
 
         '- Excelの参照をセットし、読み込み
         excelApp = CreateObject("Excel.Application")
-        excelApp.Visible = False
-        EX_Book = excelApp.Workbooks.Open(excel_go)
-        EX_sheet1 = EX_Book.Sheets("DLCT5")
+        Try
+            excelApp.Visible = False
+            EX_Book = excelApp.Workbooks.Open(excel_go)
+            EX_sheet1 = EX_Book.Sheets("DLCT5")
 
-        pj = System.IO.File.ReadAllText(pj_go)
-#Region "Preprocess pj keisan"
-        ' The base project is read only once. Each row edits the text left by the previous row, so
-        ' every case builds on the same accumulated string.
-        seekstr = pj
-        changestr = "CALCULATION"
-        Dim star As String
-        star = "14"
-        process_replace_para(seekstr, changestr, star, 1)
-        windModel = 4
-        process_wind_model(seekstr, windModel)
-#End Region
+            pj = System.IO.File.ReadAllText(pj_go)
+    #Region "Preprocess pj keisan"
+            ' The base project is read only once. Each row edits the text left by the previous row, so
+            ' every case builds on the same accumulated string.
+            seekstr = pj
+            changestr = "CALCULATION"
+            Dim star As String
+            star = "14"
+            process_replace_para(seekstr, changestr, star, 1)
+            windModel = 4
+            process_wind_model(seekstr, windModel)
+    #End Region
 
-#Region "DLCT5"
-        Dim Casename As String
-        ' Case rows begin at row 11.
-        excelrw = 11
-        Casename = "run_name"
-        ' Casename starts non-empty so the loop is entered. It ends at the first empty cell in
-        ' column 3, because an empty cell's value compares equal to "".
-        Do Until Casename = ""
-            Casename = EX_Book.Sheets("DLCT5").cells(excelrw, 3).value
-            If Casename <> "" Then
+    #Region "DLCT5"
+            Dim Casename As String
+            ' Case rows begin at row 11.
+            excelrw = 11
+            Casename = "run_name"
+            ' Casename starts non-empty so the loop is entered. It ends at the first empty cell in
+            ' column 3, because an empty cell's value compares equal to "".
+            Do Until Casename = ""
+                Casename = EX_Book.Sheets("DLCT5").cells(excelrw, 3).value
+                If Casename <> "" Then
 
-                '---- parameter change seek hido kaetai
-                changestr = "WSSTRT"
+                    '---- parameter change seek hido kaetai
+                    changestr = "WSSTRT"
 
-                star = EX_Book.Sheets("DLCT5").cells(excelrw, 4).value
-                ' The search starts at the WINDSEL block, so the match is taken from that block.
-                process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 4).value
+                    ' The search starts at the WINDSEL block, so the match is taken from that block.
+                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
 
-                changestr = "WSAMP"
-                star = EX_Book.Sheets("DLCT5").cells(excelrw, 5).value
-                process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    changestr = "WSAMP"
+                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 5).value
+                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
 
-                changestr = "DIRAMP"
-                ' Degrees are converted to radians here, e.g. 30 × 0.01745327777777778 ≈ 0.5236.
-                star = EX_Book.Sheets("DLCT5").cells(excelrw, 6).value * 0.01745327777777778 'degree to rad
-                process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    changestr = "DIRAMP"
+                    ' Degrees are converted to radians here, e.g. 30 × 0.01745327777777778 ≈ 0.5236.
+                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 6).value * 0.01745327777777778 'degree to rad
+                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
 
-                changestr = "WSTYPE"
-                star = "H"
-                process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    changestr = "WSTYPE"
+                    star = "H"
+                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
 
-                changestr = "DIRTYPE"
-                star = "H"
-                process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    changestr = "DIRTYPE"
+                    star = "H"
+                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
 
-                changestr = "WSTIMEP"
-                ' Column 8 also feeds DIRTIMEP, so the speed and direction changes share one
-                ' duration.
-                star = EX_Book.Sheets("DLCT5").cells(excelrw, 8).value
-                process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    changestr = "WSTIMEP"
+                    ' Column 8 also feeds DIRTIMEP, so the speed and direction changes share one
+                    ' duration.
+                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 8).value
+                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
 
-                changestr = "DIRTIMEP"
-                star = EX_Book.Sheets("DLCT5").cells(excelrw, 8).value
-                process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    changestr = "DIRTIMEP"
+                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 8).value
+                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
 
-                changestr = "WSSTIME"
-                ' Column 9 also feeds DIRSTIME, so the speed and direction changes start together.
-                star = EX_Book.Sheets("DLCT5").cells(excelrw, 9).value
-                process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    changestr = "WSSTIME"
+                    ' Column 9 also feeds DIRSTIME, so the speed and direction changes start together.
+                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 9).value
+                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
 
-                changestr = "DIRSTIME"
-                star = EX_Book.Sheets("DLCT5").cells(excelrw, 9).value
-                process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    changestr = "DIRSTIME"
+                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 9).value
+                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
 
-                changestr = "FLINC"
-                star = EX_Book.Sheets("DLCT5").cells(excelrw, 10).value * 0.01745327777777778 'degree to rad
-                process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    changestr = "FLINC"
+                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 10).value * 0.01745327777777778 'degree to rad
+                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
 
-                changestr = "DIRSTRT"
-                star = EX_Book.Sheets("DLCT5").cells(excelrw, 11).value * 0.01745327777777778
-                process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    changestr = "DIRSTRT"
+                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 11).value * 0.01745327777777778
+                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
 
-                changestr = "WSHEAR"
-                star = EX_Book.Sheets("DLCT5").cells(excelrw, 12).value
-                process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDV"))
+                    changestr = "WSHEAR"
+                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 12).value
+                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDV"))
 
-                star = EX_Book.Sheets("DLCT5").cells(excelrw, 13).value * 0.01745327777777778 'degree to rad
-                process_azimuth_initial(seekstr, star)
+                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 13).value * 0.01745327777777778 'degree to rad
+                    process_azimuth_initial(seekstr, star)
 
-                changestr = "OUTSTR"
-                star = EX_Book.Sheets("DLCT5").cells(excelrw, 14).value
-                process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART SIMCON"))
+                    changestr = "OUTSTR"
+                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 14).value
+                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART SIMCON"))
 
-                changestr = "ENDT"
-                star = EX_Book.Sheets("DLCT5").cells(excelrw, 15).value
-                process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART SIMCON"))
+                    changestr = "ENDT"
+                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 15).value
+                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART SIMCON"))
 
-                '-save pj
-                System.IO.Directory.CreateDirectory(out_go + "\run\DLCT5\" + Casename)
-                ' A repeated run name overwrites the earlier case's file.
-                System.IO.File.WriteAllText(out_go + "\run\DLCT5\" + Casename + "\" + Casename + ".$PJ", seekstr)
-            End If
+                    '-save pj
+                    System.IO.Directory.CreateDirectory(out_go + "\run\DLCT5\" + Casename)
+                    ' A repeated run name overwrites the earlier case's file.
+                    System.IO.File.WriteAllText(out_go + "\run\DLCT5\" + Casename + "\" + Casename + ".$PJ", seekstr)
+                End If
 
-            excelrw = excelrw + 1
-        Loop
-#End Region
+                excelrw = excelrw + 1
+            Loop
+    #End Region
 
-        ' With alerts off, Quit closes the workbook without a save prompt.
-        excelApp.DisplayAlerts = False '-警告メッセージはOFF
-        excelApp.Quit() 'エクセルを終了
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(excelApp)
-        excelApp = Nothing
-        EX_Book = Nothing
-        EX_sheet1 = Nothing
-        System.GC.Collect()
+        Finally
+            ' With alerts off, Quit closes the workbook without a save prompt.
+            excelApp.DisplayAlerts = False '-警告メッセージはOFF
+            excelApp.Quit() 'エクセルを終了
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(excelApp)
+            excelApp = Nothing
+            EX_Book = Nothing
+            EX_sheet1 = Nothing
+            System.GC.Collect()
 
-        'returning CultureInfo back to original
-        System.Threading.Thread.CurrentThread.CurrentCulture = curCult
+            'returning CultureInfo back to original
+            System.Threading.Thread.CurrentThread.CurrentCulture = curCult
+        End Try
     End Sub
 End Module
