@@ -124,9 +124,7 @@ Module dlc23_iec_3
                     para = "WSHEAR"
                     para_value = xlbook.Sheets("DLC23").cells(i, 13).value
                     process_replace_para(pj_new, para, para_value, pj_new.IndexOf("MSTART WINDV"))
-                    ' The project file is searched from "MSTART WINDV", while the IN file is searched
-                    ' from "MSTART WINDSEL".
-                    process_replace_para(in_new, para, para_value, in_new.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(in_new, para, para_value, in_new.IndexOf("MSTART WINDV"))
 
                     'initial turbine yaw angle
                     para_value = xlbook.Sheets("DLC23").cells(i, 14).value * 0.01745327777777778

@@ -150,7 +150,7 @@ Module dlc42_iec_3
                     para1 = "WSHEAR"
                     para2 = excelBook.Sheets("DLC42").cells(iRow, 13).value
                     Call dlc_p.process_replace_para(pj_full, para1, para2, pj_full.IndexOf("MSTART WINDV"))
-                    Call dlc_p.process_replace_para(in_full, para1, para2, in_full.IndexOf("MSTART WINDSEL"))
+                    Call dlc_p.process_replace_para(in_full, para1, para2, in_full.IndexOf("MSTART WINDV"))
 
                     ' Column 14 holds the initial azimuth in degrees, converted to radians like the
                     ' other angles.

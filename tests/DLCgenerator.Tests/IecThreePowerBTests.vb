@@ -1,6 +1,7 @@
 ' The IEC61400-3 power production cases dlc23, dlc24, dlc31, dlc41, dlc42 and dlc51 (with their SWT
 ' variants) on the template pair data/iec_3_power_b: each reads its sheet from row 15 and writes one
-' run folder per row.
+' run folder per row. Its .IN has the WINDV section before WINDSEL, so a key of WINDV is found only
+' from its own section.
 Public Class IecThreePowerBTests
 
     ' The two degree-to-radian factors the generators use.
