@@ -152,10 +152,13 @@ Module dlc24_iec_1
                             End If
 
                         End If
+                        process_replace_para(txt_line_in, "PATH", out_go & "\run\DLC24\" & run_name_now, 1)
+                        process_replace_para(txt_line_in, "RUNNAME", run_name_now, 1)
                         ' Each case gets its own folder, named after the case, under out_go\run\DLC24.
                         System.IO.Directory.CreateDirectory(out_go & "\run\DLC24\" & run_name_now)
 
                         System.IO.File.WriteAllText(out_go & "\run\DLC24\" & run_name_now & "\" & run_name_now & ".$PJ", txt_line)
+                        System.IO.File.WriteAllText(out_go & "\run\DLC24\" & run_name_now & "\dtbladed.IN", txt_line_in)
 
                     End If
                     i = i + 1

@@ -155,7 +155,7 @@ Public Class IecOnePowerBTests
                          T("FAULTENABLED", "True"), S("FAULTTIME", N(v(13))), S("FAULTVAL", "7"), S("TIMEON", "0")},
                         {W("TI", N(v(5) / 100)), W("WDIR", N(v(9) * (2 * 3.14159 / 360))), S("ENDT", N(v(14))),
                          T("FAULTENABLED", "False"), S("TIMEON", "-1"), S("TIMEVAL", N(v(13)))}),
-                    Nothing)
+                    Function(v) {W("UBAR", N(v(3))), W("TI_V", N(v(6) / 100)), Windf(v), S("ENDT", N(v(14)))})
             Case "dlc24_swt"
                 ' As dlc24; "a" sets the controller's TIMER1 instead of a control fault.
                 Return Make("DLC24", "DLC24",
