@@ -324,6 +324,9 @@ Module dlc_p
                     strcontent = strcontent.Insert(loc2 - 1, "<Damping>" & A1 & "</Damping>")
                 End If
             End If
+            ' loc2 is 0 or the position of the <Damping> replaced, never -1, so the loop ends after
+            ' one pass.
+            loca = loc2
         Loop
     End Sub
     ''' <summary>
