@@ -558,7 +558,7 @@ Module dlc_p
 
         End If
 
-        local = strcontent.IndexOf("<Name>7th flapwisee mode   </Name>")
+        local = strcontent.IndexOf("<Name>7th flapwise mode   </Name>")
         If (local <> (-1)) Then
             loc1 = InStr(local, strcontent, "<Damping>")
             If (local <> (-1)) Then
@@ -856,7 +856,7 @@ Module dlc_p
 
         End If
 
-        local = strcontent.IndexOf("<Name>7th flapwisee mode   </Name>")
+        local = strcontent.IndexOf("<Name>7th flapwise mode   </Name>")
         If (local <> (-1)) Then
             loc1 = InStr(local, strcontent, "<Damping>")
             If (local <> (-1)) Then

@@ -78,6 +78,7 @@ Public Class IecOneIdlingTests
                 pj.Add("0SEISMIC" & vbCrLf & "0TOWSDW" & vbCrLf)
             Case "dlc62"
                 pj.Add("<Name>1st flapwise mode   </Name>" & vbCrLf & "<Damping>0.03</Damping>" & vbCrLf)
+                pj.Add("<Name>7th flapwise mode   </Name>" & vbCrLf & "<Damping>0.03</Damping>" & vbCrLf)
         End Select
         If label = "dlc96" Then
             pj.Add("TIMEON" & vbTab & " -1" & vbCrLf & "TIMEVAL" & vbTab & " " & (20 + k) & vbCrLf)

@@ -61,7 +61,7 @@ Public Class IecThreeIdlingTests
                 If keys.Contains("PTLOCK") Then HasLine(content, "PFAIL", "F,M,M")
                 If label.StartsWith("dlc81") Then HasLine(content, "BRKMAX", "1E+20")
             Next
-            If label = "dlc62a" Then Assert.Contains("</Components>" & vbCrLf & "<Damping>0.02</Damping>" & vbCrLf, pj)
+            If label = "dlc62a" Then Assert.Contains("</Components>" & vbCrLf & "<Damping>0.02</Damping>" & vbCrLf & "<Name>7th flapwise mode   </Name>" & vbCrLf & "<Damping>0.02</Damping>" & vbCrLf, pj)
         Next
     End Sub
 
