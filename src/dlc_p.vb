@@ -2081,6 +2081,9 @@ Module dlc_p
                     & "USEENDSTOP" & vbTab & " 0" & vbCrLf & "ENDSTOP" & vbTab & " 0" & vbCrLf & "FAILTRQ" & vbTab & " 0" & vbCrLf & "FAILFRIC" & vbTab & " 0" & vbCrLf & _
                     "FAILSTIFF" & vbTab & " 0" & vbCrLf & "FAILDAMP" & vbTab & " 0" & vbCrLf & "MEND" + vbCrLf + vbCrLf
             strcontent = strcontent.Insert(p, a_con)
+            ' Its "0YAWFAIL" line goes in front of "0LOSS".
+            p = strcontent.IndexOf("0LOSS")
+            strcontent = strcontent.Insert(p, "0YAWFAIL" & vbCrLf)
         End If
         '=============For YAWCON
         Dim yawcon_loc As Integer
@@ -2111,9 +2114,8 @@ Module dlc_p
 
             Dim p As Integer
             Dim m_con As String
-            ' "0YAWCON" goes in front of "0YAWFAIL". This method never writes a "0YAWFAIL" line
-            ' itself, so that line has to be in the file already; without it IndexOf gives -1 and
-            ' Insert throws.
+            ' "0YAWCON" goes in front of "0YAWFAIL", which is in the file already or was added with
+            ' the YAWFAIL block above.
             p = strcontent.IndexOf("0YAWFAIL")
             m_con = "0YAWCON" & vbCrLf
             strcontent = strcontent.Insert(p, m_con)

@@ -52,6 +52,23 @@ Public Class IecOnePowerATests
         Next
     End Sub
 
+    ' DLC 2.1d on a copy of the template pair with IDLING and LOSS blocks (and the project's "0LOSS"
+    ' line) in place of its YAWFAIL and YAWCON blocks adds both yaw blocks and their "0" lines.
+    <Fact>
+    Public Sub Dlc21d_adds_the_yaw_blocks_that_the_template_lacks()
+        For Each ext In {".$PJ", ".IN"}
+            Dim content As String = File.ReadAllText("data/iec_1_power_a" & ext)
+            content = Text.RegularExpressions.Regex.Replace(content, "(?s)MSTART YAWFAIL.*?MSTART YAWCON.*?MEND\r\n",
+                "MSTART IDLING" & vbCrLf & "MEND" & vbCrLf & vbCrLf & "MSTART LOSS" & vbCrLf & "MEND" & vbCrLf & If(ext = ".$PJ", vbCrLf & "0LOSS" & vbCrLf, ""))
+            File.WriteAllText("data/iec_1_yawless" & ext, content)
+        Next
+        Dim c As GeneratorCase = CaseOf("dlc21d")
+        Dim folder As String = RunCase(c.Label, c.Sheets, template:="iec_1_yawless")
+        Dim pj As String = File.ReadAllText(folder & "/run/DLC21d/r1/r1.$PJ")
+        Assert.Contains("MSTART YAWFAIL" & vbCrLf & "FAILTIME" & vbTab & " 10" & vbCrLf & "FAILTYPE" & vbTab & "R" & vbCrLf, pj)
+        Assert.Contains("0YAWCON" & vbCrLf & "0YAWFAIL" & vbCrLf & "0LOSS" & vbCrLf, pj)
+    End Sub
+
     Private Shared Function Rad(ByVal degrees As Double) As String
         Return (degrees * deg).ToString(Globalization.CultureInfo.InvariantCulture)
     End Function
