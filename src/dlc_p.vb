@@ -302,32 +302,43 @@ Module dlc_p
         Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
 
         Dim oApp As Excel.Application = CreateObject("Excel.Application")
-        oApp.Visible = False
-        Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
-        Dim ows As Excel.Worksheet = oBook.Sheets("DLC62")
+        Try
+            oApp.Visible = False
+            Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
+            Dim ows As Excel.Worksheet = oBook.Sheets("DLC62")
 
-        Dim beijing As Object = oBook.Sheets("DLC62")
+            Dim beijing As Object = oBook.Sheets("DLC62")
 
-        ' Cells(2, 20) is row 2, column 20, which is cell T2.
-        Dim A1 = beijing.cells(2, 20).value
+            ' Cells(2, 20) is row 2, column 20, which is cell T2.
+            Dim A1 = beijing.cells(2, 20).value
 
-        '-------------Service type for input ---------------------------------------------------
+            '-------------Service type for input ---------------------------------------------------
 
-        loca = -1
-        Do Until loca <> (-1)
-            loc1 = strcontent.IndexOf("</Components>")
-            If (loc1 <> (-1)) Then
-                loc2 = InStr(loc1, strcontent, "<Damping>")
-                If (loc2 <> 0) Then
-                    loc3 = InStr(loc2, strcontent, vbCrLf)
-                    strcontent = strcontent.Remove(loc2 - 1, loc3 - loc2)
-                    strcontent = strcontent.Insert(loc2 - 1, "<Damping>" & A1 & "</Damping>")
+            loca = -1
+            Do Until loca <> (-1)
+                loc1 = strcontent.IndexOf("</Components>")
+                If (loc1 <> (-1)) Then
+                    loc2 = InStr(loc1, strcontent, "<Damping>")
+                    If (loc2 <> 0) Then
+                        loc3 = InStr(loc2, strcontent, vbCrLf)
+                        strcontent = strcontent.Remove(loc2 - 1, loc3 - loc2)
+                        strcontent = strcontent.Insert(loc2 - 1, "<Damping>" & A1 & "</Damping>")
+                    End If
                 End If
-            End If
-            ' loc2 is 0 or the position of the <Damping> replaced, never -1, so the loop ends after
-            ' one pass.
-            loca = loc2
-        Loop
+                ' loc2 is 0 or the position of the <Damping> replaced, never -1, so the loop ends after
+                ' one pass.
+                loca = loc2
+            Loop
+        Finally
+            ' With alerts off, Quit closes the workbook without a prompt to save it.
+            oApp.DisplayAlerts = False
+            oApp.Quit()
+
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(oApp)
+            GC.Collect()
+
+            Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
     ''' <summary>
     ''' Writes one value, cell T2 of sheet "DLC62", into the first &lt;Damping&gt; after
@@ -344,296 +355,305 @@ Module dlc_p
         Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
 
         Dim oApp As Excel.Application = CreateObject("Excel.Application")
-        oApp.Visible = False
-        Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
-        Dim ows As Excel.Worksheet = oBook.Sheets("DLC62")
+        Try
+            oApp.Visible = False
+            Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
+            Dim ows As Excel.Worksheet = oBook.Sheets("DLC62")
 
-        Dim beijing As Object = oBook.Sheets("DLC62")
-        Dim A1 = beijing.cells(2, 20).value
+            Dim beijing As Object = oBook.Sheets("DLC62")
+            Dim A1 = beijing.cells(2, 20).value
 
-        '--------------Service type for input ---------------------------------------------------
+            '--------------Service type for input ---------------------------------------------------
 
 
-        loc = strcontent.IndexOf("</Components>")
-        ' The first <Damping> after "</Components>" is taken, whichever element it belongs to.
-        If (loc <> (-1)) Then
-            loc1 = InStr(loc, strcontent, "<Damping>")
-            If (loc1 <> 0) Then
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+            loc = strcontent.IndexOf("</Components>")
+            ' The first <Damping> after "</Components>" is taken, whichever element it belongs to.
+            If (loc <> (-1)) Then
+                loc1 = InStr(loc, strcontent, "<Damping>")
+                If (loc1 <> 0) Then
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
 
-        ' Each lookup runs IndexOf again on the edited text, so length changes from earlier
-        ' replacements do not shift later positions. The <Damping> taken is the first one after
-        ' the mode name, so it must follow its own <Name> before the next mode's.
-        local = strcontent.IndexOf("<Name>1st flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            ' Each lookup runs IndexOf again on the edited text, so length changes from earlier
+            ' replacements do not shift later positions. The <Damping> taken is the first one after
+            ' the mode name, so it must follow its own <Name> before the next mode's.
+            local = strcontent.IndexOf("<Name>1st flapwise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
 
-                ' Remove(loc1 - 1, loc2 - loc1) turns InStr's 1-based positions into a removal
-                ' from the <Damping> tag up to the CR, so anything after the element on that line
-                ' is dropped.
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    ' Remove(loc1 - 1, loc2 - loc1) turns InStr's 1-based positions into a removal
+                    ' from the <Damping> tag up to the CR, so anything after the element on that line
+                    ' is dropped.
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
 
-        local = strcontent.IndexOf("<Name>1st edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>1st edgewise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
 
 
-        local = strcontent.IndexOf("Name>2nd flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
-
+            local = strcontent.IndexOf("Name>2nd flapwise mode   </Name>")
             If (local <> (-1)) Then
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                loc1 = InStr(local, strcontent, "<Damping>")
+
+                If (local <> (-1)) Then
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
 
 
-        local = strcontent.IndexOf("<Name>3rd flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>3rd flapwise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
 
+                End If
             End If
-        End If
 
-        local = strcontent.IndexOf("<Name>4th flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>4th flapwise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
 
-        local = strcontent.IndexOf("<Name>5th flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>5th flapwise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
 
 
-        local = strcontent.IndexOf("<Name>2nd edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>2nd edgewise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
 
-        local = strcontent.IndexOf("<Name>6th flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>6th flapwise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
-        '-----------torsional mode--------------------
+            '-----------torsional mode--------------------
 
-        local = strcontent.IndexOf("<Name>1st torsional mode  </Name>")
-        ' Names are matched exactly, padding included. This one has two trailing spaces, while the
-        ' other torsional names have three.
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>1st torsional mode  </Name>")
+            ' Names are matched exactly, padding included. This one has two trailing spaces, while the
+            ' other torsional names have three.
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
 
-        local = strcontent.IndexOf("<Name>3rd edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>3rd edgewise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+
             End If
-
-        End If
-        local = strcontent.IndexOf("<Name>4th edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>4th edgewise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+
             End If
 
-        End If
-
-        local = strcontent.IndexOf("<Name>5th edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>5th edgewise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+
             End If
 
-        End If
-
-        local = strcontent.IndexOf("<Name>6th edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>6th edgewise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+
             End If
-
-        End If
-        local = strcontent.IndexOf("<Name>7th edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>7th edgewise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
 
-        local = strcontent.IndexOf("<Name>8th edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>8th edgewise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+
             End If
-
-        End If
-        local = strcontent.IndexOf("<Name>9th edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>9th edgewise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+
             End If
 
-        End If
-
-        local = strcontent.IndexOf("<Name>7th flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>7th flapwise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
 
-        local = strcontent.IndexOf("<Name>8th flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>8th flapwise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+
             End If
-
-        End If
-        local = strcontent.IndexOf("<Name>9th flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>9th flapwise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+
             End If
 
-        End If
-
-        local = strcontent.IndexOf("<Name>2nd torsional mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>2nd torsional mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
-        local = strcontent.IndexOf("<Name>3rd torsional mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>3rd torsional mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
-        local = strcontent.IndexOf("<Name>4th torsional mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>4th torsional mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
-        local = strcontent.IndexOf("<Name>5th torsional mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>5th torsional mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
+        Finally
+            ' With alerts off, Quit closes the workbook without a prompt to save it.
+            oApp.DisplayAlerts = False
+            oApp.Quit()
 
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(oApp)
+            GC.Collect()
 
+            Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     '--------------For nearshore type------------------------------------------------------------------
@@ -645,296 +665,306 @@ Module dlc_p
         Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
 
         Dim oApp As Excel.Application = CreateObject("Excel.Application")
-        oApp.Visible = False
-        Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
-        Dim ows As Excel.Worksheet = oBook.Sheets("DLC62a")
+        Try
+            oApp.Visible = False
+            Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
+            Dim ows As Excel.Worksheet = oBook.Sheets("DLC62a")
 
-        Dim beijing As Object = oBook.Sheets("DLC62a")
-        Dim A1 = beijing.cells(2, 20).value
+            Dim beijing As Object = oBook.Sheets("DLC62a")
+            Dim A1 = beijing.cells(2, 20).value
 
-        '--------------Service type for input ---------------------------------------------------
+            '--------------Service type for input ---------------------------------------------------
 
-        loc = strcontent.IndexOf("</Components>")
+            loc = strcontent.IndexOf("</Components>")
 
-        If (loc <> (-1)) Then
-            loc1 = InStr(loc, strcontent, "<Damping>")
+            If (loc <> (-1)) Then
+                loc1 = InStr(loc, strcontent, "<Damping>")
 
-            If (loc1 <> 0) Then
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                If (loc1 <> 0) Then
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+
             End If
 
-        End If
-
-        local = strcontent.IndexOf("<Name>1st flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>1st flapwise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
 
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
 
-        local = strcontent.IndexOf("<Name>1st edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>1st edgewise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
 
 
-        local = strcontent.IndexOf("Name>2nd flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("Name>2nd flapwise mode   </Name>")
+            If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+
+                If (local <> (-1)) Then
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+            End If
+
+
+            local = strcontent.IndexOf("<Name>3rd flapwise mode   </Name>")
+            If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
+
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+
+                End If
+            End If
+
+            local = strcontent.IndexOf("<Name>4th flapwise mode   </Name>")
+            If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
+
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+            End If
+
+            local = strcontent.IndexOf("<Name>5th flapwise mode   </Name>")
+            If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
+
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+            End If
+
+
+            local = strcontent.IndexOf("<Name>2nd edgewise mode   </Name>")
+            If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
+
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+            End If
+
+            local = strcontent.IndexOf("<Name>6th flapwise mode   </Name>")
+            If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
+
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+            End If
+
+            '-----------torsional mode--------------------
+
+            local = strcontent.IndexOf("<Name>1st torsional mode  </Name>")
+            If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
+
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+            End If
+            '----------------------------
+            local = strcontent.IndexOf("<Name>3rd edgewise mode   </Name>")
+            If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
+
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+
+            End If
+            local = strcontent.IndexOf("<Name>4th edgewise mode   </Name>")
+            If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
+
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+
+            End If
+
+            local = strcontent.IndexOf("<Name>5th edgewise mode   </Name>")
+            If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
+
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+
+            End If
+
+            local = strcontent.IndexOf("<Name>6th edgewise mode   </Name>")
+            If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
+
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+
+            End If
+            local = strcontent.IndexOf("<Name>7th edgewise mode   </Name>")
+            If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
+
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+
+            End If
+            local = strcontent.IndexOf("<Name>8th edgewise mode   </Name>")
 
             If (local <> (-1)) Then
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
+
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
+
             End If
-        End If
-
-
-        local = strcontent.IndexOf("<Name>3rd flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>9th edgewise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
 
             End If
-        End If
 
-        local = strcontent.IndexOf("<Name>4th flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>7th flapwise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
 
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
             End If
-        End If
 
-        local = strcontent.IndexOf("<Name>5th flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>8th flapwise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
 
-
-        local = strcontent.IndexOf("<Name>2nd edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>9th flapwise mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
 
-        local = strcontent.IndexOf("<Name>6th flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>2nd torsional mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
 
-        '-----------torsional mode--------------------
-
-        local = strcontent.IndexOf("<Name>1st torsional mode  </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>3rd torsional mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
-        End If
-        '----------------------------
-        local = strcontent.IndexOf("<Name>3rd edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+
+            local = strcontent.IndexOf("<Name>4th torsional mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
 
-        End If
-        local = strcontent.IndexOf("<Name>4th edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
+            local = strcontent.IndexOf("<Name>5th torsional mode   </Name>")
             If (local <> (-1)) Then
+                loc1 = InStr(local, strcontent, "<Damping>")
+                If (local <> (-1)) Then
 
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    loc2 = InStr(loc1, strcontent, vbCrLf)
+                    strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                End If
             End If
+        Finally
+            ' With alerts off, Quit closes the workbook without a prompt to save it.
+            oApp.DisplayAlerts = False
+            oApp.Quit()
 
-        End If
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(oApp)
+            GC.Collect()
 
-        local = strcontent.IndexOf("<Name>5th edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
-            If (local <> (-1)) Then
-
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
-            End If
-
-        End If
-
-        local = strcontent.IndexOf("<Name>6th edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
-            If (local <> (-1)) Then
-
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
-            End If
-
-        End If
-        local = strcontent.IndexOf("<Name>7th edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
-            If (local <> (-1)) Then
-
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
-            End If
-
-        End If
-        local = strcontent.IndexOf("<Name>8th edgewise mode   </Name>")
-
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
-            If (local <> (-1)) Then
-
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
-            End If
-
-        End If
-        local = strcontent.IndexOf("<Name>9th edgewise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
-            If (local <> (-1)) Then
-
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
-            End If
-
-        End If
-
-        local = strcontent.IndexOf("<Name>7th flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
-            If (local <> (-1)) Then
-
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
-            End If
-
-        End If
-
-        local = strcontent.IndexOf("<Name>8th flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
-            If (local <> (-1)) Then
-
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
-            End If
-        End If
-
-        local = strcontent.IndexOf("<Name>9th flapwise mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
-            If (local <> (-1)) Then
-
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
-            End If
-        End If
-
-        local = strcontent.IndexOf("<Name>2nd torsional mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
-            If (local <> (-1)) Then
-
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
-            End If
-        End If
-
-        local = strcontent.IndexOf("<Name>3rd torsional mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
-            If (local <> (-1)) Then
-
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
-            End If
-        End If
-
-        local = strcontent.IndexOf("<Name>4th torsional mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
-            If (local <> (-1)) Then
-
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
-            End If
-        End If
-
-        local = strcontent.IndexOf("<Name>5th torsional mode   </Name>")
-        If (local <> (-1)) Then
-            loc1 = InStr(local, strcontent, "<Damping>")
-            If (local <> (-1)) Then
-
-                loc2 = InStr(loc1, strcontent, vbCrLf)
-                strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
-            End If
-        End If
-
+            Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
     '--------------------------------------------------
     Sub process_azimuth_initial(ByRef strcontent As String, ByVal strvalue As String)
@@ -1130,50 +1160,60 @@ Module dlc_p
         Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
 
         Dim oApp As Excel.Application = CreateObject("Excel.Application")
-        oApp.Visible = False
-        Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
-        Dim ows As Excel.Worksheet = oBook.Sheets("DLC22d")
+        Try
+            oApp.Visible = False
+            Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
+            Dim ows As Excel.Worksheet = oBook.Sheets("DLC22d")
 
-        Dim beijing As Object = oBook.Sheets("DLC22d")
+            Dim beijing As Object = oBook.Sheets("DLC22d")
 
-        ' Cells(4, 20) is row 4, column 20, which is cell T4 of sheet "DLC22d". It becomes the
-        ' integrator time step.
-        Dim A1 = beijing.cells(4, 20).value
+            ' Cells(4, 20) is row 4, column 20, which is cell T4 of sheet "DLC22d". It becomes the
+            ' integrator time step.
+            Dim A1 = beijing.cells(4, 20).value
 
-        Dim NREL_Integrator As String = "<IntegratorSettings>" & vbCrLf & _
-                                       "<Integrator xsi:type=""FixedStepIntegrator"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance""> " & vbCrLf & _
-                                       "<Tolerance>0.005</Tolerance>" & vbCrLf & _
-                                       "<Method>GeneralisedAlpha</Method>" & vbCrLf & _
-                                       "<TimeStep> " & A1 & "</TimeStep>" & vbCrLf & _
-                                       " <MaximumIterations>1</MaximumIterations>" & vbCrLf & _
-                                       "<Beta>0.25</Beta>" & vbCrLf & _
-                                       "<Gamma>0.5</Gamma>" & vbCrLf & _
-                                       "<RoInf>0.8</RoInf>" & vbCrLf & _
-                                       "</Integrator>" & vbCrLf & _
-                                       " </IntegratorSettings>"
+            Dim NREL_Integrator As String = "<IntegratorSettings>" & vbCrLf & _
+                                           "<Integrator xsi:type=""FixedStepIntegrator"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance""> " & vbCrLf & _
+                                           "<Tolerance>0.005</Tolerance>" & vbCrLf & _
+                                           "<Method>GeneralisedAlpha</Method>" & vbCrLf & _
+                                           "<TimeStep> " & A1 & "</TimeStep>" & vbCrLf & _
+                                           " <MaximumIterations>1</MaximumIterations>" & vbCrLf & _
+                                           "<Beta>0.25</Beta>" & vbCrLf & _
+                                           "<Gamma>0.5</Gamma>" & vbCrLf & _
+                                           "<RoInf>0.8</RoInf>" & vbCrLf & _
+                                           "</Integrator>" & vbCrLf & _
+                                           " </IntegratorSettings>"
 
 
-        A = strcontent.IndexOf("<IntegratorSettings>")
+            A = strcontent.IndexOf("<IntegratorSettings>")
 
-        If (A <> (-1)) Then
-            Dim B, loc_b As Integer
-            loc_b = InStr(1, strcontent, "<IntegratorSettings>")
-            ' The closing tag is matched with one leading space. The template ends with the same "
-            ' </IntegratorSettings>", so a later run finds and replaces its own output.
-            B = InStr(loc_b, strcontent, " </IntegratorSettings>") + (" </IntegratorSettings>").Length
-            Dim mytext As String
-            mytext = Mid(strcontent, loc_b, (B - loc_b))
-            strcontent = Replace(strcontent, mytext, NREL_Integrator)
-        Else
+            If (A <> (-1)) Then
+                Dim B, loc_b As Integer
+                loc_b = InStr(1, strcontent, "<IntegratorSettings>")
+                ' The closing tag is matched with one leading space. The template ends with the same "
+                ' </IntegratorSettings>", so a later run finds and replaces its own output.
+                B = InStr(loc_b, strcontent, " </IntegratorSettings>") + (" </IntegratorSettings>").Length
+                Dim mytext As String
+                mytext = Mid(strcontent, loc_b, (B - loc_b))
+                strcontent = Replace(strcontent, mytext, NREL_Integrator)
+            Else
 
-            Dim pos As Integer
-            ' The insert point is the first " <FlexibilitySettings>" with a leading space; pos - 1
-            ' turns InStr's 1-based result into Insert's 0-based index.
-            pos = InStr(1, strcontent, " <FlexibilitySettings>")
-            strcontent = strcontent.Insert(pos - 1, NREL_Integrator & vbCrLf & vbCrLf)
+                Dim pos As Integer
+                ' The insert point is the first " <FlexibilitySettings>" with a leading space; pos - 1
+                ' turns InStr's 1-based result into Insert's 0-based index.
+                pos = InStr(1, strcontent, " <FlexibilitySettings>")
+                strcontent = strcontent.Insert(pos - 1, NREL_Integrator & vbCrLf & vbCrLf)
 
-        End If
+            End If
+        Finally
+            ' With alerts off, Quit closes the workbook without a prompt to save it.
+            oApp.DisplayAlerts = False
+            oApp.Quit()
 
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(oApp)
+            GC.Collect()
+
+            Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     '----------------------------------------------------------------------------------------------------------------------------------
