@@ -58,11 +58,11 @@ Module DLC81_a_iec_3
             ' type 15.
             para_value = "15"
             Call process_replace_para(tx_pj_out, para_name, para_value, 1)
-            Call process_caltulation_type(tx_pj_out, para_value)
+            Call process_calculation_type(tx_pj_out, para_value)
             para_name = "CALCN"
             para_value = "15"
             Call process_replace_para(tx_in_out, para_name, para_value, 1)
-            Call process_caltulation_type(tx_in_out, para_value)
+            Call process_calculation_type(tx_in_out, para_value)
 
             ' wind_model_i is a String, so this stores "3". The same value goes to both the .$PJ and
             ' the .IN model setup.

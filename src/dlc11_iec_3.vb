@@ -36,12 +36,12 @@ Module dlc11_iec_3
             ' Every run inherits them.
             para_v = "10"
             process_replace_para(pj_new, parameter, para_v, 1)
-            process_caltulation_type(pj_new, para_v)
+            process_calculation_type(pj_new, para_v)
             'IN
             parameter = "CALCN"
             para_v = "10"
             process_replace_para(in_new, parameter, para_v, 1)
-            process_caltulation_type(in_new, para_v)
+            process_calculation_type(in_new, para_v)
 
 
             Dim wind_model As String

@@ -31,11 +31,11 @@ Module dlc12_iec_3
             CPARAA = "CALCULATION"
             CPARAC = "10"
             Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, 1)
-            Call process_caltulation_type(PJ_txt_new, CPARAC)
+            Call process_calculation_type(PJ_txt_new, CPARAC)
             CPARAA = "CALCN"
             CPARAC = "10"
             Call process_replace_para(IN_txt_new, CPARAA, CPARAC, 1)
-            Call process_caltulation_type(IN_txt_new, CPARAC)
+            Call process_calculation_type(IN_txt_new, CPARAC)
             CPARAB = CStr(3)
             Call process_wind_model(PJ_txt_new, CPARAB)
             Call process_wind_model_in(IN_txt_new, CPARAB)

@@ -40,11 +40,11 @@ Module dlc13_iec_3
             Dim my_para As String = "CALCULATION"
             Dim my_value As String = "10"
             process_replace_para(tmp_pj_string_out, my_para, my_value, 1)
-            process_caltulation_type(tmp_pj_string_out, my_value)
+            process_calculation_type(tmp_pj_string_out, my_value)
             my_para = "CALCN"
             my_value = "10"
             process_replace_para(tmp_in_string_ws, my_para, my_value, 1)
-            process_caltulation_type(tmp_in_string_ws, my_value)
+            process_calculation_type(tmp_in_string_ws, my_value)
 
 
             '*************Replace wind pattern type in WS

@@ -55,12 +55,12 @@ Module dlc14_iec_3
             tablename = "CALCULATION"
             tablevalue = "10"
             Call process_replace_para(data, tablename, tablevalue, 1)
-            Call process_caltulation_type(data, tablevalue)
+            Call process_calculation_type(data, tablevalue)
 
             tablename = "CALCN"
             tablevalue = "10"
             Call process_replace_para(formerdata, tablename, tablevalue, 1)
-            Call process_caltulation_type(formerdata, tablevalue)
+            Call process_calculation_type(formerdata, tablevalue)
 
             wind_model = 4
             Call process_wind_model(data, wind_model)

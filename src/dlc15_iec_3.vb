@@ -31,12 +31,12 @@ Module dlc15_iec_3
             para_name = "CALCULATION"
             para_value = "10"
             Call process_replace_para(pj_out, para_name, para_value, 1)
-            Call process_caltulation_type(pj_out, para_value)
+            Call process_calculation_type(pj_out, para_value)
 
             para_name = "CALCN"
             para_value = "10"
             Call process_replace_para(t_out, para_name, para_value, 1)
-            Call process_caltulation_type(t_out, para_value)
+            Call process_calculation_type(t_out, para_value)
 
             Dim wind_model As String
             wind_model = 4

@@ -44,11 +44,11 @@ Module dlc16a_iec_3
             ' the IN file.
             col_get = "10"
             Call process_replace_para(pj_str1, col_put, col_get, 1)
-            Call process_caltulation_type(pj_str1, col_get)
+            Call process_calculation_type(pj_str1, col_get)
             col_put = "CALCN"
             col_get = "10"
             Call process_replace_para(in_str1, col_put, col_get, 1)
-            Call process_caltulation_type(in_str1, col_get)
+            Call process_calculation_type(in_str1, col_get)
 
             ' model_wind is a String, so this stores "3".
             model_wind = 3

@@ -27,11 +27,11 @@ Module dlc21_iec_3
             pj_para = "CALCULATION" 'CALCULATION TYPE
             pj_value = "10"
             process_replace_para(out_pj, pj_para, pj_value, 1)
-            process_caltulation_type(out_pj, pj_value)
+            process_calculation_type(out_pj, pj_value)
             pj_para = "CALCN" 'CALCULATION TYPE IN DISCON.IN
             pj_value = "10"
             process_replace_para(out_in, pj_para, pj_value, 1)
-            process_caltulation_type(out_in, pj_value)
+            process_calculation_type(out_in, pj_value)
             Dim wind_model As String = 3
             process_wind_model(out_pj, wind_model)
             process_wind_model_in(out_in, wind_model)

@@ -47,11 +47,11 @@ Module dlc22_iec_3
             tempstr = "CALCULATION"
             tempstr1 = "10"
             process_replace_para(pj_temp, tempstr, tempstr1, 1)
-            process_caltulation_type(pj_temp, tempstr1)
+            process_calculation_type(pj_temp, tempstr1)
             tempstr = "CALCN"
             tempstr1 = "10"
             process_replace_para(newtext, tempstr, tempstr1, 1)
-            process_caltulation_type(newtext, tempstr1)
+            process_calculation_type(newtext, tempstr1)
 
 
             'Set wind, wave, current, tide

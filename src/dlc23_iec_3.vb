@@ -50,11 +50,11 @@ Module dlc23_iec_3
             para = "CALCULATION"
             value = "10"
             process_replace_para(pj_new, para, value, 1)
-            process_caltulation_type(pj_new, value)
+            process_calculation_type(pj_new, value)
             para = "CALCN"
             value = "10"
             process_replace_para(in_new, para, value, 1)
-            process_caltulation_type(in_new, value)
+            process_calculation_type(in_new, value)
             ' The String variable holds "4" through implicit conversion.
             wind_model = 4
             process_wind_model(pj_new, wind_model)

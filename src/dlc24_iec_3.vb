@@ -37,12 +37,12 @@ Module dlc24_iec_3
             name_chg = "CALCULATION"
             value_chg = "10"
             process_replace_para(pj_content, name_chg, value_chg, 1)
-            process_caltulation_type(pj_content, value_chg)
+            process_calculation_type(pj_content, value_chg)
 
             name_chg = "CALCN"
             value_chg = "10"
             process_replace_para(IN_content, name_chg, value_chg, 1)
-            process_caltulation_type(IN_content, value_chg)
+            process_calculation_type(IN_content, value_chg)
             '------------change calculation type end
 
             '-----------change wind model in pj and in

@@ -131,8 +131,8 @@ Module dlc24d_iec_1
 
                     para_name = "ATOLB"
                     para_value = xlBook.Sheets("DLC24d").cells(sheetindex, 16).value * 0.01745327777777778
-                    process_replace_para2(strtmp, para_name, para_value, strtmp.IndexOf("MSTART RTOL"))
-                    process_replace_para2(strtmp_i, para_name, para_value, strtmp_i.IndexOf("MSTART RTOL"))
+                    process_replace_para_before_comma(strtmp, para_name, para_value, strtmp.IndexOf("MSTART RTOL"))
+                    process_replace_para_before_comma(strtmp_i, para_name, para_value, strtmp_i.IndexOf("MSTART RTOL"))
 
                     ' Only the input text gets the run folder and run name.
                     process_replace_para(strtmp_i, "PATH", out_go + "\run\DLC24d\" + run_name, 1)

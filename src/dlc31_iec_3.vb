@@ -28,10 +28,10 @@ Module dlc31_iec_3
             para = "CALCULATION" : para_value = "13"
             ' A start of 1 searches the whole file, not one section.
             dlc_p.process_replace_para(pj_p, para, para_value, 1)
-            dlc_p.process_caltulation_type(pj_p, para_value)
+            dlc_p.process_calculation_type(pj_p, para_value)
             para = "CALCN" : para_value = "13"
             dlc_p.process_replace_para(in_pj_p, para, para_value, 1)
-            dlc_p.process_caltulation_type(in_pj_p, para_value)
+            dlc_p.process_calculation_type(in_pj_p, para_value)
             'since the wind model for dlc31 is the same, 
             'set the wind type here
             Dim wind_type As String = 1

@@ -51,12 +51,12 @@ Module dlc41_iec_3
             para_be_write = "CALCULATION"
             para_value = "11"
             Call process_replace_para(main_text, para_be_write, para_value, 1)
-            Call process_caltulation_type(main_text, para_value)
+            Call process_calculation_type(main_text, para_value)
 
             para_be_write = "CALCN"
             para_value = "11"
             Call process_replace_para(in_text_temp, para_be_write, para_value, 1)
-            Call process_caltulation_type(in_text_temp, para_value)
+            Call process_calculation_type(in_text_temp, para_value)
 
             ' Setting up the calculation and models once here means each run starts from this shared
             ' template.

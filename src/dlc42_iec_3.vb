@@ -62,12 +62,12 @@ Module dlc42_iec_3
             ' These edits apply to every run, so they are made once on the templates, searching from
             ' index 1.
             Call dlc_p.process_replace_para(pj_full, para1, para2, 1)
-            Call dlc_p.process_caltulation_type(pj_full, para2)
+            Call dlc_p.process_calculation_type(pj_full, para2)
 
             para1 = "CALCN"
             para2 = "11"
             Call dlc_p.process_replace_para(in_full, para1, para2, 1)
-            Call dlc_p.process_caltulation_type(in_full, para2)
+            Call dlc_p.process_calculation_type(in_full, para2)
 
             ' The value 4 is stored as the string "4".
             wind_model = 4

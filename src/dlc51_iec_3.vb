@@ -38,12 +38,12 @@ Module dlc51_iec_3
             ' The project file and the IN file get the same calculation setting, so the two stay
             ' consistent.
             process_replace_para(pj0, Item_1, value, 1)
-            process_caltulation_type(pj0, value)
+            process_calculation_type(pj0, value)
             '' IN file change
             Item_1 = "CALCN"
             value = "10"
             process_replace_para(in0, Item_1, value, 1)
-            process_caltulation_type(in0, value)
+            process_calculation_type(in0, value)
 
 
             '' wind model

@@ -60,14 +60,14 @@ Module dlc61a_iec_3
             ' Sets the calculation code to 14 in the project text. The search starts from position 1,
             ' the top of the text.
             process_replace_para(sr1, para_name, para_value, 1)
-            process_caltulation_type(sr1, para_value)
+            process_calculation_type(sr1, para_value)
 
 
             '== change input settings to "Standard" case
             para_name = "CALCN"
             para_value = "14"
             process_replace_para(sr2, para_name, para_value, 1)
-            process_caltulation_type(sr2, para_value)
+            process_calculation_type(sr2, para_value)
 
             '== process wind type
             Dim wind_type As String

@@ -44,12 +44,12 @@ Module dlc62a_iec_3
             ' consistent.
             xlAppSht_get = "14"
             dlc_p.process_replace_para(pj_new, paraname, xlAppSht_get, 1)
-            process_caltulation_type(pj_new, xlAppSht_get)
+            process_calculation_type(pj_new, xlAppSht_get)
 
             paraname = "CALCN"
             xlAppSht_get = "14"
             dlc_p.process_replace_para(in_new, paraname, xlAppSht_get, 1)
-            process_caltulation_type(in_new, xlAppSht_get)
+            process_calculation_type(in_new, xlAppSht_get)
 
 
             '  ==========依次修改====================

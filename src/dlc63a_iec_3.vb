@@ -48,11 +48,11 @@ Module dlc63a_iec_3
             ' A start index of 1 searches nearly the whole file. These calculation settings are set
             ' once, before the loop, and all cases share them.
             process_replace_para(pj_str, para, para_new, 1)
-            process_caltulation_type(pj_str, para_new)  '修改simulation来确定分析目的
+            process_calculation_type(pj_str, para_new)  '修改simulation来确定分析目的
             para = "CALCN"
             para_new = "14"
             process_replace_para(in_str, para, para_new, 1)
-            process_caltulation_type(in_str, para_new) '修改simulation代表的分析类型
+            process_calculation_type(in_str, para_new) '修改simulation代表的分析类型
 
 
             '（2）风场

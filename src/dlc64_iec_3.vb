@@ -36,10 +36,10 @@ Module dlc64_iec_3
             '---------------------------------------------------------------------
 
             process_replace_para(pj, "CALCULATION", "14", 1)
-            process_caltulation_type(pj, "14")
+            process_calculation_type(pj, "14")
 
             process_replace_para(dtbladed_IN_T, "CALCN", "14", 1)
-            process_caltulation_type(dtbladed_IN_T, "14")
+            process_calculation_type(dtbladed_IN_T, "14")
 
             process_wind_model(pj, 3)
             process_wind_model_in(dtbladed_IN_T, 3)

@@ -39,11 +39,11 @@ Module dlc71a_iec_3
             ' Start position 1 searches from the top of the text, because these keys do not sit in any
             ' MSTART section.
             process_replace_para(dblade_copy, keyword, value, 1)
-            process_caltulation_type(dblade_copy, value)
+            process_calculation_type(dblade_copy, value)
             keyword = "CALCN"
             value = "14"
             process_replace_para(input_copy, keyword, value, 1)
-            process_caltulation_type(input_copy, value)
+            process_calculation_type(input_copy, value)
 
             Dim windmodel As String = 3
             'process wind model, include check blade model, blade model and wind speed

@@ -40,12 +40,12 @@ Module dlc72_iec_3
             pr = "CALCULATION"
             de = "14"
             process_replace_para(pj_run, pr, de, 1)
-            process_caltulation_type(pj_run, de)
+            process_calculation_type(pj_run, de)
 
             pr = "CALCN"
             de = "14"
             process_replace_para(in_run, pr, de, 1)
-            process_caltulation_type(in_run, de)
+            process_calculation_type(in_run, de)
 
 
             run_v = 3

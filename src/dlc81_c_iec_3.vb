@@ -28,12 +28,12 @@ Module dlc81_c_iec_3
             key = "CALCULATION"
             value = "15"
             process_replace_para(a_modified, key, value, 1)
-            process_caltulation_type(a_modified, value)
+            process_calculation_type(a_modified, value)
 
             key = "CALCN"
             value = "15"
             process_replace_para(c_modified, key, value, 1)
-            process_caltulation_type(c_modified, value)
+            process_calculation_type(c_modified, value)
 
             ' Stored as the string "3" through implicit conversion.
             wind_model = 3

@@ -39,14 +39,14 @@ System.Threading.Thread.CurrentThread.CurrentCulture
             ' Both files get calculation type 15, but under different keys: CALCULATION in the project
             ' file, CALCN in the .IN file.
             dlc_p.process_replace_para(x, type_loa, para_value, 1)
-            dlc_p.process_caltulation_type(x, para_value)
+            dlc_p.process_calculation_type(x, para_value)
 
 
             type_loa = "CALCN"
             para_value = "15"
 
             dlc_p.process_replace_para(y, type_loa, para_value, 1)
-            dlc_p.process_caltulation_type(y, para_value)
+            dlc_p.process_calculation_type(y, para_value)
 
             ' Wind model 3 is applied to both files before the run loop, so every run shares it.
             wind_type = CStr(3)

@@ -42,7 +42,7 @@ Module dlc_p
 
     End Sub
     '---------------------------------
-    Sub process_replace_para2(ByRef strcontent As String, ByVal strkey As String, ByVal strvalue As String, ByVal position As Integer)
+    Sub process_replace_para_before_comma(ByRef strcontent As String, ByVal strkey As String, ByVal strvalue As String, ByVal position As Integer)
         Dim a As Integer = InStr(position, strcontent, strkey)
         Dim b As Integer
         b = InStr(a, strcontent, ",")
@@ -260,7 +260,7 @@ Module dlc_p
         End If
 
     End Sub
-    Sub process_caltulation_type(ByRef strcontent As String, ByVal CalcuType As String)
+    Sub process_calculation_type(ByRef strcontent As String, ByVal CalcuType As String)
         Dim local As Integer
         Dim b, a As Integer
         ' Only the first "<Calculation>" in the file changes, and the rest of its line is

@@ -34,7 +34,7 @@ Module dlct2_iec_1_swt
 
             'process WINDMODEl
             Dim dlc_name As String = 4
-            process_WIND_model(source_text, dlc_name)
+            process_wind_model(source_text, dlc_name)
 
             process_nstop_model(source_text)
 
