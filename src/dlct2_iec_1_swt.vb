@@ -21,10 +21,9 @@ Module dlct2_iec_1_swt
             xlWorkSheet = xlWorkBook.Sheets("DLCT2")
 
             'pj_go
-            Dim seg_text As String = System.IO.File.ReadAllText(pj_go)
+            Dim source_text As String = System.IO.File.ReadAllText(pj_go)
 
             'replace command
-            Dim source_text As String = seg_text
             Dim key As String
             Dim para As String
 
@@ -33,8 +32,8 @@ Module dlct2_iec_1_swt
             process_replace_para(source_text, key, para, 1)
 
             'process WINDMODEl
-            Dim dlc_name As String = 4
-            process_wind_model(source_text, dlc_name)
+            Dim wind_model As String = 4
+            process_wind_model(source_text, wind_model)
 
             process_nstop_model(source_text)
 
@@ -54,7 +53,7 @@ Module dlct2_iec_1_swt
                     'process wsstrt
                     key = "WSSTRT"
                     para = xlWorkBook.Sheets("DLCT2").cells(live_row, 4).value
-                    ' source_text is never reset from seg_text, so each row edits the text the
+                    ' source_text is never reset from the template, so each row edits the text the
                     ' previous row produced. Only CALCULATION, the wind model and the stop model are
                     ' set once for all rows.
                     process_replace_para(source_text, key, para, source_text.IndexOf("MSTART WINDSEL"))
