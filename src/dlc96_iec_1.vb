@@ -9,7 +9,7 @@ Module dlc96_iec_1
         ' Numbers are turned into text implicitly when assigned to modi_value, so en-US forces a
         ' "." decimal separator in the written files whatever the machine locale is.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
-        Dim run_name, modi_para, modi_value, wspeed As String
+        Dim run_name, modi_para, modi_value, wind_model As String
         Dim irow As Integer
         Dim oApp As Excel.Application
         Dim oWb As Excel.Workbook
@@ -38,9 +38,9 @@ Module dlc96_iec_1
             modi_value = "10"
             process_replace_para(PJ_IN_IEC, modi_para, modi_value, 1)
 
-            wspeed = 1
-            process_wind_model(PJ_IEC, wspeed)
-            process_wind_model_in(PJ_IN_IEC, wspeed)
+            wind_model = 1
+            process_wind_model(PJ_IEC, wind_model)
+            process_wind_model_in(PJ_IN_IEC, wind_model)
             '            change ground motion model
             process_seismic(PJ_IEC)
             process_seismic_in(PJ_IN_IEC)
