@@ -1,8 +1,8 @@
 Module dlc62_iec_1
     Public Sub process_dlc62_iec_1(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
 
-        Dim pj_ab As String
-        Dim in_ab As String
+        Dim in_path As String
+        Dim in_text As String
         Dim ci = System.Threading.Thread.CurrentThread.CurrentCulture
         ' Numbers from the sheet become strings under this culture, so decimals are written with a
         ' "." separator; the caller's culture is restored at the end.
@@ -13,7 +13,7 @@ Module dlc62_iec_1
         Dim txt_in_out As String
         Dim para_name As String
         Dim para_value As String
-        Dim cal_go As String
+        Dim wind_model As String
         Dim i As Integer
         'Create Excel object
         Dim app As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application")
@@ -27,10 +27,10 @@ Module dlc62_iec_1
             txt_pj_out = txt_pj_in
             ' Swaps the last three characters of the path for "IN", e.g. "model.$PJ" becomes
             ' "model.IN", so the IN file must sit beside the PJ file with the same base name.
-            pj_ab = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
             'Read original IN file
-            in_ab = IO.File.ReadAllText(pj_ab)
-            txt_in_out = in_ab
+            in_text = IO.File.ReadAllText(in_path)
+            txt_in_out = in_text
 
             para_name = "CALCULATION"
             para_value = "14"
@@ -39,11 +39,11 @@ Module dlc62_iec_1
             para_value = "14"
             dlc_p.process_replace_para(txt_in_out, para_name, para_value, 1)
 
-            cal_go = 3
+            wind_model = 3
             'Window model classification in PJ 
-            dlc_p.process_wind_model(txt_pj_out, cal_go)
+            dlc_p.process_wind_model(txt_pj_out, wind_model)
             'Windows model classification in INput file
-            dlc_p.process_wind_model_in(txt_in_out, cal_go)
+            dlc_p.process_wind_model_in(txt_in_out, wind_model)
 
             'Damping
 
@@ -53,7 +53,7 @@ Module dlc62_iec_1
             ' The edits shared by all rows are now baked in, and these become the templates every row
             ' starts from.
             txt_pj_in = txt_pj_out
-            in_ab = txt_in_out
+            in_text = txt_in_out
             ' Data starts at sheet row 11, and column 3 holds the run name.
             i = 11  ' The first case  
             run_name = "run_name"
@@ -64,7 +64,7 @@ Module dlc62_iec_1
                 ' Each row starts again from the templates, so values from the previous row never
                 ' carry over.
                 txt_pj_out = txt_pj_in
-                txt_in_out = in_ab
+                txt_in_out = in_text
                 If run_name = "" Then
 
                 Else
