@@ -28,10 +28,10 @@ Module dlc81a_iec_1
             process_replace_para(pj_out, "CALCULATION", "15", 1)
             process_replace_para(in_out, "CALCN", "15", 1)
 
-            Dim reso As String
-            reso = 3
-            process_wind_model(pj_out, reso)
-            process_wind_model_in(in_out, reso)
+            Dim wind_model As String
+            wind_model = 3
+            process_wind_model(pj_out, wind_model)
+            process_wind_model_in(in_out, wind_model)
 
             process_maxbrake(pj_out)
             process_maxbrake(in_out)
