@@ -9,7 +9,7 @@ Module dlct10_iec_1
         Dim oldCI As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
-        Dim run_name, pj_content, wind_content, num_comp, pj_para, v_pj As String
+        Dim run_name, pj_content, wind_model, pj_para, v_pj As String
         Dim pj_row As Integer
         Dim myExcel As Microsoft.Office.Interop.Excel.Application
         Dim myBooks As Microsoft.Office.Interop.Excel.Workbook
@@ -24,12 +24,11 @@ Module dlct10_iec_1
 
             ' One copy of the text is reused for every row. Each row overwrites the same parameters
             ' before its file is written.
-            wind_content = pj_content
             pj_para = "CALCULATION"
             v_pj = "14"
-            Call dlc_p.process_replace_para(wind_content, pj_para, v_pj, 1)
-            num_comp = 3
-            Call dlc_p.process_wind_model(wind_content, num_comp)
+            Call dlc_p.process_replace_para(pj_content, pj_para, v_pj, 1)
+            wind_model = 3
+            Call dlc_p.process_wind_model(pj_content, wind_model)
 
             pj_row = 11
             run_name = "run_name"
@@ -43,42 +42,42 @@ Module dlct10_iec_1
                     v_pj = myBooks.Sheets("DLCT10").cells(pj_row, 4).value
                     ' The section offset is looked up again for each call because every replacement
                     ' can change the text length.
-                    Call dlc_p.process_replace_para(wind_content, pj_para, v_pj, wind_content.IndexOf("MSTART WINDSEL"))
+                    Call dlc_p.process_replace_para(pj_content, pj_para, v_pj, pj_content.IndexOf("MSTART WINDSEL"))
                     pj_para = "TI"
                     ' The sheet holds percent, so 16 becomes 0.16.
                     v_pj = myBooks.Sheets("DLCT10").cells(pj_row, 6).value / 100
-                    Call dlc_p.process_replace_para(wind_content, pj_para, v_pj, wind_content.IndexOf("MSTART WINDSEL"))
+                    Call dlc_p.process_replace_para(pj_content, pj_para, v_pj, pj_content.IndexOf("MSTART WINDSEL"))
                     pj_para = "TI_V"
                     v_pj = myBooks.Sheets("DLCT10").cells(pj_row, 7).value / 100
-                    Call dlc_p.process_replace_para(wind_content, pj_para, v_pj, wind_content.IndexOf("MSTART WINDSEL"))
+                    Call dlc_p.process_replace_para(pj_content, pj_para, v_pj, pj_content.IndexOf("MSTART WINDSEL"))
                     pj_para = "TI_W"
                     v_pj = myBooks.Sheets("DLCT10").cells(pj_row, 8).value / 100
-                    Call dlc_p.process_replace_para(wind_content, pj_para, v_pj, wind_content.IndexOf("MSTART WINDSEL"))
+                    Call dlc_p.process_replace_para(pj_content, pj_para, v_pj, pj_content.IndexOf("MSTART WINDSEL"))
                     pj_para = "FLINC"
                     ' For example, 8 in the sheet becomes about 0.13963.
                     v_pj = myBooks.Sheets("DLCT10").cells(pj_row, 9).value * 0.01745327777777778
-                    Call dlc_p.process_replace_para(wind_content, pj_para, v_pj, wind_content.IndexOf("MSTART WINDSEL"))
+                    Call dlc_p.process_replace_para(pj_content, pj_para, v_pj, pj_content.IndexOf("MSTART WINDSEL"))
                     pj_para = "WDIR"
                     v_pj = myBooks.Sheets("DLCT10").cells(pj_row, 10).value * 0.01745327777777778
-                    Call dlc_p.process_replace_para(wind_content, pj_para, v_pj, wind_content.IndexOf("MSTART WINDSEL"))
+                    Call dlc_p.process_replace_para(pj_content, pj_para, v_pj, pj_content.IndexOf("MSTART WINDSEL"))
                     pj_para = "WINDF"
                     ' The wind speed cell is also the folder name. For example, 12 and "w1" give
                     ' wind_go\DLCT\12\w1.wnd.
                     v_pj = wind_go & "\DLCT\" & myBooks.Sheets("DLCT10").cells(pj_row, 4).value & "\" & myBooks.Sheets("DLCT10").cells(pj_row, 11).value & ".wnd"
-                    Call dlc_p.process_replace_para(wind_content, pj_para, v_pj, wind_content.IndexOf("MSTART WINDSEL"))
+                    Call dlc_p.process_replace_para(pj_content, pj_para, v_pj, pj_content.IndexOf("MSTART WINDSEL"))
                     pj_para = "WSHEAR"
                     v_pj = myBooks.Sheets("DLCT10").cells(pj_row, 12).value
-                    Call dlc_p.process_replace_para(wind_content, pj_para, v_pj, wind_content.IndexOf("MSTART WINDV"))
+                    Call dlc_p.process_replace_para(pj_content, pj_para, v_pj, pj_content.IndexOf("MSTART WINDV"))
 
                     pj_para = "OUTSTR"
                     v_pj = myBooks.Sheets("DLCT10").cells(pj_row, 13).value
-                    Call dlc_p.process_replace_para(wind_content, pj_para, v_pj, wind_content.IndexOf("MSTART SIMCON"))
+                    Call dlc_p.process_replace_para(pj_content, pj_para, v_pj, pj_content.IndexOf("MSTART SIMCON"))
                     pj_para = "ENDT"
                     v_pj = myBooks.Sheets("DLCT10").cells(pj_row, 14).value
-                    Call dlc_p.process_replace_para(wind_content, pj_para, v_pj, wind_content.IndexOf("MSTART SIMCON"))
+                    Call dlc_p.process_replace_para(pj_content, pj_para, v_pj, pj_content.IndexOf("MSTART SIMCON"))
 
                     IO.Directory.CreateDirectory(out_go & "\run\DLCT10\" & run_name)
-                    IO.File.WriteAllText(out_go & "\run\DLCT10\" & run_name & "\" & run_name & ".$PJ", wind_content)
+                    IO.File.WriteAllText(out_go & "\run\DLCT10\" & run_name & "\" & run_name & ".$PJ", pj_content)
 
                 End If
                 pj_row = pj_row + 1
