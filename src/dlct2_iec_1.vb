@@ -1,10 +1,10 @@
 Module dlct2_iec_1
     Public Sub process_dlct2_iec_1(ByVal pj_go As String, ByVal excel_go As String, ByVal out_go As String)
-        Dim infor As System.Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Dim old_culture As System.Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         ' Force en-US so numbers written into the project text use "." as the decimal separator;
         ' the caller's culture is restored at the end.
         Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
-        Dim str_pj, str_wdb_title, str1, para, val, wst_val As String
+        Dim str_pj, run_name, str1, para, val, wind_model As String
         Dim i_row As Integer
         Dim oExcel As Microsoft.Office.Interop.Excel.Application
         oExcel = CreateObject("Excel.Application")
@@ -23,20 +23,20 @@ Module dlct2_iec_1
             val = "11"
             process_replace_para(str1, para, val, 1)
 
-            wst_val = CStr(4)
-            process_wind_model(str1, wst_val)
+            wind_model = 4
+            process_wind_model(str1, wind_model)
             process_nstop_model(str1)
             '-------------------------------------
             '------------DLCT2-9--
             '--------------------------------------
             i_row = 11
-            str_wdb_title = "run_name"
+            run_name = "run_name"
 
             ' Rows are read from row 11 down, and the first blank run name in column 3 ends the loop.
             ' Any rows after a gap are skipped.
-            Do Until str_wdb_title = ""
-                str_wdb_title = oBook.Sheets("DLCT2").cells(i_row, 3).value
-                If str_wdb_title <> "" Then
+            Do Until run_name = ""
+                run_name = oBook.Sheets("DLCT2").cells(i_row, 3).value
+                If run_name <> "" Then
                     '----------------------------------------
                     para = "WSSTRT"
                     val = oBook.Sheets("DLCT2").cells(i_row, 4).value
@@ -91,10 +91,10 @@ Module dlct2_iec_1
                     process_replace_para(str1, para, val, str1.IndexOf("MSTART SIMCON"))
 
                     '---------------------------------------------------
-                    IO.Directory.CreateDirectory(out_go & "\run\DLCT2\" & str_wdb_title)
+                    IO.Directory.CreateDirectory(out_go & "\run\DLCT2\" & run_name)
                     ' The run name is both the folder and the file name, so a duplicate run name
                     ' overwrites the earlier case.
-                    IO.File.WriteAllText(out_go & "\run\DLCT2\" & str_wdb_title & "\" & str_wdb_title & ".$PJ", str1)
+                    IO.File.WriteAllText(out_go & "\run\DLCT2\" & run_name & "\" & run_name & ".$PJ", str1)
                 End If
                 i_row = i_row + 1
             Loop
@@ -107,7 +107,7 @@ Module dlct2_iec_1
             oBook = Nothing
             oSheet = Nothing
             GC.Collect()
-            Threading.Thread.CurrentThread.CurrentCulture = infor
+            Threading.Thread.CurrentThread.CurrentCulture = old_culture
         End Try
     End Sub
 End Module
