@@ -4,22 +4,21 @@ Module dlct9_iec_1
         ' whatever the machine's locale; the caller's culture is put back at the end.
         Dim ci As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
-        Dim row_num As Integer, run_name As String, pj_text As String, key_name As String, key_text As String, windsel As String
-        Dim myCls As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application")
+        Dim row_num As Integer, run_name As String, pj_text As String, key_name As String, para_value As String
+        Dim excel_app As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application")
         Dim objBooks As Microsoft.Office.Interop.Excel.Workbook
         Dim objSheet As Microsoft.Office.Interop.Excel.Worksheet
         Try
-            myCls.Visible = False
-            objBooks = myCls.Workbooks.Open(excel_go)
+            excel_app.Visible = False
+            objBooks = excel_app.Workbooks.Open(excel_go)
             objSheet = objBooks.Sheets("DLCT9")
             pj_text = System.IO.File.ReadAllText(pj_go)
-            ' key_text is never reset between rows, so each run starts from the previous run's edited
+            ' pj_text is never reset between rows, so each run starts from the previous run's edited
             ' text and keeps any value a row does not overwrite.
-            key_text = pj_text
             key_name = "CALCULATION"
-            windsel = "14"
-            process_replace_para(key_text, key_name, windsel, 1)
-            Call process_wind_model(key_text, 3)
+            para_value = "14"
+            process_replace_para(pj_text, key_name, para_value, 1)
+            Call process_wind_model(pj_text, 3)
             ' Run rows start at sheet row 11; the loop ends at the first row with an empty column 3.
             row_num = 11
             run_name = "run_name"
@@ -27,61 +26,61 @@ Module dlct9_iec_1
                 run_name = objBooks.Sheets("DLCT9").cells(row_num, 3).value
                 If run_name <> "" Then
                     key_name = "UBAR"
-                    windsel = objBooks.Sheets("DLCT9").cells(row_num, 4).value
-                    process_replace_para(key_text, key_name, windsel, key_text.IndexOf("MSTART WINDSEL"))
+                    para_value = objBooks.Sheets("DLCT9").cells(row_num, 4).value
+                    process_replace_para(pj_text, key_name, para_value, pj_text.IndexOf("MSTART WINDSEL"))
 
                     key_name = "TI"
                     ' The sheet holds turbulence in percent, e.g. 12 becomes 0.12.
-                    windsel = objBooks.Sheets("DLCT9").cells(row_num, 6).value / 100
-                    process_replace_para(key_text, key_name, windsel, key_text.IndexOf("MSTART WINDSEL"))
+                    para_value = objBooks.Sheets("DLCT9").cells(row_num, 6).value / 100
+                    process_replace_para(pj_text, key_name, para_value, pj_text.IndexOf("MSTART WINDSEL"))
 
                     key_name = "TI_V"
-                    windsel = objBooks.Sheets("DLCT9").cells(row_num, 7).value / 100
-                    process_replace_para(key_text, key_name, windsel, key_text.IndexOf("MSTART WINDSEL"))
+                    para_value = objBooks.Sheets("DLCT9").cells(row_num, 7).value / 100
+                    process_replace_para(pj_text, key_name, para_value, pj_text.IndexOf("MSTART WINDSEL"))
 
                     key_name = "TI_W"
-                    windsel = objBooks.Sheets("DLCT9").cells(row_num, 8).value / 100
-                    process_replace_para(key_text, key_name, windsel, key_text.IndexOf("MSTART WINDSEL"))
+                    para_value = objBooks.Sheets("DLCT9").cells(row_num, 8).value / 100
+                    process_replace_para(pj_text, key_name, para_value, pj_text.IndexOf("MSTART WINDSEL"))
 
                     key_name = "FLINC"
                     ' The sheet angle is scaled by a fixed factor, e.g. 10 gives about 0.17453.
-                    windsel = objBooks.Sheets("DLCT9").cells(row_num, 9).value * 0.01745327777777778
-                    process_replace_para(key_text, key_name, windsel, key_text.IndexOf("MSTART WINDSEL"))
+                    para_value = objBooks.Sheets("DLCT9").cells(row_num, 9).value * 0.01745327777777778
+                    process_replace_para(pj_text, key_name, para_value, pj_text.IndexOf("MSTART WINDSEL"))
 
                     key_name = "WDIR"
-                    windsel = objBooks.Sheets("DLCT9").cells(row_num, 10).value * 0.01745327777777778
-                    process_replace_para(key_text, key_name, windsel, key_text.IndexOf("MSTART WINDSEL"))
+                    para_value = objBooks.Sheets("DLCT9").cells(row_num, 10).value * 0.01745327777777778
+                    process_replace_para(pj_text, key_name, para_value, pj_text.IndexOf("MSTART WINDSEL"))
 
                     key_name = "WINDF"
                     ' The wind file is read from a folder named after the column 4 value.
-                    windsel = wind_go & "\DLCT\" & objBooks.Sheets("DLCT9").cells(row_num, 4).value & "\" & objBooks.Sheets("DLCT9").cells(row_num, 11).value & ".wnd"
-                    process_replace_para(key_text, key_name, windsel, key_text.IndexOf("MSTART WINDSEL"))
+                    para_value = wind_go & "\DLCT\" & objBooks.Sheets("DLCT9").cells(row_num, 4).value & "\" & objBooks.Sheets("DLCT9").cells(row_num, 11).value & ".wnd"
+                    process_replace_para(pj_text, key_name, para_value, pj_text.IndexOf("MSTART WINDSEL"))
 
                     key_name = "WSHEAR"
-                    windsel = objBooks.Sheets("DLCT9").cells(row_num, 12).value
-                    process_replace_para(key_text, key_name, windsel, key_text.IndexOf("MSTART WINDV"))
+                    para_value = objBooks.Sheets("DLCT9").cells(row_num, 12).value
+                    process_replace_para(pj_text, key_name, para_value, pj_text.IndexOf("MSTART WINDV"))
 
                     key_name = "OUTSTR"
-                    windsel = objBooks.Sheets("DLCT9").cells(row_num, 13).value
-                    process_replace_para(key_text, key_name, windsel, key_text.IndexOf("MSTART SIMCON"))
+                    para_value = objBooks.Sheets("DLCT9").cells(row_num, 13).value
+                    process_replace_para(pj_text, key_name, para_value, pj_text.IndexOf("MSTART SIMCON"))
 
                     key_name = "ENDT"
-                    windsel = objBooks.Sheets("DLCT9").cells(row_num, 14).value
-                    process_replace_para(key_text, key_name, windsel, key_text.IndexOf("MSTART SIMCON"))
+                    para_value = objBooks.Sheets("DLCT9").cells(row_num, 14).value
+                    process_replace_para(pj_text, key_name, para_value, pj_text.IndexOf("MSTART SIMCON"))
 
                     System.IO.Directory.CreateDirectory(out_go & "\run\DLCT9\" & run_name)
                     ' WriteAllText overwrites an existing file, so a repeated run name keeps only its
                     ' last row.
-                    System.IO.File.WriteAllText(out_go & "\run\DLCT9\" & run_name & "\" & run_name & ".$PJ", key_text)
+                    System.IO.File.WriteAllText(out_go & "\run\DLCT9\" & run_name & "\" & run_name & ".$PJ", pj_text)
                 End If
                 row_num = row_num + 1
             Loop
         Finally
             ' Stops Excel prompting on Quit.
-            myCls.DisplayAlerts = False
-            myCls.Quit()
-            Runtime.InteropServices.Marshal.ReleaseComObject(myCls)
-            myCls = Nothing
+            excel_app.DisplayAlerts = False
+            excel_app.Quit()
+            Runtime.InteropServices.Marshal.ReleaseComObject(excel_app)
+            excel_app = Nothing
             objBooks = Nothing
             objSheet = Nothing
             GC.Collect()
