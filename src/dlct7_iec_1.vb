@@ -6,7 +6,7 @@ Module dlct7_iec_1
         ' is put back at the end.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
         Dim objTemplate As String
-        Dim objTemplate_c As String
+        Dim run_name As String
         Dim objTemplate_replace_string As String
         Dim objTemplate_replace_keyword As String
         Dim objTemplate_replace_value As String
@@ -37,17 +37,17 @@ Module dlct7_iec_1
 
             'process rund name from excel data
             q = 11
-            objTemplate_c = "run_name"
+            run_name = "run_name"
 
             ' The seed value only gets the loop started. Rows are read from row 11 down, and the first
             ' row with an empty run name (column 3) ends the loop.
-            Do While objTemplate_c <> ""
+            Do While run_name <> ""
 
-                objTemplate_c = xlWorkBook.Sheets("DLCT7").cells(q, 3).value
+                run_name = xlWorkBook.Sheets("DLCT7").cells(q, 3).value
                 ' Each row starts from a fresh copy of the base text, so values from the previous run
                 ' never carry over.
                 objTemplate_replace_string = objTemplate
-                If objTemplate_c <> "" Then
+                If run_name <> "" Then
 
                     objTemplate_replace_keyword = "WSSTRT"
                     objTemplate_replace_value = xlWorkBook.Sheets("DLCT7").cells(q, 4).value
@@ -121,8 +121,8 @@ Module dlct7_iec_1
 
                     ' A run name that appears twice writes to the same folder. The later row's file
                     ' replaces the earlier one.
-                    System.IO.Directory.CreateDirectory(out_go & "\run\DLCT7\" & objTemplate_c)
-                    IO.File.WriteAllText(out_go & "\run\DLCT7\" & objTemplate_c & "\" & objTemplate_c & ".$PJ", objTemplate_replace_string)
+                    System.IO.Directory.CreateDirectory(out_go & "\run\DLCT7\" & run_name)
+                    IO.File.WriteAllText(out_go & "\run\DLCT7\" & run_name & "\" & run_name & ".$PJ", objTemplate_replace_string)
                 End If
             q = q + 1
 
