@@ -1,4 +1,3 @@
-Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Interop.Excel
 Module dlc63_iec_1
@@ -10,15 +9,15 @@ Module dlc63_iec_1
             Excel.Visible = False
             Dim Workbook As Excel.Workbook = Excel.Workbooks.Open(excel_go)
             Dim insheet As Excel.Worksheet = Workbook.Sheets("DLC63")
-            Dim para_in, para_out, para_in_load, para_out_load, run_name, aa, bb, cc As String
-            Dim para_file_pj, para_file_in As String
+            Dim para_in, para_out, para_in_load, para_out_load, run_name, aa, bb As String
+            Dim in_path As String
             Dim row As Integer
             para_in = IO.File.ReadAllText(pj_go)
             para_out = para_in
             ' The companion input file sits beside the project file: the last three characters are
             ' replaced by "IN", e.g. "case.$PJ" becomes "case.IN".
-            para_file_pj = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
-            para_in_load = IO.File.ReadAllText(para_file_pj)
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
+            para_in_load = IO.File.ReadAllText(in_path)
             para_out_load = para_in_load
             aa = "CALCULATION"
             bb = "14"
