@@ -18,7 +18,7 @@ Module dlc81c_iec_1
             Dim xlSH As Excel.Worksheet = xlWB.Sheets("DLC81c")
 
             Dim read_text_in, read_text_pj, write_text_in, write_text_pj As String
-            Dim path_in, path_pj, old_o As String
+            Dim path_in, old_o As String
             read_text_pj = System.IO.File.ReadAllText(pj_go)
             write_text_pj = read_text_pj
             ' Drops the last three characters and appends "IN", e.g. "C:\a\b.$PJ" becomes "C:\a\b.IN",

@@ -7,7 +7,7 @@ Module dlct8_iec_1
         ' separator; the caller's culture is restored at the end, even if something throws.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
-        Dim run_name, pj_content, pj_tag, pj_new, para_tag, para_new, wind_model_num As String
+        Dim run_name, pj_new, para_tag, para_new, wind_model_num As String
         Dim rowid As Integer
 
         Dim xlApp As Excel.Application
@@ -19,11 +19,10 @@ Module dlct8_iec_1
             xlApp.Visible = False
             xlBook = xlApp.Workbooks.Open(excel_go)
             xlSheet = xlBook.Sheets("DLCT8")
-            pj_content = System.IO.File.ReadAllText(pj_go)
+            pj_new = System.IO.File.ReadAllText(pj_go)
 
             ' One text is edited for every row, so each row overwrites the previous row's values
             ' before being saved.
-            pj_new = pj_content
 
             para_tag = "CALCULATION"
             para_new = "14"
