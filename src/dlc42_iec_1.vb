@@ -7,7 +7,7 @@ Module dlc42_iec_1
     ''' .IN file beside it. Run names come from column 3, beginning at row 11.
     ''' </summary>
     Public Sub process_dlc42_iec_1(pj_go As String, excel_go As String, wind_go As String, out_go As String)
-        Dim strAppCultureInfo As System.Globalization.CultureInfo = _
+        Dim old_culture As System.Globalization.CultureInfo = _
         System.Threading.Thread.CurrentThread.CurrentCulture()
         ' Number-to-string conversions below follow the current culture, so en-US makes them use
         ' "." as the decimal mark. The caller's culture is restored at the end.
@@ -22,7 +22,7 @@ Module dlc42_iec_1
         Dim row_r As Integer
 
 
-        Dim pj_ini, pj_in As String
+        Dim in_path As String
         Dim pj_data, in_data As String
         Dim name_para, value_para As String
 
@@ -38,12 +38,11 @@ Module dlc42_iec_1
 
             ' EXTRACT PJ PARAMETERS AND VALUES '
 
-            pj_ini = File.ReadAllText(pj_go)
-            pj_data = pj_ini
+            pj_data = File.ReadAllText(pj_go)
 
             'READ THE IN FILE'
-            pj_in = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
-            in_data = File.ReadAllText(pj_in)
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
+            in_data = File.ReadAllText(in_path)
 
             'write calculation
             name_para = "CALCULATION"
@@ -55,7 +54,7 @@ Module dlc42_iec_1
 
             'wind model and nstop
             Dim wind_model As String
-            wind_model = CStr(3)
+            wind_model = 3
             Call process_wind_model(pj_data, wind_model)
             Call process_wind_model_in(in_data, wind_model)
             Call process_nstop_model(pj_data)
@@ -115,11 +114,9 @@ Module dlc42_iec_1
                     Call process_replace_para(in_data, name_para, value_para, in_data.IndexOf("MSTART WINDSEL"))
 
                     name_para = "WINDF"
-                    Dim model As String
-                    model = wind_go + "\DLC13(21_22_24_51)\"
                     ' The wind speed in column 4 also names the subfolder, giving
                     ' wind_go\DLC13(21_22_24_51)\<ubar>\<column 11>.wnd.
-                    value_para = model & objWB.Sheets("DLC42").cells(row_r, 4).value & "\" & _
+                    value_para = wind_go + "\DLC13(21_22_24_51)\" & objWB.Sheets("DLC42").cells(row_r, 4).value & "\" & _
                         objWB.Sheets("DLC42").cells(row_r, 11).value & ".wnd"
                     Call process_replace_para(pj_data, name_para, value_para, pj_data.IndexOf("MSTART WINDSEL"))
                     Call process_replace_para(in_data, name_para, value_para, in_data.IndexOf("MSTART WINDSEL"))
@@ -168,7 +165,7 @@ Module dlc42_iec_1
             System.Runtime.InteropServices.Marshal.ReleaseComObject(objXL)
             GC.Collect()
             System.Threading.Thread.CurrentThread.CurrentCulture = _
-                strAppCultureInfo
+                old_culture
         End Try
 
     End Sub
