@@ -7,11 +7,10 @@ Module dlc42_iec_1_swt
         ' machine's locale.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
-        Dim pj_txt As String
-        Dim para_value_c As String
+        Dim run_name As String
         Dim pj_txt_c As String
         Dim para_name, para_value As String
-        Dim tmp_str As String
+        Dim wind_model As String
         Dim dlc_cnt As Integer
         Dim xl_app As Excel.Application = CreateObject("Excel.Application")
         Dim xl_wb As Excel.Workbook
@@ -21,25 +20,24 @@ Module dlc42_iec_1_swt
             xl_app.Visible = False
             xl_wb = xl_app.Workbooks.Open(excel_go)
             xl_ws = xl_wb.Sheets("DLC42")
-            pj_txt = IO.File.ReadAllText(pj_go)
-            pj_txt_c = pj_txt
+            pj_txt_c = IO.File.ReadAllText(pj_go)
 
             para_name = "CALCULATION"
             para_value = "10"
             process_replace_para(pj_txt_c, para_name, para_value, 1)
 
-            tmp_str = 3
-            process_wind_model(pj_txt_c, tmp_str)
+            wind_model = 3
+            process_wind_model(pj_txt_c, wind_model)
 
             dlc_cnt = 11
-            para_value_c = "run_name"
+            run_name = "run_name"
 
             ' Rows are read from row 11 down and the loop stops at the first row with an empty column
             ' C. The start value only makes the first check pass.
-            Do Until para_value_c = ""
-                para_value_c = xl_wb.Sheets("DLC42").cells(dlc_cnt, 3).value
+            Do Until run_name = ""
+                run_name = xl_wb.Sheets("DLC42").cells(dlc_cnt, 3).value
 
-                If para_value_c <> "" Then
+                If run_name <> "" Then
                     para_name = "UBAR"
                     para_value = xl_wb.Sheets("DLC42").cells(dlc_cnt, 4).value
                     ' Each search starts at its section marker, so a same-named key in another section
@@ -96,8 +94,8 @@ Module dlc42_iec_1_swt
 
                     ' Column C is the run name and names both the folder and the file. An existing
                     ' folder is reused and an existing file is overwritten.
-                    IO.Directory.CreateDirectory(out_go & "\run\DLC42\" & para_value_c)
-                    IO.File.WriteAllText(out_go & "\run\DLC42\" & para_value_c & "\" & para_value_c & ".$PJ", pj_txt_c)
+                    IO.Directory.CreateDirectory(out_go & "\run\DLC42\" & run_name)
+                    IO.File.WriteAllText(out_go & "\run\DLC42\" & run_name & "\" & run_name & ".$PJ", pj_txt_c)
 
                 End If
                     dlc_cnt = dlc_cnt + 1
