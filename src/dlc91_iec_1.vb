@@ -9,12 +9,9 @@ Module dlc91_iec_1
 
         Dim l As Integer
 
-        Dim tim As String
-        Dim tim2 As String
-
-        Dim dff As String
-        Dim dff2 As String
-        Dim dff2_file As String
+        Dim pj_text As String
+        Dim in_text As String
+        Dim in_path As String
 
         Dim para As String
         Dim value As String
@@ -32,25 +29,23 @@ Module dlc91_iec_1
             sheet = book.Sheets("DLC91")
 
             'copy for out main
-            tim = System.IO.File.ReadAllText(pj_go)
-            dff = tim
+            pj_text = System.IO.File.ReadAllText(pj_go)
             'copy for DTbladed.IN
-            dff2_file = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
-            tim2 = System.IO.File.ReadAllText(dff2_file)
-            dff2 = tim2
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
+            in_text = System.IO.File.ReadAllText(in_path)
 
             para = "CALCULATION"
             value = 10
-            process_replace_para(dff, para, value, 1)
+            process_replace_para(pj_text, para, value, 1)
 
             para = "CALCN"
             value = 10
-            process_replace_para(dff2, para, value, 1)
+            process_replace_para(in_text, para, value, 1)
 
             w_mod = 3
 
-            process_wind_model(dff, w_mod)
-            process_wind_model_in(dff2, w_mod)
+            process_wind_model(pj_text, w_mod)
+            process_wind_model_in(in_text, w_mod)
 
             ' Data starts at spreadsheet row 11. The loop stops at the first row whose run name in
             ' column 3 is blank.
@@ -65,67 +60,67 @@ Module dlc91_iec_1
                     value = book.Sheets("DLC91").cells(l, 4).value
                     ' Searching from the section marker picks this section's parameter, not a
                     ' parameter of the same name elsewhere in the file.
-                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
-                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(pj_text, para, value, pj_text.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(in_text, para, value, in_text.IndexOf("MSTART WINDSEL"))
 
                     para = "TI"
                     ' The sheet holds percent, and the file takes a fraction, e.g. 16 becomes 0.16.
                     value = book.Sheets("DLC91").cells(l, 6).value / 100
-                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
-                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(pj_text, para, value, pj_text.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(in_text, para, value, in_text.IndexOf("MSTART WINDSEL"))
 
                     para = "TI_V"
                     value = book.Sheets("DLC91").cells(l, 7).value / 100
-                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
-                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(pj_text, para, value, pj_text.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(in_text, para, value, in_text.IndexOf("MSTART WINDSEL"))
 
                     para = "TI_W"
                     value = book.Sheets("DLC91").cells(l, 8).value / 100
-                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
-                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(pj_text, para, value, pj_text.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(in_text, para, value, in_text.IndexOf("MSTART WINDSEL"))
 
                     para = "FLINC"
                     ' Degrees to radians, e.g. 8 * (3.14159 / 180) ≈ 0.1396.
                     value = book.Sheets("DLC91").cells(l, 9).value * (3.14159 / 180)
-                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
-                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(pj_text, para, value, pj_text.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(in_text, para, value, in_text.IndexOf("MSTART WINDSEL"))
 
                     para = "WDIR"
                     value = book.Sheets("DLC91").cells(l, 10).value * (3.14159 / 180)
-                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
-                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(pj_text, para, value, pj_text.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(in_text, para, value, in_text.IndexOf("MSTART WINDSEL"))
 
                     para = "WINDF"
                     ' The wind file sits in a folder named after the wind speed in column 4, e.g.
                     ' wind_go\DLC12(91_95)\11\seed1.wnd.
                     value = wind_go & "\DLC12(91_95)\" & book.Sheets("DLC91").cells(l, 4).value & "\" & book.Sheets("DLC91").cells(l, 11).value & ".wnd"
-                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDSEL"))
-                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(pj_text, para, value, pj_text.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(in_text, para, value, in_text.IndexOf("MSTART WINDSEL"))
 
                     para = "WSHEAR"
                     value = book.Sheets("DLC91").cells(l, 12).value
-                    process_replace_para(dff, para, value, dff.IndexOf("MSTART WINDV"))
-                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART WINDV"))
+                    process_replace_para(pj_text, para, value, pj_text.IndexOf("MSTART WINDV"))
+                    process_replace_para(in_text, para, value, in_text.IndexOf("MSTART WINDV"))
 
                     para = "OUTSTR"
                     value = book.Sheets("DLC91").cells(l, 13).value
-                    process_replace_para(dff, para, value, dff.IndexOf("MSTART SIMCON"))
-                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART SIMCON"))
+                    process_replace_para(pj_text, para, value, pj_text.IndexOf("MSTART SIMCON"))
+                    process_replace_para(in_text, para, value, in_text.IndexOf("MSTART SIMCON"))
 
                     para = "ENDT"
                     value = book.Sheets("DLC91").cells(l, 14).value
-                    process_replace_para(dff, para, value, dff.IndexOf("MSTART SIMCON"))
-                    process_replace_para(dff2, para, value, dff2.IndexOf("MSTART SIMCON"))
+                    process_replace_para(pj_text, para, value, pj_text.IndexOf("MSTART SIMCON"))
+                    process_replace_para(in_text, para, value, in_text.IndexOf("MSTART SIMCON"))
 
                     ' PATH and RUNNAME are set only in the input file.
-                    process_replace_para(dff2, "PATH", out_go & "\run\DLC91\" & run_name, 1)
-                    process_replace_para(dff2, "RUNNAME", run_name, 1)
+                    process_replace_para(in_text, "PATH", out_go & "\run\DLC91\" & run_name, 1)
+                    process_replace_para(in_text, "RUNNAME", run_name, 1)
 
                     System.IO.Directory.CreateDirectory(out_go & "\run\DLC91\" & run_name)
 
                     ' An existing run folder's files are overwritten.
-                    System.IO.File.WriteAllText(out_go & "\run\DLC91\" & run_name & "\" & run_name & ".$PJ", dff)
-                    System.IO.File.WriteAllText(out_go & "\run\DLC91\" & run_name & "\" & "dtbladed.IN", dff2)
+                    System.IO.File.WriteAllText(out_go & "\run\DLC91\" & run_name & "\" & run_name & ".$PJ", pj_text)
+                    System.IO.File.WriteAllText(out_go & "\run\DLC91\" & run_name & "\" & "dtbladed.IN", in_text)
                 End If
                 l = l + 1
             End While
