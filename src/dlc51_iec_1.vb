@@ -1,14 +1,12 @@
 Module dlc51_iec_1
     Sub process_dlc51_iec_1(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
         'separator set
-        Dim oldAuCult As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
+        Dim old_culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         ' Numbers written into the files must use "." as the decimal separator, so en-US is
         ' applied here and the old culture is put back at the end.
-        Dim newAuCult As New System.Globalization.CultureInfo("en-US")
-        System.Threading.Thread.CurrentThread.CurrentCulture = newAuCult
+        System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
         'VAR SET
-        Dim proj_f As String
         Dim proj_f_in As String
 
         Dim excel_app As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application")
@@ -25,8 +23,7 @@ Module dlc51_iec_1
             Dim per_i As Integer
 
             'READ INITIAL PROJECT FILE
-            proj_f = System.IO.File.ReadAllText(pj_go)
-            per_f_new = proj_f
+            per_f_new = System.IO.File.ReadAllText(pj_go)
             ' The input file sits next to the project file, with the last three characters swapped for
             ' "IN": "case.$PJ" gives "case.IN".
             proj_f_in = System.IO.File.ReadAllText(pj_go.Substring(0, Len(pj_go) - 3) & "IN")
@@ -51,8 +48,6 @@ Module dlc51_iec_1
             'START FOR EACH SIMULATION
             per_i = 11
             run_name = "run_name"
-            per_f = per_f_new
-            proj_f_in = per_f_new_in 'IN
             ' Runs start at row 11 and stop at the first row whose column 3 is empty. An empty cell
             ' gives Nothing, which VB treats as equal to "".
             Do While run_name <> ""
@@ -167,7 +162,7 @@ Module dlc51_iec_1
             GC.Collect()
 
             'set back separator
-            System.Threading.Thread.CurrentThread.CurrentCulture = oldAuCult
+            System.Threading.Thread.CurrentThread.CurrentCulture = old_culture
         End Try
     End Sub
 End Module
