@@ -29,11 +29,11 @@ Module DLC71a_iec_1
 
             Proj_models = System.IO.File.ReadAllText(pj_go)
             old_name = Proj_models
-            Dim Proj_models_in_before As String
+            Dim in_path As String
             ' The input file path swaps the last three characters of the project path for "IN", so
             ' "base.$PJ" becomes "base.IN".
-            Proj_models_in_before = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
-            Proj_models_in = System.IO.File.ReadAllText(Proj_models_in_before)
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
+            Proj_models_in = System.IO.File.ReadAllText(in_path)
             old_name_in = Proj_models_in
 
             line_proj_in = "CALCULATION"
