@@ -12,15 +12,13 @@ Module dlc97_iec_1
             Dim excel_init As Microsoft.Office.Interop.Excel.Workbook = excelapp.Workbooks.Open(excel_go)
             Dim excel_ws As Microsoft.Office.Interop.Excel.Worksheet = excel_init.Sheets("DLC97")
 
-            Dim openfile_pj_go As String = System.IO.File.ReadAllText(pj_go)
             ' One buffer is reused for every row, so each row overwrites the same parameters in place.
             ' Any value a row does not set keeps what the previous row wrote.
-            Dim writefile_pj As String = openfile_pj_go
+            Dim writefile_pj As String = System.IO.File.ReadAllText(pj_go)
             ' Swaps the last three characters of the project path for "IN", so "x.$PJ" becomes "x.IN".
             ' This assumes a three-character extension.
             Dim IN_go As String = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
-            Dim openfile_IN_go As String = System.IO.File.ReadAllText(IN_go)
-            Dim writefile_IN As String = openfile_IN_go
+            Dim writefile_IN As String = System.IO.File.ReadAllText(IN_go)
             Dim paraname As String
             Dim paravalue As String
             paraname = "CALCULATION" : paravalue = "14"
@@ -28,9 +26,9 @@ Module dlc97_iec_1
             paraname = "CALCN" : paravalue = "14"
             dlc_p.process_replace_para(writefile_IN, paraname, paravalue, 1)
 
-            Dim model_choi As String = 1
-            dlc_p.process_wind_model(writefile_pj, model_choi)
-            dlc_p.process_wind_model_in(writefile_IN, model_choi)
+            Dim wind_model As String = 1
+            dlc_p.process_wind_model(writefile_pj, wind_model)
+            dlc_p.process_wind_model_in(writefile_IN, wind_model)
 
             dlc_p.process_seismic(writefile_pj)
             dlc_p.process_seismic_in(writefile_IN)
