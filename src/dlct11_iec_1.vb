@@ -9,8 +9,8 @@ Module dlct11_iec_1
         ' the old culture is restored at the end.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
-        Dim b As String, cell_value As String, my_str As String
-        Dim a As String, para_extra As String
+        Dim cell_value As String, my_str As String
+        Dim wind_model As String, para_extra As String
         Dim run_name As String
 
         ' open Excel
@@ -24,20 +24,19 @@ Module dlct11_iec_1
             sheet = book.Sheets("DLCT11")
 
             'open pj
-            b = System.IO.File.ReadAllText(pj_go)
+            my_str = System.IO.File.ReadAllText(pj_go)
 
 
             ' One buffer serves all rows, so each row overwrites the previous row's values and unset
             ' parameters keep template values.
-            my_str = b
             cell_value = "CALCULATION"
             para_extra = "14"
             process_replace_para(my_str, cell_value, para_extra, 1)
 
 
             'wind model
-            a = 3
-            process_wind_model(my_str, a)
+            wind_model = 3
+            process_wind_model(my_str, wind_model)
 
             Dim k As Integer = 11
 

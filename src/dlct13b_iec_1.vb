@@ -11,7 +11,7 @@ Module dlct13b_iec_1
         ' previous culture is restored at the end.
         Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
 
-        Dim run_name, para_t, para_c, para_f, para_a As String
+        Dim run_name, para_t, para_c, para_f, wind_model As String
         Dim para_n As Integer
 
         Dim app As Excel.Application = CreateObject("Excel.Application")
@@ -22,17 +22,16 @@ Module dlct13b_iec_1
 
             wb = app.Workbooks.Open(excel_go)
             sheet = wb.Sheets("DLCT13b")
-            Dim para As String = System.IO.File.ReadAllText(pj_go)
+            para_t = System.IO.File.ReadAllText(pj_go)
 
             ' para_t is never reset inside the loop, so each run starts from the previous run's text,
             ' not from the raw template.
-            para_t = para
             para_c = "CALCULATION"
             para_f = "14"
             Call process_replace_para(para_t, para_c, para_f, 1)
 
-            para_a = 4
-            Call process_wind_model(para_t, para_a)
+            wind_model = 4
+            Call process_wind_model(para_t, wind_model)
 
             para_n = 11
             run_name = "run_name"
