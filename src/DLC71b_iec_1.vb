@@ -83,12 +83,9 @@ Module DLC71b_iec_1
                 call process_replace_para(out_pj, cell_name, new_para_s,  out_pj.IndexOf("MSTART WINDSEL"))
                 call process_replace_para(out_pj_in, cell_name, new_para_s,  out_pj_in.IndexOf("MSTART WINDSEL"))
                 cell_name = "WINDF"
-                Dim subfolder As String
-                subfolder = wind_go & "\DLC63(71_82)\"
                 ' The wind folder is named after the column 4 wind speed, which is the same value
                 ' written to UBAR.
-                Dim wind_folder As Object = subfolder & my_book.Sheets("DLC71b").cells(rownumber, 4).value & "\"
-                new_para_s = wind_folder & my_book.Sheets("DLC71b").cells(rownumber, 11).value & ".wnd"
+                new_para_s = wind_go & "\DLC63(71_82)\" & my_book.Sheets("DLC71b").cells(rownumber, 4).value & "\" & my_book.Sheets("DLC71b").cells(rownumber, 11).value & ".wnd"
                 call process_replace_para(out_pj, cell_name, new_para_s,  out_pj.IndexOf("MSTART WINDSEL"))
                 call process_replace_para(out_pj_in, cell_name, new_para_s,  out_pj_in.IndexOf("MSTART WINDSEL"))
                 cell_name = "WSHEAR"

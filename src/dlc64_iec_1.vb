@@ -6,7 +6,6 @@ Module dlc64_iec_1
     ''' to out_go\run\DLC64\&lt;run name&gt;.
     ''' </summary>
     Public Sub process_dlc64_iec_1(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
-        Dim temp_string As String
         Dim row As Integer
         Dim run_name As String
 
@@ -139,9 +138,8 @@ Module dlc64_iec_1
                         process_replace_para(INPUT_C, name1, info1, INPUT_C.IndexOf("MSTART SIMCON"))
 
                         'change processed path for bladed
-                        temp_string = out_go & "\run\DLC64\" & run_name
                         ' Only the input file gets the run folder path and run name.
-                        process_replace_para(INPUT_C, "PATH", temp_string, 1)
+                        process_replace_para(INPUT_C, "PATH", out_go & "\run\DLC64\" & run_name, 1)
 
                         process_replace_para(INPUT_C, "RUNNAME", run_name, 1)
                         System.IO.Directory.CreateDirectory(out_go & "\run\DLC64\" & run_name)
