@@ -8,7 +8,7 @@ Module dlc82b_iec_1
         ' decimal separator. The old culture is put back at the end.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
-        Dim new_text_PJ, new_text_IN, old_text_PJ, old_text_IN As String
+        Dim new_text_PJ, new_text_IN As String
         Dim para_name, para_value, run_name As String
         Dim para_wind_model As String
         Dim i_row As Integer
@@ -19,14 +19,12 @@ Module dlc82b_iec_1
             Dim myWB As Excel.Workbook = myApp.Workbooks.Open(excel_go)
             Dim myWS As Excel.Worksheet = myWB.Sheets("DLC82b")
 
-            old_text_PJ = System.IO.File.ReadAllText(pj_go)
+            new_text_PJ = System.IO.File.ReadAllText(pj_go)
             ' The working texts are never reset between rows. Each row overwrites the same parameters,
             ' so anything a row does not set keeps the value from the row before.
-            new_text_PJ = old_text_PJ
             ' Dropping the last three characters and adding "IN" turns "case.$PJ" into "case.IN".
             Dim in_path As String = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
-            old_text_IN = System.IO.File.ReadAllText(in_path)
-            new_text_IN = old_text_IN
+            new_text_IN = System.IO.File.ReadAllText(in_path)
 
             para_name = "CALCULATION"
             para_value = "15"

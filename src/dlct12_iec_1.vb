@@ -10,7 +10,7 @@ Module dlct12_iec_1
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
 
-        Dim pj As String, run_name As String, pj_box As String, ans1 As String, ans2 As String
+        Dim run_name As String, pj_box As String, ans1 As String, ans2 As String
         Dim xl_line As Integer
 
         Dim objApp_xl As Microsoft.Office.Interop.Excel.Application = CType(CreateObject("Excel.Application"), Microsoft.Office.Interop.Excel.Application)
@@ -24,8 +24,7 @@ Module dlct12_iec_1
             objSheet_xl = objBook_xl.Sheets("DLCT12")
 
 
-            pj = System.IO.File.ReadAllText(pj_go)
-            pj_box = pj
+            pj_box = System.IO.File.ReadAllText(pj_go)
 
             'Default spectrum parameters
             ans1 = "CALCULATION"

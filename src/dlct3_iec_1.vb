@@ -7,7 +7,7 @@ Module dlct3_iec_1
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US") 'to avoid regional setting case: 1.33->1,33
 
 
-        Dim pj_original, run_name, pj_content, para_name, para_value As String
+        Dim run_name, pj_content, para_name, para_value As String
         Dim i_row As Integer
 
         Dim xlApp As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application")
@@ -18,8 +18,7 @@ Module dlct3_iec_1
             xlWb = xlApp.Workbooks.Open(excel_go)
             xlSheet = xlWb.Sheets("DLCT3")
 
-            pj_original = System.IO.File.ReadAllText(pj_go)
-            pj_content = pj_original
+            pj_content = System.IO.File.ReadAllText(pj_go)
 
 
             para_name = "CALCULATION"

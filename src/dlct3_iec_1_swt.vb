@@ -8,7 +8,7 @@ Module dlct3_iec_1_swt
         ' "." as the decimal separator in the written parameters.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
-        Dim t, cell_c, t_out, para, P_value, windmodel As String
+        Dim cell_c, t_out, para, P_value, windmodel As String
         Dim cell_r As Integer
 
         Dim xlapp As Excel.Application = CreateObject("Excel.Application")
@@ -20,11 +20,10 @@ Module dlct3_iec_1_swt
 
             xwksht = xlapp.Sheets("DLCT3")
 
-            t = System.IO.File.ReadAllText(pj_go)
+            t_out = System.IO.File.ReadAllText(pj_go)
 
             ' The same text is edited for every row rather than restarting from the template. Each row
             ' overwrites all the parameters below.
-            t_out = t
 
             para = "CALCULATION"
             P_value = "10"

@@ -4,8 +4,7 @@ Module dlct4_iec_1
         ' culture, so en-US is set here to force a point. The caller's culture is restored at the
         ' end.
         Dim old_culture As Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
-        Dim new_culture As Globalization.CultureInfo = New Globalization.CultureInfo("en-US")
-        System.Threading.Thread.CurrentThread.CurrentCulture = new_culture
+        System.Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
 
         Dim run_name As String
         Dim i As Integer
@@ -19,11 +18,10 @@ Module dlct4_iec_1
             objworkbook = objexc.Workbooks.Open(excel_go)
             objwsL = objworkbook.Sheets("DLCT4")
 
-            Dim pj As String = IO.File.ReadAllText(pj_go)
+            Dim pj_mod As String = IO.File.ReadAllText(pj_go)
 
             ' pj_mod is never reset per row, so each run starts from the previous run's edits. Every
             ' key below is rewritten on every row.
-            Dim pj_mod As String = pj
 
             Dim key, key_val As String
 

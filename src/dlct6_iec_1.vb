@@ -9,7 +9,6 @@ Module dlct6_iec_1
         ' culture is. The saved culture is restored at the end.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
-        Dim text_p As String
         Dim E_run_name As String
         Dim ins_p As String
         Dim name_p As String
@@ -25,11 +24,10 @@ Module dlct6_iec_1
             objBook = objExcel.Workbooks.Open(excel_go)
             objSheet_P = objBook.Sheets("DLCT6")
 
-            text_p = System.IO.File.ReadAllText(pj_go)
+            ins_p = System.IO.File.ReadAllText(pj_go)
 
             ' A single working copy carries across all rows. Each row overwrites the same parameters,
             ' so a run file also holds the settings applied before the loop.
-            ins_p = text_p
 
             name_p = "CALCULATION"
             sub_p = "14"
