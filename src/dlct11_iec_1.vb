@@ -9,8 +9,8 @@ Module dlct11_iec_1
         ' the old culture is restored at the end.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
-        Dim cell_value As String, my_str As String
-        Dim wind_model As String, para_extra As String
+        Dim para_name As String, my_str As String
+        Dim wind_model As String, para_value As String
         Dim run_name As String
 
         ' open Excel
@@ -29,9 +29,9 @@ Module dlct11_iec_1
 
             ' One buffer serves all rows, so each row overwrites the previous row's values and unset
             ' parameters keep template values.
-            cell_value = "CALCULATION"
-            para_extra = "14"
-            process_replace_para(my_str, cell_value, para_extra, 1)
+            para_name = "CALCULATION"
+            para_value = "14"
+            process_replace_para(my_str, para_name, para_value, 1)
 
 
             'wind model
@@ -52,51 +52,51 @@ Module dlct11_iec_1
                 If run_name <> "" Then
 
 
-                    cell_value = "UBAR"
-                    para_extra = book.Sheets("DLCT11").cells(k, 4).value
-                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+                    para_name = "UBAR"
+                    para_value = book.Sheets("DLCT11").cells(k, 4).value
+                    process_replace_para(my_str, para_name, para_value, my_str.IndexOf("MSTART WINDSEL"))
 
 
-                    cell_value = "TI"
+                    para_name = "TI"
                     ' Turns a percent into a fraction, e.g. 16 becomes 0.16.
-                    para_extra = book.Sheets("DLCT11").cells(k, 6).value / 100
-                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+                    para_value = book.Sheets("DLCT11").cells(k, 6).value / 100
+                    process_replace_para(my_str, para_name, para_value, my_str.IndexOf("MSTART WINDSEL"))
 
-                    cell_value = "TI_V"
-                    para_extra = book.Sheets("DLCT11").cells(k, 7).value / 100
-                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+                    para_name = "TI_V"
+                    para_value = book.Sheets("DLCT11").cells(k, 7).value / 100
+                    process_replace_para(my_str, para_name, para_value, my_str.IndexOf("MSTART WINDSEL"))
 
-                    cell_value = "TI_W"
-                    para_extra = book.Sheets("DLCT11").cells(k, 8).value / 100
-                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+                    para_name = "TI_W"
+                    para_value = book.Sheets("DLCT11").cells(k, 8).value / 100
+                    process_replace_para(my_str, para_name, para_value, my_str.IndexOf("MSTART WINDSEL"))
 
 
-                    cell_value = "FLINC"
+                    para_name = "FLINC"
                     ' Scales the sheet value by this factor, e.g. 8 gives about 0.1396.
-                    para_extra = book.Sheets("DLCT11").cells(k, 9).value * 0.01745327777777778
-                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+                    para_value = book.Sheets("DLCT11").cells(k, 9).value * 0.01745327777777778
+                    process_replace_para(my_str, para_name, para_value, my_str.IndexOf("MSTART WINDSEL"))
 
-                    cell_value = "WDIR"
-                    para_extra = book.Sheets("DLCT11").cells(k, 10).value * 0.01745327777777778
-                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+                    para_name = "WDIR"
+                    para_value = book.Sheets("DLCT11").cells(k, 10).value * 0.01745327777777778
+                    process_replace_para(my_str, para_name, para_value, my_str.IndexOf("MSTART WINDSEL"))
 
-                    cell_value = "WINDF"
+                    para_name = "WINDF"
                     ' Example: speed 12 and name s1 give W\DLCT\12\s1.wnd under wind_go W.
-                    para_extra = wind_go & "\DLCT\" & book.Sheets("DLCT11").cells(k, 4).value & "\" & book.Sheets("DLCT11").cells(k, 11).value & ".wnd"
-                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDSEL"))
+                    para_value = wind_go & "\DLCT\" & book.Sheets("DLCT11").cells(k, 4).value & "\" & book.Sheets("DLCT11").cells(k, 11).value & ".wnd"
+                    process_replace_para(my_str, para_name, para_value, my_str.IndexOf("MSTART WINDSEL"))
 
-                    cell_value = "WSHEAR"
-                    para_extra = book.Sheets("DLCT11").cells(k, 12).value
-                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART WINDV"))
+                    para_name = "WSHEAR"
+                    para_value = book.Sheets("DLCT11").cells(k, 12).value
+                    process_replace_para(my_str, para_name, para_value, my_str.IndexOf("MSTART WINDV"))
 
-                    cell_value = "OUTSTR"
-                    para_extra = book.Sheets("DLCT11").cells(k, 13).value
-                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART SIMCON"))
+                    para_name = "OUTSTR"
+                    para_value = book.Sheets("DLCT11").cells(k, 13).value
+                    process_replace_para(my_str, para_name, para_value, my_str.IndexOf("MSTART SIMCON"))
 
 
-                    cell_value = "ENDT"
-                    para_extra = book.Sheets("DLCT11").cells(k, 14).value
-                    process_replace_para(my_str, cell_value, para_extra, my_str.IndexOf("MSTART SIMCON"))
+                    para_name = "ENDT"
+                    para_value = book.Sheets("DLCT11").cells(k, 14).value
+                    process_replace_para(my_str, para_name, para_value, my_str.IndexOf("MSTART SIMCON"))
 
 
                     IO.Directory.CreateDirectory(out_go & "\run\DLCT11\" & run_name)
