@@ -22,7 +22,7 @@ Public Class DLC_generator
     End Sub
 
     Private Sub rbtn_arb_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtn_arb.CheckedChanged
-        process_rbtn_abr(rbtn_arb, g_power, g_idling, g_parked, g_typhoon)
+        process_rbtn_arb(rbtn_arb, g_power, g_idling, g_parked, g_typhoon)
     End Sub
 
 

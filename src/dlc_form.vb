@@ -59,7 +59,7 @@ Module dlc_form
         g_s.Enabled = options
         rbtn_arb.Checked = True
         rbtn_typhoon.Enabled = options
-        process_rbtn_abr(rbtn_arb, g_power, g_idling, g_parked, g_typhoon)
+        process_rbtn_arb(rbtn_arb, g_power, g_idling, g_parked, g_typhoon)
     End Sub
 
     ' A group that is disabled has its boxes unchecked, so a checked box is always one that can run.
@@ -72,7 +72,7 @@ Module dlc_form
         End If
     End Sub
 
-    Public Sub process_rbtn_abr(ByVal rbtn_arb As RadioButton, ByVal g_power As GroupBox, ByVal g_idling As GroupBox, ByVal g_parked As GroupBox, ByVal g_typhoon As GroupBox)
+    Public Sub process_rbtn_arb(ByVal rbtn_arb As RadioButton, ByVal g_power As GroupBox, ByVal g_idling As GroupBox, ByVal g_parked As GroupBox, ByVal g_typhoon As GroupBox)
         If rbtn_arb.Checked Then
             process_group(g_power, True)
             process_group(g_idling, True)
