@@ -141,7 +141,6 @@ Public Class DLC_generator
         Dim file_temp() As String
         Dim index_num As Integer
         Dim index_str_total As String
-        Dim starget As String
         Dim job_head As String
         Dim job_run As String
         Dim job_end As String
@@ -153,9 +152,7 @@ Public Class DLC_generator
         ' All job lists go into a "Job Lists" subfolder. CreateDirectory leaves an existing folder
         ' as it is.
         runout = txt_batch_out.Text + "\Job Lists"
-        starget = ""
-        starget = runout
-        IO.Directory.CreateDirectory(starget)
+        IO.Directory.CreateDirectory(runout)
         For i = 0 To clb_dlc.Items.Count - 1
             index_str = ""
             index_str_total = ""
@@ -192,7 +189,7 @@ Public Class DLC_generator
                 index_str_total = job_head + vbCrLf + index_str_total + job_end
                 ' The file is named after the DLC folder, and an existing job list of that name is
                 ' overwritten.
-                IO.File.WriteAllText(starget + "\" & clb_dlc.Items(i) & ".joblist", index_str_total)
+                IO.File.WriteAllText(runout + "\" & clb_dlc.Items(i) & ".joblist", index_str_total)
             End If
         Next
         MsgBox("done!!")
