@@ -3,18 +3,16 @@ Module recordii
     Private Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
     Private Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
 
-    Public Function WriteINI(ByVal Section As String, ByVal AppName As String, ByVal lpDefault As String, ByVal FileName As String) As Long
+    Public Function WriteINI(ByVal Section As String, ByVal KeyName As String, ByVal Value As String, ByVal FileName As String) As Long
 
-        Dim temp As Long
-        temp = WritePrivateProfileString(Section, AppName, lpDefault, FileName)
-        WriteINI = temp
+        WriteINI = WritePrivateProfileString(Section, KeyName, Value, FileName)
 
     End Function
-    Public Function GetINI(ByVal Section As String, ByVal AppName As String, ByVal lpDefault As String, ByVal FileName As String) As String
+    Public Function GetINI(ByVal Section As String, ByVal KeyName As String, ByVal lpDefault As String, ByVal FileName As String) As String
         Dim temp As String
 
         temp = LSet(vbNullChar, 256)
-        GetPrivateProfileString(Section, AppName, lpDefault, temp, Len(temp), FileName)
+        GetPrivateProfileString(Section, KeyName, lpDefault, temp, Len(temp), FileName)
         GetINI = Left(temp, InStr(temp, vbNullChar) - 1)
 
     End Function
