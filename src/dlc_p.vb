@@ -169,8 +169,8 @@ Module dlc_p
     Sub process_seismic(ByRef strcontent As String)
         ' A SEISMIC block is added only when none exists; an existing block, FNAME included, is
         ' left as it is.
-        Dim seimic_loc As Integer = strcontent.IndexOf("MSTART SEISMIC")
-        If seimic_loc = (-1) Then
+        Dim seismic_loc As Integer = strcontent.IndexOf("MSTART SEISMIC")
+        If seismic_loc = (-1) Then
             'Insert Seismic  ---------------
             Dim b As Integer
             Dim seismic As String
@@ -2066,10 +2066,10 @@ Module dlc_p
 
     Sub process_seismic_in(ByRef strcontent As String)
         ' For gravity_seismic-------------------------------------------------------------------------------------------
-        Dim seimic_loc As Integer
+        Dim seismic_loc As Integer
         ' Unlike process_seismic, the block has no INUSE line and no "0SEISMIC" line is added.
-        seimic_loc = strcontent.IndexOf("MSTART SEISMIC")
-        If seimic_loc = (-1) Then
+        seismic_loc = strcontent.IndexOf("MSTART SEISMIC")
+        If seismic_loc = (-1) Then
             'Insert Seismic  ---------------
             Dim b As Integer
             Dim seismic As String
