@@ -307,10 +307,8 @@ Module dlc_p
             Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
             Dim ows As Excel.Worksheet = oBook.Sheets("DLC62")
 
-            Dim beijing As Object = oBook.Sheets("DLC62")
-
             ' Cells(2, 20) is row 2, column 20, which is cell T2.
-            Dim A1 = beijing.cells(2, 20).value
+            Dim A1 = ows.Cells(2, 20).Value
 
             '-------------Service type for input ---------------------------------------------------
 
@@ -360,8 +358,7 @@ Module dlc_p
             Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
             Dim ows As Excel.Worksheet = oBook.Sheets("DLC62")
 
-            Dim beijing As Object = oBook.Sheets("DLC62")
-            Dim A1 = beijing.cells(2, 20).value
+            Dim A1 = ows.Cells(2, 20).Value
 
             '--------------Service type for input ---------------------------------------------------
 
@@ -670,8 +667,7 @@ Module dlc_p
             Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
             Dim ows As Excel.Worksheet = oBook.Sheets("DLC62a")
 
-            Dim beijing As Object = oBook.Sheets("DLC62a")
-            Dim A1 = beijing.cells(2, 20).value
+            Dim A1 = ows.Cells(2, 20).Value
 
             '--------------Service type for input ---------------------------------------------------
 
@@ -1165,11 +1161,9 @@ Module dlc_p
             Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
             Dim ows As Excel.Worksheet = oBook.Sheets("DLC22d")
 
-            Dim beijing As Object = oBook.Sheets("DLC22d")
-
             ' Cells(4, 20) is row 4, column 20, which is cell T4 of sheet "DLC22d". It becomes the
             ' integrator time step.
-            Dim A1 = beijing.cells(4, 20).value
+            Dim A1 = ows.Cells(4, 20).Value
 
             Dim NREL_Integrator As String = "<IntegratorSettings>" & vbCrLf & _
                                            "<Integrator xsi:type=""FixedStepIntegrator"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance""> " & vbCrLf & _
