@@ -135,33 +135,27 @@ Module dlc_p
         Dim strcontent As String = StrTobeUpdated
         Dim strbegin As String = "WMODEL"
         Dim strend As String = "MEND"
-        ' Only the first "WMODEL" in the file and the first "MEND" after it are used. The +4 is
-        ' the length of "MEND", so that MEND is removed too and the template brings its own. Text
+        ' Only the first "WMODEL" in the file and the first "MEND" after it are used. Adding the
+        ' length of strend removes MEND too, so that the template brings its own. Text
         ' before WMODEL is kept.
         Dim a As Integer = strcontent.IndexOf(strbegin)
-        Dim b As Integer = strcontent.IndexOf(strend, a) + 4
-        Dim c As Integer = b - a
-        Dim d As String = strcontent.Remove(a, c)
-        Dim f As String
+        Dim b As Integer = strcontent.IndexOf(strend, a) + strend.Length
+        Dim d As String = strcontent.Remove(a, b - a)
         '1---
         If (Wind_type = 1) Then
-            f = d.Insert(a, model1)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model1)
         End If
         '2---
         If (Wind_type = 2) Then
-            f = d.Insert(a, model2)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model2)
         End If
         '3--
         If (Wind_type = 3) Then
-            f = d.Insert(a, model3)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model3)
         End If
         '4--
         If (Wind_type = 4) Then
-            f = d.Insert(a, model4)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model4)
         End If
 
     End Sub
@@ -1825,29 +1819,23 @@ Module dlc_p
         ' If no "WMODEL" exists, a is -1 and IndexOf(strend, -1) throws
         ' ArgumentOutOfRangeException.
         Dim a As Integer = strcontent.IndexOf(strbegin)
-        Dim b As Integer = strcontent.IndexOf(strend, a) + 4
-        Dim c As Integer = b - a
-        Dim d As String = strcontent.Remove(a, c)
-        Dim f As String
+        Dim b As Integer = strcontent.IndexOf(strend, a) + strend.Length
+        Dim d As String = strcontent.Remove(a, b - a)
         '1---
         If (Wind_type = 1) Then
-            f = d.Insert(a, model1)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model1)
         End If
         '2---
         If (Wind_type = 2) Then
-            f = d.Insert(a, model2)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model2)
         End If
         '3--
         If (Wind_type = 3) Then
-            f = d.Insert(a, model3)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model3)
         End If
         '4--
         If (Wind_type = 4) Then
-            f = d.Insert(a, model4)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model4)
         End If
 
     End Sub
