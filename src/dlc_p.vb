@@ -288,7 +288,7 @@ Module dlc_p
     End Sub
     '---------------for blade natural frequency-------------------------------------------------------------
     Sub process_bladedamping2(ByRef strcontent As String, ByVal excel_go As String)
-        Dim A, loca, loc1, loc2, B, loc3, loc4, local As Integer
+        Dim loca, loc1, loc2, loc3 As Integer
         Dim culture As CultureInfo = Thread.CurrentThread.CurrentCulture
 
         ' The thread culture is set to en-US so the value from the sheet is joined into the XML
@@ -338,7 +338,7 @@ Module dlc_p
     ''' name is not in the file is skipped.
     ''' </summary>
     Sub process_bladedamping(ByRef strcontent As String, ByVal excel_go As String)
-        Dim A, loca, loc, loc1, loc2, loc3, loc4, B, local As Integer
+        Dim loc, loc1, loc2, local As Integer
 
         Dim culture As CultureInfo = Thread.CurrentThread.CurrentCulture
 
@@ -650,7 +650,7 @@ Module dlc_p
     '--------------For nearshore type------------------------------------------------------------------
     Sub process_bladedamping_nearshore(ByRef strcontent As String, ByVal excel_go As String)
         ' Same edits as process_bladedamping, but the value comes from cell T2 of sheet "DLC62a".
-        Dim A, loca, loc, loc1, loc2, loc3, loc4, B, local As Integer
+        Dim loc, loc1, loc2, local As Integer
         Dim culture As CultureInfo = Thread.CurrentThread.CurrentCulture
 
         Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
@@ -1893,7 +1893,7 @@ Module dlc_p
         ' Does nothing unless a SAFETYSYSTEM block exists.
         Dim Loc As Integer
         Loc = strcontent.IndexOf("MSTART SAFETYSYSTEM")
-        Dim a, B As Integer
+        Dim B As Integer
         If (Loc <> (-1)) Then
             Dim C As Integer
             Dim c_con As String
@@ -1929,7 +1929,6 @@ Module dlc_p
         ' Edits PFAIL and PTLOCK after "MSTART RTOL" rather than in a PITCHFAIL block; nothing is
         ' inserted if that header is missing.
         Loc = strcontent.IndexOf("MSTART RTOL")
-        Dim a As Integer
         If (Loc <> (-1)) Then
             Dim strkey As String
             strkey = "PFAIL"
@@ -1953,7 +1952,6 @@ Module dlc_p
         ' again; nothing is removed.
         Dim a As Integer
         a = strcontent.IndexOf("MSTART DISCON")
-        Dim b As Integer
         If (a <> (-1)) Then
             Dim fault_value As String
             fault_value = "FAULTVAL " & strvalue2 & vbCrLf
@@ -1980,7 +1978,6 @@ Module dlc_p
         ' Works on the block after "MSTART RTOL": PFAIL becomes "R,M,M", then RECOV and FAILRATE
         ' lines are added. Repeated calls add those lines again.
         Loc = strcontent.IndexOf("MSTART RTOL")
-        Dim a As Integer
         If (Loc <> (-1)) Then
             Dim strkey As String
             strkey = "PFAIL"
@@ -2009,7 +2006,6 @@ Module dlc_p
         Dim Loc As Integer
         ' Only the PFAIL token after "MSTART RTOL" changes.
         Loc = strcontent.IndexOf("MSTART RTOL")
-        Dim a As Integer
         If (Loc <> (-1)) Then
             Dim strkey As String
             strkey = "PFAIL"
