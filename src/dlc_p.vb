@@ -175,12 +175,10 @@ Module dlc_p
             strcontent = strcontent.Insert(b, seismic)
             '''''''''''''''''''''' Insert 0SEISMIC line
             Dim c As Integer
-            Dim c_con As String
             ' This search runs on the already extended text, so the index is valid after the first
             ' insert. "0SEISMIC" is put on its own line in front of "0TOWSDW".
             c = strcontent.IndexOf("0TOWSDW")
-            c_con = "0SEISMIC" & vbCrLf
-            strcontent = strcontent.Insert(c, c_con)
+            strcontent = strcontent.Insert(c, "0SEISMIC" & vbCrLf)
             '--------------in process seismic--------------------------------------
         End If
 
@@ -981,11 +979,9 @@ Module dlc_p
             strcontent = strcontent.Insert(b, initcon)
             '''''''''''''''''''''' Insert 0INITCON line
             Dim c As Integer
-            Dim c_con As String
             ' "0INITCON" is searched after the block insert and goes in front of "0LOSS".
             c = strcontent.IndexOf("0LOSS")
-            c_con = "0INITCON" & vbCrLf
-            strcontent = strcontent.Insert(c, c_con)
+            strcontent = strcontent.Insert(c, "0INITCON" & vbCrLf)
         End If
     End Sub
     '------------------------------------------------------------------
@@ -1040,10 +1036,8 @@ Module dlc_p
             strcontent = strcontent.Insert(b, pitchfail)
             '''''''''''''''''''''' Insert 0PITCHFAIL line
             Dim c As Integer
-            Dim c_con As String
             c = strcontent.IndexOf("0RCON")
-            c_con = "0PITCHFAIL" & vbCrLf
-            strcontent = strcontent.Insert(c, c_con)
+            strcontent = strcontent.Insert(c, "0PITCHFAIL" & vbCrLf)
         End If
     End Sub
     '------------------------------------------------------------
@@ -1241,10 +1235,8 @@ Module dlc_p
             strcontent = strcontent.Insert(b, pitchfail)
             '''''''''''''''''''''' Insert 0PITCHFAIL line
             Dim c As Integer
-            Dim c_con As String
             c = strcontent.IndexOf("0RCON")
-            c_con = "0PITCHFAIL" & vbCrLf
-            strcontent = strcontent.Insert(c, c_con)
+            strcontent = strcontent.Insert(c, "0PITCHFAIL" & vbCrLf)
         End If
     End Sub
 
@@ -1353,10 +1345,8 @@ Module dlc_p
             strcontent = strcontent.Insert(b, pitchfail)
             '''''''''''''''''''''' Insert 0PITCHFAIL line
             Dim c As Integer
-            Dim c_con As String
             c = strcontent.IndexOf("0RCON")
-            c_con = "0PITCHFAIL" & vbCrLf
-            strcontent = strcontent.Insert(c, c_con)
+            strcontent = strcontent.Insert(c, "0PITCHFAIL" & vbCrLf)
         End If
 
     End Sub
@@ -1896,13 +1886,11 @@ Module dlc_p
         Dim B As Integer
         If (Loc <> (-1)) Then
             Dim C As Integer
-            Dim c_con As String
             ' "SCIRC" is searched over the whole file, not just inside the SAFETYSYSTEM block, and
             ' the TIMEVAL line goes directly in front of the first match. Each call inserts one
             ' more TIMEVAL line.
             C = strcontent.IndexOf("SCIRC")
-            c_con = "TIMEVAL" & vbTab & vbTab & strvalue & vbCrLf
-            strcontent = strcontent.Insert(C, c_con)
+            strcontent = strcontent.Insert(C, "TIMEVAL" & vbTab & vbTab & strvalue & vbCrLf)
 
             Dim D As Integer
             D = strcontent.IndexOf("VIBRAT")
@@ -1962,13 +1950,11 @@ Module dlc_p
             ' line lands directly before it.
             d = InStr(c, strcontent, "MEND") - (1)
             strcontent = strcontent.Insert(d, fault_value)
-            Dim c_con As String
             Dim dd As Integer
             ' The first FAULTVAL after the header is used. If the block already held one,
             ' FAULTTIME goes in front of that older line instead.
             dd = InStr(c, strcontent, "FAULTVAL") - (1)
-            c_con = "FAULTTIME  " & strvalue1 & vbCrLf
-            strcontent = strcontent.Insert(dd, c_con)
+            strcontent = strcontent.Insert(dd, "FAULTTIME  " & strvalue1 & vbCrLf)
         End If
     End Sub
     '--------------------------------------------------------------------------------------------------
@@ -2131,12 +2117,10 @@ Module dlc_p
             ' Insert 0YAWCON line
 
             Dim p As Integer
-            Dim m_con As String
             ' "0YAWCON" goes in front of "0YAWFAIL", which is in the file already or was added with
             ' the YAWFAIL block above.
             p = strcontent.IndexOf("0YAWFAIL")
-            m_con = "0YAWCON" & vbCrLf
-            strcontent = strcontent.Insert(p, m_con)
+            strcontent = strcontent.Insert(p, "0YAWCON" & vbCrLf)
 
         End If
     End Sub
