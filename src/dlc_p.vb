@@ -959,11 +959,9 @@ Module dlc_p
         Dim a As Integer
         a = strcontent.IndexOf("MSTART INITCON")
         If a <> (-1) Then
-            Dim strkey As String
-            strkey = "INAZI"
             ' When INITCON exists, only the last token of the first INAZI line after the header
             ' changes.
-            process_replace_para(strcontent, strkey, strvalue, strcontent.IndexOf("MSTART INITCON"))
+            process_replace_para(strcontent, "INAZI", strvalue, strcontent.IndexOf("MSTART INITCON"))
         Else
             ' Insert new paragraph and add
             Dim b As Integer
@@ -989,11 +987,9 @@ Module dlc_p
         Dim a As Integer
         a = strcontent.IndexOf("MSTART PITCHFAIL")
         If a <> (-1) Then
-            Dim strkey As String
-            strkey = "PFAIL"
             ' "R,M,M" has no spaces, so replacing the last token of the PFAIL line sets all of it,
             ' provided the old value has no spaces either.
-            process_replace_para(strcontent, strkey, "R,M,M", strcontent.IndexOf("MSTART PITCHFAIL"))
+            process_replace_para(strcontent, "PFAIL", "R,M,M", strcontent.IndexOf("MSTART PITCHFAIL"))
 
             Dim loc_eff As Integer
             Dim b As Integer
@@ -1205,9 +1201,7 @@ Module dlc_p
         Dim a As Integer
         a = strcontent.IndexOf("MSTART PITCHFAIL")
         If a <> (-1) Then
-            Dim strkey As String
-            strkey = "PFAIL"
-            process_replace_para(strcontent, strkey, "T,M,M", strcontent.IndexOf("MSTART PITCHFAIL"))
+            process_replace_para(strcontent, "PFAIL", "T,M,M", strcontent.IndexOf("MSTART PITCHFAIL"))
 
             Dim loc_eff As Integer
             Dim b As Integer
@@ -1312,9 +1306,7 @@ Module dlc_p
         ' Sets PFAIL to "F,M,M" and rewrites the PTLOCK line with strvalue.
         a = strcontent.IndexOf("MSTART PITCHFAIL")
         If a <> (-1) Then
-            Dim strkey As String
-            strkey = "PFAIL"
-            process_replace_para(strcontent, strkey, "F,M,M", strcontent.IndexOf("MSTART PITCHFAIL"))
+            process_replace_para(strcontent, "PFAIL", "F,M,M", strcontent.IndexOf("MSTART PITCHFAIL"))
 
             Dim loc_eff As Integer
             Dim b As Integer
@@ -1718,9 +1710,7 @@ Module dlc_p
         Dim a As Integer
         a = strcontent.IndexOf("MSTART INITCON")
         If a <> (-1) Then
-            Dim strkey As String
-            strkey = "INAZI"
-            process_replace_para(strcontent, strkey, strvalue, strcontent.IndexOf("MSTART INITCON"))
+            process_replace_para(strcontent, "INAZI", strvalue, strcontent.IndexOf("MSTART INITCON"))
         Else
             ' Insert new paragraph and add
             Dim b As Integer
@@ -1918,9 +1908,7 @@ Module dlc_p
         ' inserted if that header is missing.
         Loc = strcontent.IndexOf("MSTART RTOL")
         If (Loc <> (-1)) Then
-            Dim strkey As String
-            strkey = "PFAIL"
-            process_replace_para(strcontent, strkey, "F,M,M", strcontent.IndexOf("MSTART RTOL"))
+            process_replace_para(strcontent, "PFAIL", "F,M,M", strcontent.IndexOf("MSTART RTOL"))
 
             Dim loc_eff As Integer
             Dim b As Integer
@@ -1965,9 +1953,7 @@ Module dlc_p
         ' lines are added. Repeated calls add those lines again.
         Loc = strcontent.IndexOf("MSTART RTOL")
         If (Loc <> (-1)) Then
-            Dim strkey As String
-            strkey = "PFAIL"
-            process_replace_para(strcontent, strkey, "R,M,M", strcontent.IndexOf("MSTART RTOL"))
+            process_replace_para(strcontent, "PFAIL", "R,M,M", strcontent.IndexOf("MSTART RTOL"))
 
             Dim recov As Integer
             ' "ATOLAZ" is the first one in the whole file, and the RECOV line is put directly in
@@ -1993,9 +1979,7 @@ Module dlc_p
         ' Only the PFAIL token after "MSTART RTOL" changes.
         Loc = strcontent.IndexOf("MSTART RTOL")
         If (Loc <> (-1)) Then
-            Dim strkey As String
-            strkey = "PFAIL"
-            process_replace_para(strcontent, strkey, "T,M,M", strcontent.IndexOf("MSTART RTOL"))
+            process_replace_para(strcontent, "PFAIL", "T,M,M", strcontent.IndexOf("MSTART RTOL"))
         End If
     End Sub
     '---------------------------------------------------------------------------------------------------------
