@@ -1988,12 +1988,10 @@ Module dlc_p
         Dim a As Integer
         a = strcontent.IndexOf("MSTART RTOL")
         If (a <> (-1)) Then
-            Dim faultime As Integer
-            faultime = strcontent.IndexOf("MSTART RTOL")
             Dim ft As Integer
             ' SCFAILTIME goes directly in front of the first MEND after "MSTART RTOL"; each call
             ' adds another line.
-            ft = InStr(faultime, strcontent, "MEND") - (1)
+            ft = InStr(a, strcontent, "MEND") - (1)
             Dim sctime As String
             sctime = "SCFAILTIME  " & strvalue1 & vbCrLf
             strcontent = strcontent.Insert(ft, sctime)
