@@ -300,7 +300,7 @@ Module dlc_p
             Dim ows As Excel.Worksheet = oBook.Sheets("DLC62")
 
             ' Cells(2, 20) is row 2, column 20, which is cell T2.
-            Dim A1 = ows.Cells(2, 20).Value
+            Dim damping = ows.Cells(2, 20).Value
 
             '-------------Service type for input ---------------------------------------------------
 
@@ -312,7 +312,7 @@ Module dlc_p
                     If (loc2 <> 0) Then
                         loc3 = InStr(loc2, strcontent, vbCrLf)
                         strcontent = strcontent.Remove(loc2 - 1, loc3 - loc2)
-                        strcontent = strcontent.Insert(loc2 - 1, "<Damping>" & A1 & "</Damping>")
+                        strcontent = strcontent.Insert(loc2 - 1, "<Damping>" & damping & "</Damping>")
                     End If
                 End If
                 ' loc2 is 0 or the position of the <Damping> replaced, never -1, so the loop ends after
@@ -350,7 +350,7 @@ Module dlc_p
             Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
             Dim ows As Excel.Worksheet = oBook.Sheets("DLC62")
 
-            Dim A1 = ows.Cells(2, 20).Value
+            Dim damping = ows.Cells(2, 20).Value
 
             '--------------Service type for input ---------------------------------------------------
 
@@ -362,7 +362,7 @@ Module dlc_p
                 If (loc1 <> 0) Then
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -380,7 +380,7 @@ Module dlc_p
                     ' from the <Damping> tag up to the CR, so anything after the element on that line
                     ' is dropped.
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -391,7 +391,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -403,7 +403,7 @@ Module dlc_p
                 If (local <> (-1)) Then
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -415,7 +415,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
 
                 End If
             End If
@@ -427,7 +427,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -438,7 +438,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -450,7 +450,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -461,7 +461,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
             '-----------torsional mode--------------------
@@ -475,7 +475,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -486,7 +486,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -497,7 +497,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -509,7 +509,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -521,7 +521,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -532,7 +532,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -543,7 +543,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -554,7 +554,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -566,7 +566,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -577,7 +577,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -588,7 +588,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -600,7 +600,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
             local = strcontent.IndexOf("<Name>3rd torsional mode   </Name>")
@@ -610,7 +610,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
             local = strcontent.IndexOf("<Name>4th torsional mode   </Name>")
@@ -620,7 +620,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
             local = strcontent.IndexOf("<Name>5th torsional mode   </Name>")
@@ -630,7 +630,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
         Finally
@@ -659,7 +659,7 @@ Module dlc_p
             Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
             Dim ows As Excel.Worksheet = oBook.Sheets("DLC62a")
 
-            Dim A1 = ows.Cells(2, 20).Value
+            Dim damping = ows.Cells(2, 20).Value
 
             '--------------Service type for input ---------------------------------------------------
 
@@ -671,7 +671,7 @@ Module dlc_p
                 If (loc1 <> 0) Then
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -684,7 +684,7 @@ Module dlc_p
                     loc2 = InStr(loc1, strcontent, vbCrLf)
 
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -695,7 +695,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -707,7 +707,7 @@ Module dlc_p
                 If (local <> (-1)) Then
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -719,7 +719,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
 
                 End If
             End If
@@ -732,7 +732,7 @@ Module dlc_p
                     loc2 = InStr(loc1, strcontent, vbCrLf)
 
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -743,7 +743,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -755,7 +755,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -766,7 +766,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -779,7 +779,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
             '----------------------------
@@ -790,7 +790,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -802,7 +802,7 @@ Module dlc_p
                     loc2 = InStr(loc1, strcontent, vbCrLf)
 
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -814,7 +814,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -826,7 +826,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -837,7 +837,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -849,7 +849,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -860,7 +860,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -872,7 +872,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -884,7 +884,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -896,7 +896,7 @@ Module dlc_p
                     loc2 = InStr(loc1, strcontent, vbCrLf)
 
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -907,7 +907,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -918,7 +918,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -929,7 +929,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -940,7 +940,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
         Finally
@@ -1147,13 +1147,13 @@ Module dlc_p
 
             ' Cells(4, 20) is row 4, column 20, which is cell T4 of sheet "DLC22d". It becomes the
             ' integrator time step.
-            Dim A1 = ows.Cells(4, 20).Value
+            Dim time_step = ows.Cells(4, 20).Value
 
             Dim NREL_Integrator As String = "<IntegratorSettings>" & vbCrLf & _
                                            "<Integrator xsi:type=""FixedStepIntegrator"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance""> " & vbCrLf & _
                                            "<Tolerance>0.005</Tolerance>" & vbCrLf & _
                                            "<Method>GeneralisedAlpha</Method>" & vbCrLf & _
-                                           "<TimeStep> " & A1 & "</TimeStep>" & vbCrLf & _
+                                           "<TimeStep> " & time_step & "</TimeStep>" & vbCrLf & _
                                            " <MaximumIterations>1</MaximumIterations>" & vbCrLf & _
                                            "<Beta>0.25</Beta>" & vbCrLf & _
                                            "<Gamma>0.5</Gamma>" & vbCrLf & _
