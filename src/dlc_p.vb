@@ -1367,11 +1367,11 @@ Module dlc_p
             mytext = Mid(strcontent, loc_b, (B - loc_b))
             strcontent = Replace(strcontent, mytext, newstart)
         Else
-            Dim loc_SSD As Integer
-            loc_SSD = InStr(1, strcontent, "MSTART DTRAIN")
+            Dim loc_dtrain As Integer
+            loc_dtrain = InStr(1, strcontent, "MSTART DTRAIN")
             ' The new block goes in front of "MSTART DTRAIN", and its "0START" line goes in front
             ' of "0DTRAIN". InStr minus 1 gives Insert's 0-based index.
-            strcontent = strcontent.Insert(loc_SSD - 1, newstart & vbCrLf & vbCrLf)
+            strcontent = strcontent.Insert(loc_dtrain - 1, newstart & vbCrLf & vbCrLf)
 
             Dim c As Integer
             c = InStr(1, strcontent, "0DTRAIN")
