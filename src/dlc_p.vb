@@ -135,33 +135,27 @@ Module dlc_p
         Dim strcontent As String = StrTobeUpdated
         Dim strbegin As String = "WMODEL"
         Dim strend As String = "MEND"
-        ' Only the first "WMODEL" in the file and the first "MEND" after it are used. The +4 is
-        ' the length of "MEND", so that MEND is removed too and the template brings its own. Text
+        ' Only the first "WMODEL" in the file and the first "MEND" after it are used. Adding the
+        ' length of strend removes MEND too, so that the template brings its own. Text
         ' before WMODEL is kept.
         Dim a As Integer = strcontent.IndexOf(strbegin)
-        Dim b As Integer = strcontent.IndexOf(strend, a) + 4
-        Dim c As Integer = b - a
-        Dim d As String = strcontent.Remove(a, c)
-        Dim f As String
+        Dim b As Integer = strcontent.IndexOf(strend, a) + strend.Length
+        Dim d As String = strcontent.Remove(a, b - a)
         '1---
         If (Wind_type = 1) Then
-            f = d.Insert(a, model1)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model1)
         End If
         '2---
         If (Wind_type = 2) Then
-            f = d.Insert(a, model2)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model2)
         End If
         '3--
         If (Wind_type = 3) Then
-            f = d.Insert(a, model3)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model3)
         End If
         '4--
         If (Wind_type = 4) Then
-            f = d.Insert(a, model4)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model4)
         End If
 
     End Sub
@@ -169,8 +163,8 @@ Module dlc_p
     Sub process_seismic(ByRef strcontent As String)
         ' A SEISMIC block is added only when none exists; an existing block, FNAME included, is
         ' left as it is.
-        Dim seimic_loc As Integer = strcontent.IndexOf("MSTART SEISMIC")
-        If seimic_loc = (-1) Then
+        Dim seismic_loc As Integer = strcontent.IndexOf("MSTART SEISMIC")
+        If seismic_loc = (-1) Then
             'Insert Seismic  ---------------
             Dim b As Integer
             Dim seismic As String
@@ -181,12 +175,10 @@ Module dlc_p
             strcontent = strcontent.Insert(b, seismic)
             '''''''''''''''''''''' Insert 0SEISMIC line
             Dim c As Integer
-            Dim c_con As String
             ' This search runs on the already extended text, so the index is valid after the first
             ' insert. "0SEISMIC" is put on its own line in front of "0TOWSDW".
             c = strcontent.IndexOf("0TOWSDW")
-            c_con = "0SEISMIC" & vbCrLf
-            strcontent = strcontent.Insert(c, c_con)
+            strcontent = strcontent.Insert(c, "0SEISMIC" & vbCrLf)
             '--------------in process seismic--------------------------------------
         End If
 
@@ -294,7 +286,7 @@ Module dlc_p
     End Sub
     '---------------for blade natural frequency-------------------------------------------------------------
     Sub process_bladedamping2(ByRef strcontent As String, ByVal excel_go As String)
-        Dim A, loca, loc1, loc2, B, loc3, loc4, local As Integer
+        Dim loca, loc1, loc2, loc3 As Integer
         Dim culture As CultureInfo = Thread.CurrentThread.CurrentCulture
 
         ' The thread culture is set to en-US so the value from the sheet is joined into the XML
@@ -307,10 +299,8 @@ Module dlc_p
             Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
             Dim ows As Excel.Worksheet = oBook.Sheets("DLC62")
 
-            Dim beijing As Object = oBook.Sheets("DLC62")
-
             ' Cells(2, 20) is row 2, column 20, which is cell T2.
-            Dim A1 = beijing.cells(2, 20).value
+            Dim damping = ows.Cells(2, 20).Value
 
             '-------------Service type for input ---------------------------------------------------
 
@@ -322,7 +312,7 @@ Module dlc_p
                     If (loc2 <> 0) Then
                         loc3 = InStr(loc2, strcontent, vbCrLf)
                         strcontent = strcontent.Remove(loc2 - 1, loc3 - loc2)
-                        strcontent = strcontent.Insert(loc2 - 1, "<Damping>" & A1 & "</Damping>")
+                        strcontent = strcontent.Insert(loc2 - 1, "<Damping>" & damping & "</Damping>")
                     End If
                 End If
                 ' loc2 is 0 or the position of the <Damping> replaced, never -1, so the loop ends after
@@ -346,7 +336,7 @@ Module dlc_p
     ''' name is not in the file is skipped.
     ''' </summary>
     Sub process_bladedamping(ByRef strcontent As String, ByVal excel_go As String)
-        Dim A, loca, loc, loc1, loc2, loc3, loc4, B, local As Integer
+        Dim loc, loc1, loc2, local As Integer
 
         Dim culture As CultureInfo = Thread.CurrentThread.CurrentCulture
 
@@ -360,8 +350,7 @@ Module dlc_p
             Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
             Dim ows As Excel.Worksheet = oBook.Sheets("DLC62")
 
-            Dim beijing As Object = oBook.Sheets("DLC62")
-            Dim A1 = beijing.cells(2, 20).value
+            Dim damping = ows.Cells(2, 20).Value
 
             '--------------Service type for input ---------------------------------------------------
 
@@ -373,7 +362,7 @@ Module dlc_p
                 If (loc1 <> 0) Then
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -391,7 +380,7 @@ Module dlc_p
                     ' from the <Damping> tag up to the CR, so anything after the element on that line
                     ' is dropped.
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -402,7 +391,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -414,7 +403,7 @@ Module dlc_p
                 If (local <> (-1)) Then
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -426,7 +415,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
 
                 End If
             End If
@@ -438,7 +427,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -449,7 +438,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -461,7 +450,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -472,7 +461,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
             '-----------torsional mode--------------------
@@ -486,7 +475,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -497,7 +486,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -508,7 +497,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -520,7 +509,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -532,7 +521,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -543,7 +532,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -554,7 +543,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -565,7 +554,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -577,7 +566,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -588,7 +577,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -599,7 +588,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -611,7 +600,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
             local = strcontent.IndexOf("<Name>3rd torsional mode   </Name>")
@@ -621,7 +610,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
             local = strcontent.IndexOf("<Name>4th torsional mode   </Name>")
@@ -631,7 +620,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
             local = strcontent.IndexOf("<Name>5th torsional mode   </Name>")
@@ -641,7 +630,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
         Finally
@@ -659,7 +648,7 @@ Module dlc_p
     '--------------For nearshore type------------------------------------------------------------------
     Sub process_bladedamping_nearshore(ByRef strcontent As String, ByVal excel_go As String)
         ' Same edits as process_bladedamping, but the value comes from cell T2 of sheet "DLC62a".
-        Dim A, loca, loc, loc1, loc2, loc3, loc4, B, local As Integer
+        Dim loc, loc1, loc2, local As Integer
         Dim culture As CultureInfo = Thread.CurrentThread.CurrentCulture
 
         Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
@@ -670,8 +659,7 @@ Module dlc_p
             Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
             Dim ows As Excel.Worksheet = oBook.Sheets("DLC62a")
 
-            Dim beijing As Object = oBook.Sheets("DLC62a")
-            Dim A1 = beijing.cells(2, 20).value
+            Dim damping = ows.Cells(2, 20).Value
 
             '--------------Service type for input ---------------------------------------------------
 
@@ -683,7 +671,7 @@ Module dlc_p
                 If (loc1 <> 0) Then
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -696,7 +684,7 @@ Module dlc_p
                     loc2 = InStr(loc1, strcontent, vbCrLf)
 
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -707,7 +695,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -719,7 +707,7 @@ Module dlc_p
                 If (local <> (-1)) Then
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -731,7 +719,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
 
                 End If
             End If
@@ -744,7 +732,7 @@ Module dlc_p
                     loc2 = InStr(loc1, strcontent, vbCrLf)
 
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -755,7 +743,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -767,7 +755,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -778,7 +766,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -791,7 +779,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
             '----------------------------
@@ -802,7 +790,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -814,7 +802,7 @@ Module dlc_p
                     loc2 = InStr(loc1, strcontent, vbCrLf)
 
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -826,7 +814,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -838,7 +826,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -849,7 +837,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -861,7 +849,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -872,7 +860,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -884,7 +872,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
 
             End If
@@ -896,7 +884,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -908,7 +896,7 @@ Module dlc_p
                     loc2 = InStr(loc1, strcontent, vbCrLf)
 
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -919,7 +907,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -930,7 +918,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -941,7 +929,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
 
@@ -952,7 +940,7 @@ Module dlc_p
 
                     loc2 = InStr(loc1, strcontent, vbCrLf)
                     strcontent = strcontent.Remove(loc1 - 1, loc2 - loc1)
-                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & A1 & "</Damping>")
+                    strcontent = strcontent.Insert(loc1 - 1, "<Damping>" & damping & "</Damping>")
                 End If
             End If
         Finally
@@ -971,11 +959,9 @@ Module dlc_p
         Dim a As Integer
         a = strcontent.IndexOf("MSTART INITCON")
         If a <> (-1) Then
-            Dim strkey As String
-            strkey = "INAZI"
             ' When INITCON exists, only the last token of the first INAZI line after the header
             ' changes.
-            process_replace_para(strcontent, strkey, strvalue, strcontent.IndexOf("MSTART INITCON"))
+            process_replace_para(strcontent, "INAZI", strvalue, strcontent.IndexOf("MSTART INITCON"))
         Else
             ' Insert new paragraph and add
             Dim b As Integer
@@ -991,11 +977,9 @@ Module dlc_p
             strcontent = strcontent.Insert(b, initcon)
             '''''''''''''''''''''' Insert 0INITCON line
             Dim c As Integer
-            Dim c_con As String
             ' "0INITCON" is searched after the block insert and goes in front of "0LOSS".
             c = strcontent.IndexOf("0LOSS")
-            c_con = "0INITCON" & vbCrLf
-            strcontent = strcontent.Insert(c, c_con)
+            strcontent = strcontent.Insert(c, "0INITCON" & vbCrLf)
         End If
     End Sub
     '------------------------------------------------------------------
@@ -1003,11 +987,9 @@ Module dlc_p
         Dim a As Integer
         a = strcontent.IndexOf("MSTART PITCHFAIL")
         If a <> (-1) Then
-            Dim strkey As String
-            strkey = "PFAIL"
             ' "R,M,M" has no spaces, so replacing the last token of the PFAIL line sets all of it,
             ' provided the old value has no spaces either.
-            process_replace_para(strcontent, strkey, "R,M,M", strcontent.IndexOf("MSTART PITCHFAIL"))
+            process_replace_para(strcontent, "PFAIL", "R,M,M", strcontent.IndexOf("MSTART PITCHFAIL"))
 
             Dim loc_eff As Integer
             Dim b As Integer
@@ -1050,10 +1032,8 @@ Module dlc_p
             strcontent = strcontent.Insert(b, pitchfail)
             '''''''''''''''''''''' Insert 0PITCHFAIL line
             Dim c As Integer
-            Dim c_con As String
             c = strcontent.IndexOf("0RCON")
-            c_con = "0PITCHFAIL" & vbCrLf
-            strcontent = strcontent.Insert(c, c_con)
+            strcontent = strcontent.Insert(c, "0PITCHFAIL" & vbCrLf)
         End If
     End Sub
     '------------------------------------------------------------
@@ -1165,17 +1145,15 @@ Module dlc_p
             Dim oBook As Excel.Workbook = oApp.Workbooks.Open(excel_go)
             Dim ows As Excel.Worksheet = oBook.Sheets("DLC22d")
 
-            Dim beijing As Object = oBook.Sheets("DLC22d")
-
             ' Cells(4, 20) is row 4, column 20, which is cell T4 of sheet "DLC22d". It becomes the
             ' integrator time step.
-            Dim A1 = beijing.cells(4, 20).value
+            Dim time_step = ows.Cells(4, 20).Value
 
             Dim NREL_Integrator As String = "<IntegratorSettings>" & vbCrLf & _
                                            "<Integrator xsi:type=""FixedStepIntegrator"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance""> " & vbCrLf & _
                                            "<Tolerance>0.005</Tolerance>" & vbCrLf & _
                                            "<Method>GeneralisedAlpha</Method>" & vbCrLf & _
-                                           "<TimeStep> " & A1 & "</TimeStep>" & vbCrLf & _
+                                           "<TimeStep> " & time_step & "</TimeStep>" & vbCrLf & _
                                            " <MaximumIterations>1</MaximumIterations>" & vbCrLf & _
                                            "<Beta>0.25</Beta>" & vbCrLf & _
                                            "<Gamma>0.5</Gamma>" & vbCrLf & _
@@ -1223,9 +1201,7 @@ Module dlc_p
         Dim a As Integer
         a = strcontent.IndexOf("MSTART PITCHFAIL")
         If a <> (-1) Then
-            Dim strkey As String
-            strkey = "PFAIL"
-            process_replace_para(strcontent, strkey, "T,M,M", strcontent.IndexOf("MSTART PITCHFAIL"))
+            process_replace_para(strcontent, "PFAIL", "T,M,M", strcontent.IndexOf("MSTART PITCHFAIL"))
 
             Dim loc_eff As Integer
             Dim b As Integer
@@ -1253,10 +1229,8 @@ Module dlc_p
             strcontent = strcontent.Insert(b, pitchfail)
             '''''''''''''''''''''' Insert 0PITCHFAIL line
             Dim c As Integer
-            Dim c_con As String
             c = strcontent.IndexOf("0RCON")
-            c_con = "0PITCHFAIL" & vbCrLf
-            strcontent = strcontent.Insert(c, c_con)
+            strcontent = strcontent.Insert(c, "0PITCHFAIL" & vbCrLf)
         End If
     End Sub
 
@@ -1332,9 +1306,7 @@ Module dlc_p
         ' Sets PFAIL to "F,M,M" and rewrites the PTLOCK line with strvalue.
         a = strcontent.IndexOf("MSTART PITCHFAIL")
         If a <> (-1) Then
-            Dim strkey As String
-            strkey = "PFAIL"
-            process_replace_para(strcontent, strkey, "F,M,M", strcontent.IndexOf("MSTART PITCHFAIL"))
+            process_replace_para(strcontent, "PFAIL", "F,M,M", strcontent.IndexOf("MSTART PITCHFAIL"))
 
             Dim loc_eff As Integer
             Dim b As Integer
@@ -1365,10 +1337,8 @@ Module dlc_p
             strcontent = strcontent.Insert(b, pitchfail)
             '''''''''''''''''''''' Insert 0PITCHFAIL line
             Dim c As Integer
-            Dim c_con As String
             c = strcontent.IndexOf("0RCON")
-            c_con = "0PITCHFAIL" & vbCrLf
-            strcontent = strcontent.Insert(c, c_con)
+            strcontent = strcontent.Insert(c, "0PITCHFAIL" & vbCrLf)
         End If
 
     End Sub
@@ -1397,11 +1367,11 @@ Module dlc_p
             mytext = Mid(strcontent, loc_b, (B - loc_b))
             strcontent = Replace(strcontent, mytext, newstart)
         Else
-            Dim loc_SSD As Integer
-            loc_SSD = InStr(1, strcontent, "MSTART DTRAIN")
+            Dim loc_dtrain As Integer
+            loc_dtrain = InStr(1, strcontent, "MSTART DTRAIN")
             ' The new block goes in front of "MSTART DTRAIN", and its "0START" line goes in front
             ' of "0DTRAIN". InStr minus 1 gives Insert's 0-based index.
-            strcontent = strcontent.Insert(loc_SSD - 1, newstart & vbCrLf & vbCrLf)
+            strcontent = strcontent.Insert(loc_dtrain - 1, newstart & vbCrLf & vbCrLf)
 
             Dim c As Integer
             c = InStr(1, strcontent, "0DTRAIN")
@@ -1740,9 +1710,7 @@ Module dlc_p
         Dim a As Integer
         a = strcontent.IndexOf("MSTART INITCON")
         If a <> (-1) Then
-            Dim strkey As String
-            strkey = "INAZI"
-            process_replace_para(strcontent, strkey, strvalue, strcontent.IndexOf("MSTART INITCON"))
+            process_replace_para(strcontent, "INAZI", strvalue, strcontent.IndexOf("MSTART INITCON"))
         Else
             ' Insert new paragraph and add
             Dim b As Integer
@@ -1831,29 +1799,23 @@ Module dlc_p
         ' If no "WMODEL" exists, a is -1 and IndexOf(strend, -1) throws
         ' ArgumentOutOfRangeException.
         Dim a As Integer = strcontent.IndexOf(strbegin)
-        Dim b As Integer = strcontent.IndexOf(strend, a) + 4
-        Dim c As Integer = b - a
-        Dim d As String = strcontent.Remove(a, c)
-        Dim f As String
+        Dim b As Integer = strcontent.IndexOf(strend, a) + strend.Length
+        Dim d As String = strcontent.Remove(a, b - a)
         '1---
         If (Wind_type = 1) Then
-            f = d.Insert(a, model1)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model1)
         End If
         '2---
         If (Wind_type = 2) Then
-            f = d.Insert(a, model2)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model2)
         End If
         '3--
         If (Wind_type = 3) Then
-            f = d.Insert(a, model3)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model3)
         End If
         '4--
         If (Wind_type = 4) Then
-            f = d.Insert(a, model4)
-            StrTobeUpdated = f
+            StrTobeUpdated = d.Insert(a, model4)
         End If
 
     End Sub
@@ -1911,16 +1873,14 @@ Module dlc_p
         ' Does nothing unless a SAFETYSYSTEM block exists.
         Dim Loc As Integer
         Loc = strcontent.IndexOf("MSTART SAFETYSYSTEM")
-        Dim a, B As Integer
+        Dim B As Integer
         If (Loc <> (-1)) Then
             Dim C As Integer
-            Dim c_con As String
             ' "SCIRC" is searched over the whole file, not just inside the SAFETYSYSTEM block, and
             ' the TIMEVAL line goes directly in front of the first match. Each call inserts one
             ' more TIMEVAL line.
             C = strcontent.IndexOf("SCIRC")
-            c_con = "TIMEVAL" & vbTab & vbTab & strvalue & vbCrLf
-            strcontent = strcontent.Insert(C, c_con)
+            strcontent = strcontent.Insert(C, "TIMEVAL" & vbTab & vbTab & strvalue & vbCrLf)
 
             Dim D As Integer
             D = strcontent.IndexOf("VIBRAT")
@@ -1947,11 +1907,8 @@ Module dlc_p
         ' Edits PFAIL and PTLOCK after "MSTART RTOL" rather than in a PITCHFAIL block; nothing is
         ' inserted if that header is missing.
         Loc = strcontent.IndexOf("MSTART RTOL")
-        Dim a As Integer
         If (Loc <> (-1)) Then
-            Dim strkey As String
-            strkey = "PFAIL"
-            process_replace_para(strcontent, strkey, "F,M,M", strcontent.IndexOf("MSTART RTOL"))
+            process_replace_para(strcontent, "PFAIL", "F,M,M", strcontent.IndexOf("MSTART RTOL"))
 
             Dim loc_eff As Integer
             Dim b As Integer
@@ -1971,7 +1928,6 @@ Module dlc_p
         ' again; nothing is removed.
         Dim a As Integer
         a = strcontent.IndexOf("MSTART DISCON")
-        Dim b As Integer
         If (a <> (-1)) Then
             Dim fault_value As String
             fault_value = "FAULTVAL " & strvalue2 & vbCrLf
@@ -1982,13 +1938,11 @@ Module dlc_p
             ' line lands directly before it.
             d = InStr(c, strcontent, "MEND") - (1)
             strcontent = strcontent.Insert(d, fault_value)
-            Dim c_con As String
             Dim dd As Integer
             ' The first FAULTVAL after the header is used. If the block already held one,
             ' FAULTTIME goes in front of that older line instead.
             dd = InStr(c, strcontent, "FAULTVAL") - (1)
-            c_con = "FAULTTIME  " & strvalue1 & vbCrLf
-            strcontent = strcontent.Insert(dd, c_con)
+            strcontent = strcontent.Insert(dd, "FAULTTIME  " & strvalue1 & vbCrLf)
         End If
     End Sub
     '--------------------------------------------------------------------------------------------------
@@ -1998,11 +1952,8 @@ Module dlc_p
         ' Works on the block after "MSTART RTOL": PFAIL becomes "R,M,M", then RECOV and FAILRATE
         ' lines are added. Repeated calls add those lines again.
         Loc = strcontent.IndexOf("MSTART RTOL")
-        Dim a As Integer
         If (Loc <> (-1)) Then
-            Dim strkey As String
-            strkey = "PFAIL"
-            process_replace_para(strcontent, strkey, "R,M,M", strcontent.IndexOf("MSTART RTOL"))
+            process_replace_para(strcontent, "PFAIL", "R,M,M", strcontent.IndexOf("MSTART RTOL"))
 
             Dim recov As Integer
             ' "ATOLAZ" is the first one in the whole file, and the RECOV line is put directly in
@@ -2027,11 +1978,8 @@ Module dlc_p
         Dim Loc As Integer
         ' Only the PFAIL token after "MSTART RTOL" changes.
         Loc = strcontent.IndexOf("MSTART RTOL")
-        Dim a As Integer
         If (Loc <> (-1)) Then
-            Dim strkey As String
-            strkey = "PFAIL"
-            process_replace_para(strcontent, strkey, "T,M,M", strcontent.IndexOf("MSTART RTOL"))
+            process_replace_para(strcontent, "PFAIL", "T,M,M", strcontent.IndexOf("MSTART RTOL"))
         End If
     End Sub
     '---------------------------------------------------------------------------------------------------------
@@ -2040,12 +1988,10 @@ Module dlc_p
         Dim a As Integer
         a = strcontent.IndexOf("MSTART RTOL")
         If (a <> (-1)) Then
-            Dim faultime As Integer
-            faultime = strcontent.IndexOf("MSTART RTOL")
             Dim ft As Integer
             ' SCFAILTIME goes directly in front of the first MEND after "MSTART RTOL"; each call
             ' adds another line.
-            ft = InStr(faultime, strcontent, "MEND") - (1)
+            ft = InStr(a, strcontent, "MEND") - (1)
             Dim sctime As String
             sctime = "SCFAILTIME  " & strvalue1 & vbCrLf
             strcontent = strcontent.Insert(ft, sctime)
@@ -2066,10 +2012,10 @@ Module dlc_p
 
     Sub process_seismic_in(ByRef strcontent As String)
         ' For gravity_seismic-------------------------------------------------------------------------------------------
-        Dim seimic_loc As Integer
+        Dim seismic_loc As Integer
         ' Unlike process_seismic, the block has no INUSE line and no "0SEISMIC" line is added.
-        seimic_loc = strcontent.IndexOf("MSTART SEISMIC")
-        If seimic_loc = (-1) Then
+        seismic_loc = strcontent.IndexOf("MSTART SEISMIC")
+        If seismic_loc = (-1) Then
             'Insert Seismic  ---------------
             Dim b As Integer
             Dim seismic As String
@@ -2153,12 +2099,10 @@ Module dlc_p
             ' Insert 0YAWCON line
 
             Dim p As Integer
-            Dim m_con As String
             ' "0YAWCON" goes in front of "0YAWFAIL", which is in the file already or was added with
             ' the YAWFAIL block above.
             p = strcontent.IndexOf("0YAWFAIL")
-            m_con = "0YAWCON" & vbCrLf
-            strcontent = strcontent.Insert(p, m_con)
+            strcontent = strcontent.Insert(p, "0YAWCON" & vbCrLf)
 
         End If
     End Sub
