@@ -1,11 +1,11 @@
 Module dlc11_iec_3
     Sub process_dlc11_iec_3(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
-        Dim temp As System.Globalization.CultureInfo
+        Dim old_culture As System.Globalization.CultureInfo
 
         ' The current culture is saved and swapped for en-US so that numbers taken from cells and
         ' divided or multiplied below turn into text with a "." decimal separator. It is put back
         ' at the end.
-        temp = System.Threading.Thread.CurrentThread.CurrentCulture
+        old_culture = System.Threading.Thread.CurrentThread.CurrentCulture
         System.Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
         Dim pj_string, run_name, in_string, in_go, parameter, para_v As String
         Dim i As Integer
@@ -243,7 +243,7 @@ Module dlc11_iec_3
             ' The COM reference is released and a collection is forced so the Excel process can exit.
             System.Runtime.InteropServices.Marshal.ReleaseComObject(xlapp)
             System.GC.Collect()
-            System.Threading.Thread.CurrentThread.CurrentCulture = temp
+            System.Threading.Thread.CurrentThread.CurrentCulture = old_culture
         End Try
     End Sub
 End Module

@@ -3,7 +3,7 @@ Module dlc15_iec_3
         ' The caller's culture is saved here and put back at the end. en-US is used in between so
         ' numbers turned into strings, such as the radian values below, get a "." decimal
         ' separator whatever the machine's regional settings are.
-        Dim t_in_EN As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
+        Dim old_culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
         Dim pj_in As String, t_in As String, pj_out As String, t_out As String
         Dim row_number As Integer, run_name As String, run_type As String, external_conditions As String
@@ -261,7 +261,7 @@ Module dlc15_iec_3
             xlApp = Nothing
             System.GC.Collect()
             ' This puts back the culture saved at the start.
-            System.Threading.Thread.CurrentThread.CurrentCulture = t_in_EN
+            System.Threading.Thread.CurrentThread.CurrentCulture = old_culture
         End Try
     End Sub
 End Module

@@ -5,7 +5,7 @@ Module dlc23_iec_3
         Dim in_org As String
 
         'set dot as digital seperator
-        Dim company_cult_info As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
+        Dim old_culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         ' The en-US culture makes numbers that are turned into text use a dot as the decimal
         ' separator. This matters for every numeric cell value and radian product stored in a
         ' String below. The previous culture is put back at the end of the method.
@@ -265,8 +265,8 @@ Module dlc23_iec_3
             System.Runtime.InteropServices.Marshal.ReleaseComObject(xlapp)
             GC.Collect()
 
-            'reset the company cultural information
-            System.Threading.Thread.CurrentThread.CurrentCulture = company_cult_info
+            'put back the old culture
+            System.Threading.Thread.CurrentThread.CurrentCulture = old_culture
         End Try
 
     End Sub

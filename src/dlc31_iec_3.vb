@@ -2,7 +2,7 @@ Module dlc31_iec_3
 
     Public Sub process_dlc31_iec_3(ByVal pj_go As String, ByVal excel_go As String, ByVal out_go As String)
 
-        Dim lngC As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
+        Dim old_culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         ' Force "." as the decimal separator while numbers become template text; the caller's
         ' culture is put back at the end.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
@@ -162,7 +162,7 @@ Module dlc31_iec_3
             System.Runtime.InteropServices.Marshal.ReleaseComObject(ex_app)
             GC.Collect()
 
-            System.Threading.Thread.CurrentThread.CurrentCulture = lngC
+            System.Threading.Thread.CurrentThread.CurrentCulture = old_culture
         End Try
     End Sub
 

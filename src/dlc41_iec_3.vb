@@ -11,7 +11,7 @@ Module dlc41_iec_3
 
         ' The culture is forced to en-US so that numbers converted to text for the files always
         ' use a dot as the decimal separator. The caller's culture is restored at the end.
-        Dim culturetemp As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+        Dim old_culture As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
         'change it to en-US
         Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
 
@@ -206,7 +206,7 @@ Module dlc41_iec_3
             Marshal.ReleaseComObject(Excel_condition)
             GC.Collect()
 
-            Thread.CurrentThread.CurrentCulture = culturetemp
+            Thread.CurrentThread.CurrentCulture = old_culture
         End Try
 
     End Sub

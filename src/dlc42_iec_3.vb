@@ -18,7 +18,7 @@ Module dlc42_iec_3
         ' Numbers read from the sheet become strings in para2. Switching to en-US makes them use
         ' "." as the decimal separator whatever the user's locale. The original culture is
         ' restored at the end.
-        Dim CurrentCulture As CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
+        Dim old_culture As CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         System.Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
 
 
@@ -286,7 +286,7 @@ Module dlc42_iec_3
             ' staying in memory.
             Runtime.InteropServices.Marshal.ReleaseComObject(excelApp)
             GC.Collect()
-            System.Threading.Thread.CurrentThread.CurrentCulture = CurrentCulture
+            System.Threading.Thread.CurrentThread.CurrentCulture = old_culture
         End Try
 
     End Sub

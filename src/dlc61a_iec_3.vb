@@ -13,7 +13,7 @@ Module dlc61a_iec_3
 
         '==================================
         '== set culture information
-        Dim china_Culture = System.Threading.Thread.CurrentThread.CurrentCulture
+        Dim old_culture = System.Threading.Thread.CurrentThread.CurrentCulture
         ' With en-US, doubles converted to text use "." as the decimal separator. The template
         ' values are written with ".", so a comma-decimal culture would corrupt them.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
@@ -367,7 +367,7 @@ Module dlc61a_iec_3
             GC.Collect()
 
             ' Puts back the culture that was active on entry.
-            System.Threading.Thread.CurrentThread.CurrentCulture = china_Culture
+            System.Threading.Thread.CurrentThread.CurrentCulture = old_culture
         End Try
 
     End Sub

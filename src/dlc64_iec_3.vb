@@ -5,9 +5,9 @@ Module dlc64_iec_3
 
         Dim dtbladed_IN_T As String
         Dim pj_t As String
-        Dim ci2 As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Dim old_culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         ' Fixes the culture to en-US so that numbers computed below turn into strings with a "."
-        ' decimal separator in both files. The caller's culture, saved in ci2, is restored at the
+        ' decimal separator in both files. The caller's culture, saved in old_culture, is restored at the
         ' end.
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
 
@@ -186,7 +186,7 @@ Module dlc64_iec_3
             ' Releasing the COM object and collecting lets the hidden Excel process exit after Quit.
             System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
             GC.Collect()
-            Threading.Thread.CurrentThread.CurrentCulture = ci2
+            Threading.Thread.CurrentThread.CurrentCulture = old_culture
         End Try
     End Sub
 

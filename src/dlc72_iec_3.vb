@@ -4,8 +4,8 @@ Module dlc72_iec_3
     Public Sub process_dlc72_iec_3(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
         Dim pj_text, in_text As String
         Dim in_go As String
-        Dim current_cul As Globalization.CultureInfo
-        current_cul = Threading.Thread.CurrentThread.CurrentCulture
+        Dim old_culture As Globalization.CultureInfo
+        old_culture = Threading.Thread.CurrentThread.CurrentCulture
         ' Numbers assigned to the String variables below are turned into text using this culture,
         ' so en-US keeps "." as the decimal separator in the written files. The previous culture
         ' is put back at the end.
@@ -193,7 +193,7 @@ Module dlc72_iec_3
             ' Releasing the COM reference and collecting lets the hidden Excel process exit.
             System.Runtime.InteropServices.Marshal.ReleaseComObject(oExcel)
             GC.Collect()
-            Threading.Thread.CurrentThread.CurrentCulture = current_cul
+            Threading.Thread.CurrentThread.CurrentCulture = old_culture
         End Try
     End Sub
 End Module

@@ -7,7 +7,7 @@ Module dlc82a_iec_3
     Sub process_dlc82a_iec_3(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
         Dim Belg1, Belg2 As String
 
-        Dim CurrentCulture As System.Globalization.CultureInfo = _
+        Dim old_culture As System.Globalization.CultureInfo = _
 System.Threading.Thread.CurrentThread.CurrentCulture
 
         ' Forces en-US so the CStr calls below write "." as the decimal separator whatever the
@@ -273,7 +273,7 @@ System.Threading.Thread.CurrentThread.CurrentCulture
             System.Runtime.InteropServices.Marshal.ReleaseComObject(app)
             GC.Collect()
 
-            System.Threading.Thread.CurrentThread.CurrentCulture = CurrentCulture
+            System.Threading.Thread.CurrentThread.CurrentCulture = old_culture
         End Try
 
 
