@@ -26,18 +26,18 @@ Module dlc14_iec_3
 
         Dim formerdata As String
         Dim data As String
-        Dim datastr As String
+        Dim run_name As String
         Dim tablename As String
         Dim tablevalue As String
         Dim wind_model As String
         Dim sim_number As Integer
 
-        Dim LibXls As Microsoft.Office.Interop.Excel.Application
-        LibXls = CreateObject("Excel.Application")
+        Dim excel_app As Microsoft.Office.Interop.Excel.Application
+        excel_app = CreateObject("Excel.Application")
         Try
-            LibXls.Visible = False
+            excel_app.Visible = False
             Dim Mbook As Microsoft.Office.Interop.Excel.Workbook = _
-                    LibXls.Workbooks.Open(excel_go)
+                    excel_app.Workbooks.Open(excel_go)
             Dim MySheet As Microsoft.Office.Interop.Excel.Worksheet
             MySheet = Mbook.Sheets("DLC14")
 
@@ -76,22 +76,22 @@ Module dlc14_iec_3
             in_text = formerdata
 
             ' Runs are read from row 15 down, with column 3 holding the run name. The loop stops at
-            ' the first row whose name cell is blank. datastr starts non-empty only so that the first
+            ' the first row whose name cell is blank. run_name starts non-empty only so that the first
             ' row gets read.
             sim_number = 15
-            datastr = "run_name"
-            Do While datastr <> ""
-                datastr = Mbook.Sheets("DLC14").cells(sim_number, 3).value
+            run_name = "run_name"
+            Do While run_name <> ""
+                run_name = Mbook.Sheets("DLC14").cells(sim_number, 3).value
 
                 ' Each run starts again from the fixed-settings text saved above, so a value written
                 ' for one run cannot carry into the next.
                 data = pj_text
                 formerdata = in_text
 
-                Call process_run_name(data, datastr)
-                Call process_run_name(formerdata, datastr)
+                Call process_run_name(data, run_name)
+                Call process_run_name(formerdata, run_name)
 
-                If datastr <> "" Then
+                If run_name <> "" Then
                     tablename = "WSSTRT"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 4).value
                     ' Searching from the section marker makes the replacement land on the key inside
@@ -245,15 +245,15 @@ Module dlc14_iec_3
 
                     ' PATH and RUNNAME are set only in the companion input text. The project text gets
                     ' the run name through process_run_name.
-                    Call process_replace_para(formerdata, "PATH", out_go & "\run\DLC14\" & datastr, 1)
-                    Call process_replace_para(formerdata, "RUNNAME", datastr, 1)
+                    Call process_replace_para(formerdata, "PATH", out_go & "\run\DLC14\" & run_name, 1)
+                    Call process_replace_para(formerdata, "RUNNAME", run_name, 1)
 
                     ' The folder is created first because WriteAllText does not create missing
                     ' directories. Two rows with the same name write to the same folder, and the later
                     ' row overwrites the earlier one's files.
-                    System.IO.Directory.CreateDirectory(out_go & "\run\DLC14\" & datastr)
-                    System.IO.File.WriteAllText(out_go & "\run\DLC14\" & datastr & "\" & datastr & ".$PJ", data)
-                    System.IO.File.WriteAllText(out_go & "\run\DLC14\" & datastr & "\" & "dtbladed.IN", formerdata)
+                    System.IO.Directory.CreateDirectory(out_go & "\run\DLC14\" & run_name)
+                    System.IO.File.WriteAllText(out_go & "\run\DLC14\" & run_name & "\" & run_name & ".$PJ", data)
+                    System.IO.File.WriteAllText(out_go & "\run\DLC14\" & run_name & "\" & "dtbladed.IN", formerdata)
                 End If
                 sim_number = sim_number + 1
             Loop
@@ -261,11 +261,11 @@ Module dlc14_iec_3
         Finally
             ' Alerts are turned off so that Quit does not wait on a save prompt from the hidden Excel
             ' instance.
-            LibXls.DisplayAlerts = False
-            LibXls.Quit()
+            excel_app.DisplayAlerts = False
+            excel_app.Quit()
             ' The COM object is released and a collection is forced so that the Excel process can
             ' exit.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(LibXls)
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(excel_app)
             GC.Collect()
             Thread.CurrentThread.CurrentCulture = ci
         End Try
