@@ -20,7 +20,7 @@ Module dlc16a_iec_3
         Dim in_str1 As String
         Dim col_get As String
         Dim col_put As String
-        Dim col_get_s As String
+        Dim run_name As String
         Dim model_wind As String
         Dim ind_s As Integer
 
@@ -72,18 +72,18 @@ Module dlc16a_iec_3
 
             ind_s = 15
 
-            col_get_s = "run_name"
+            run_name = "run_name"
             ' The placeholder only lets the loop start. The loop stops at the first row whose column 3
             ' is empty.
-            Do While col_get_s <> ""
+            Do While run_name <> ""
                 ' An empty cell gives Nothing, which VB compares equal to "", so that row writes
                 ' nothing and ends the loop.
-                col_get_s = xlBook.Sheets("DLC16a").cells(ind_s, 3).value
+                run_name = xlBook.Sheets("DLC16a").cells(ind_s, 3).value
                 pj_str1 = pj_str
                 in_str1 = in_str
-                Call process_run_name(pj_str1, col_get_s)
-                Call process_run_name(in_str1, col_get_s)
-                If col_get_s <> "" Then
+                Call process_run_name(pj_str1, run_name)
+                Call process_run_name(in_str1, run_name)
+                If run_name <> "" Then
                     'WRITE the file
                     col_put = "UBAR"
                     col_get = xlBook.Sheets("DLC16a").cells(ind_s, 4).value
@@ -227,15 +227,15 @@ Module dlc16a_iec_3
 
                     ' PATH and RUNNAME are only set in the IN file, and they point at this run's own
                     ' folder.
-                    Call process_replace_para(in_str1, "PATH", out_go + "\run\DLC16a\" + col_get_s, 1)
-                    Call process_replace_para(in_str1, "RUNNAME", col_get_s, 1)
+                    Call process_replace_para(in_str1, "PATH", out_go + "\run\DLC16a\" + run_name, 1)
+                    Call process_replace_para(in_str1, "RUNNAME", run_name, 1)
 
                     ' CreateDirectory does nothing if the folder exists. WriteAllText then overwrites
                     ' any earlier files of the same run name.
-                    IO.Directory.CreateDirectory(out_go + "\run\DLC16a\" + col_get_s)
+                    IO.Directory.CreateDirectory(out_go + "\run\DLC16a\" + run_name)
                     ' The project file takes the run name, but the IN file is always dtbladed.IN.
-                    IO.File.WriteAllText(out_go + "\run\DLC16a\" + col_get_s + "\" + col_get_s + ".$PJ", pj_str1)
-                    IO.File.WriteAllText(out_go + "\run\DLC16a\" + col_get_s + "\" + "dtbladed.IN", in_str1)
+                    IO.File.WriteAllText(out_go + "\run\DLC16a\" + run_name + "\" + run_name + ".$PJ", pj_str1)
+                    IO.File.WriteAllText(out_go + "\run\DLC16a\" + run_name + "\" + "dtbladed.IN", in_str1)
                 End If
 
                 ind_s = ind_s + 1

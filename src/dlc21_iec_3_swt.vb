@@ -5,7 +5,7 @@ Module dlc21_iec_3_swt
         ' Forces "." as the decimal separator in every number written into the project text. The
         ' caller's culture is put back only at the very end of the sub.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
-        Dim text, search As String
+        Dim text, run_name As String
         Dim v As Integer
 
         Dim app As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application")
@@ -33,15 +33,15 @@ Module dlc21_iec_3_swt
 
             v = 15
 
-            search = "run_name"
+            run_name = "run_name"
             ' Rows are read from row 15 down and stop at the first empty run name in column 3. The
             ' initial "run_name" value only lets the loop start.
-            While search <> ""
-                search = wb.Sheets("DLC21").cells(v, 3).value
+            While run_name <> ""
+                run_name = wb.Sheets("DLC21").cells(v, 3).value
                 ' Each row starts again from the template with the shared settings applied, so edits
                 ' from one row never carry into the next.
                 re_text = text
-                If search <> "" Then
+                If run_name <> "" Then
 
                     'wind
                     no_para = "UBAR"
@@ -256,10 +256,10 @@ Module dlc21_iec_3_swt
                         End If
                     End If
                     'create file
-                    System.IO.Directory.CreateDirectory(out_go & "\run\DLC21\" & search)
+                    System.IO.Directory.CreateDirectory(out_go & "\run\DLC21\" & run_name)
                     ' Every run is saved as <run>\<run>.$PJ under out_go\run\DLC21. A repeated run
                     ' name overwrites the earlier file.
-                    System.IO.File.WriteAllText(out_go & "\run\DLC21\" & search & "\" & search & ".$PJ", re_text)
+                    System.IO.File.WriteAllText(out_go & "\run\DLC21\" & run_name & "\" & run_name & ".$PJ", re_text)
                 End If
                 v = v + 1
             End While

@@ -14,7 +14,7 @@ Module dlc51_iec_3
 
         Dim pj, pj0, in0, in1, in_go As String
         Dim row_start As Integer
-        Dim Item_1, Item_2, value, wind_model As String
+        Dim Item_1, run_name, value, wind_model As String
         Dim xlsapp As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application")
         Try
 
@@ -62,20 +62,20 @@ Module dlc51_iec_3
             pj = pj0
             in1 = in0
             row_start = 15
-            Item_2 = "run_name"
-            While Item_2 <> ""
+            run_name = "run_name"
+            While run_name <> ""
                 ' An empty run name cell gives Nothing, which VB treats as equal to "", so the first
                 ' blank row in column 3 ends the loop. Data rows start at 15.
-                Item_2 = wkbkreader.Sheets("DLC51").cells(row_start, 3).value
+                run_name = wkbkreader.Sheets("DLC51").cells(row_start, 3).value
                 ' Each row starts again from the templates held in pj and in1, so no value from the
                 ' previous row carries over.
                 pj0 = pj
                 in0 = in1
                 ' The run name is also applied for the blank row that ends the loop, but those copies
                 ' are never saved.
-                process_run_name(pj0, Item_2)
-                process_run_name(in0, Item_2)
-                If Item_2 <> "" Then
+                process_run_name(pj0, run_name)
+                process_run_name(in0, run_name)
+                If run_name <> "" Then
                     Item_1 = "UBAR"
                     value = wkbkreader.Sheets("DLC51").cells(row_start, 4).value
                     process_replace_para(pj0, Item_1, value, pj0.IndexOf("MSTART WINDSEL"))
@@ -185,13 +185,13 @@ Module dlc51_iec_3
                     ' process_estop_in rather than through TIMEON and TIMEVAL.
                     process_estop_in(in0, value)
                     ' PATH and RUNNAME are set only in the IN file.
-                    process_replace_para(in0, "PATH", out_go & "\run\DLC51\" & Item_2, 1)
-                    process_replace_para(in0, "RUNNAME", Item_2, 1)
+                    process_replace_para(in0, "PATH", out_go & "\run\DLC51\" & run_name, 1)
+                    process_replace_para(in0, "RUNNAME", run_name, 1)
                     ' Rows with the same run name share one folder, and the later row overwrites the
                     ' earlier files.
-                    System.IO.Directory.CreateDirectory(out_go & "\run\DLC51\" & Item_2)
-                    System.IO.File.WriteAllText(out_go & "\run\DLC51\" & Item_2 & "\" & Item_2 & ".$PJ", pj0)
-                    System.IO.File.WriteAllText(out_go & "\run\DLC51\" & Item_2 + "\dtbladed.IN", in0)
+                    System.IO.Directory.CreateDirectory(out_go & "\run\DLC51\" & run_name)
+                    System.IO.File.WriteAllText(out_go & "\run\DLC51\" & run_name & "\" & run_name & ".$PJ", pj0)
+                    System.IO.File.WriteAllText(out_go & "\run\DLC51\" & run_name + "\dtbladed.IN", in0)
 
                 End If
                 row_start = row_start + 1
