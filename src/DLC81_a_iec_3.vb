@@ -28,7 +28,7 @@ Module DLC81_a_iec_3
         Dim tx_in_out As String
         Dim para_name As String
         Dim para_value As String
-        Dim wind_model_i As String
+        Dim wind_model As String
 
         Dim xlApp1 As Microsoft.Office.Interop.Excel.Application 'activate excel
         xlApp1 = CreateObject("Excel.Application")
@@ -64,15 +64,15 @@ Module DLC81_a_iec_3
             Call process_replace_para(tx_in_out, para_name, para_value, 1)
             Call process_calculation_type(tx_in_out, para_value)
 
-            ' wind_model_i is a String, so this stores "3". The same value goes to both the .$PJ and
+            ' wind_model is a String, so this stores "3". The same value goes to both the .$PJ and
             ' the .IN model setup.
-            wind_model_i = 3
-            Call process_wind_model(tx_pj_out, wind_model_i)
+            wind_model = 3
+            Call process_wind_model(tx_pj_out, wind_model)
             Call process_wave_model(tx_pj_out, 0)
             Call process_current_model(tx_pj_out)
             Call process_tide_model(tx_pj_out)
 
-            Call process_wind_model_in(tx_in_out, wind_model_i)
+            Call process_wind_model_in(tx_in_out, wind_model)
             Call process_wave_model_in(tx_in_out, 0)
             Call process_current_model_in(tx_in_out)
             Call process_tide_model_in(tx_in_out)

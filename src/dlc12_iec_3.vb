@@ -14,7 +14,7 @@ Module dlc12_iec_3
         Dim IN_txt_new As String
         Dim CPARAA As String
         Dim CPARAC As String
-        Dim CPARAB As String
+        Dim wind_model As String
         Dim num As Integer
         Dim ex As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application") '--open the application
         Try
@@ -36,9 +36,9 @@ Module dlc12_iec_3
             CPARAC = "10"
             Call process_replace_para(IN_txt_new, CPARAA, CPARAC, 1)
             Call process_calculation_type(IN_txt_new, CPARAC)
-            CPARAB = CStr(3)
-            Call process_wind_model(PJ_txt_new, CPARAB)
-            Call process_wind_model_in(IN_txt_new, CPARAB)
+            wind_model = 3
+            Call process_wind_model(PJ_txt_new, wind_model)
+            Call process_wind_model_in(IN_txt_new, wind_model)
             Call process_wave_model(PJ_txt_new, 0)
             Call process_wave_model_in(IN_txt_new, 0)
             Call process_current_model(PJ_txt_new)

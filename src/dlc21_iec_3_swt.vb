@@ -24,8 +24,8 @@ Module dlc21_iec_3_swt
             ' The template-wide edits here are done once, before the row loop, and are shared by every
             ' run.
             process_replace_para(re_text, no_para, para, 1)
-            Dim n_wind As String = 3
-            process_wind_model(re_text, n_wind)
+            Dim wind_model As String = 3
+            process_wind_model(re_text, wind_model)
             process_wave_model(re_text, 0)
             process_current_model(re_text)
             process_tide_model(re_text)

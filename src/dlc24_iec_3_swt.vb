@@ -9,7 +9,7 @@ Module dlc24_iec_3_swt
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
         Dim run_name, replace_str, replace_num, replace_file As String
         Dim line_num As Integer
-        Dim dlc_process, dlc_type, dlc_prop As String
+        Dim wind_model As String
         Dim excelApp As Excel.Application = CreateObject("Excel.Application")
         Dim excelBook As Excel.Workbook
         Dim excelSheet As Excel.Worksheet
@@ -32,8 +32,8 @@ Module dlc24_iec_3_swt
             replace_str = "CALCN"
             replace_num = "10"
             process_replace_para(new_pj_IN, replace_str, replace_num, 1)
-            dlc_type = 3
-            process_wind_model(new_pj_lines, dlc_type)
+            wind_model = 3
+            process_wind_model(new_pj_lines, wind_model)
             process_wave_model(new_pj_lines, 0)
             process_current_model(new_pj_lines)
             process_tide_model(new_pj_lines)

@@ -32,8 +32,8 @@ Module dlc31_iec_3_swt
             para_name = "CALCULATION"
             para_value = "10"
             process_replace_para(text_sv, para_name, para_value, 1)
-            Dim c_name As String = 1
-            Call process_wind_model(text_sv, c_name)
+            Dim wind_model As String = 1
+            Call process_wind_model(text_sv, wind_model)
             Call process_wave_model(text_sv, 0)
             Call process_current_model(text_sv)
             Call process_tide_model(text_sv)

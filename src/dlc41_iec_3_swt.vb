@@ -36,8 +36,8 @@ Module dlc41_iec_3_swt
             ' These settings are applied once before the loop, so every run shares them.
             dlc_p.process_replace_para(parameter_string, parameter, parameter_new, 1)
 
-            Dim wind_column As String = 1
-            dlc_p.process_wind_model(parameter_string, wind_column)
+            Dim wind_model As String = 1
+            dlc_p.process_wind_model(parameter_string, wind_model)
 
             dlc_p.process_wave_model(parameter_string, 0)
 

@@ -22,7 +22,7 @@ Module dlc63a_iec_3
         Dim runname As String
         Dim para As String
         Dim para_new As String
-        Dim model_para As String
+        Dim wind_model As String
         Dim jj As Integer
 
         'excel操作
@@ -56,13 +56,13 @@ Module dlc63a_iec_3
 
 
             '（2）风场
-            model_para = 3
-            process_wind_model(pj_str, model_para)
+            wind_model = 3
+            process_wind_model(pj_str, wind_model)
             process_wave_model(pj_str, 1)
             process_current_model(pj_str)
             process_tide_model(pj_str) '无潮流数据
 
-            process_wind_model_in(in_str, model_para)
+            process_wind_model_in(in_str, wind_model)
             process_wave_model_in(in_str, 1)
             process_current_model_in(in_str)
             process_tide_model_in(in_str) '无潮流数据

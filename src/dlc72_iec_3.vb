@@ -12,7 +12,7 @@ Module dlc72_iec_3
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
 
 
-        Dim pj_run, in_run, run_name, run_v, pr, de As String
+        Dim pj_run, in_run, run_name, wind_model, pr, de As String
         Dim i As Integer
 
         Dim oExcel As Excel.Application
@@ -48,9 +48,9 @@ Module dlc72_iec_3
             process_calculation_type(in_run, de)
 
 
-            run_v = 3
-            process_wind_model(pj_run, run_v)
-            process_wind_model_in(in_run, run_v)
+            wind_model = 3
+            process_wind_model(pj_run, wind_model)
+            process_wind_model_in(in_run, wind_model)
 
             process_wave_model(pj_run, 0)
             process_wave_model_in(in_run, 0)
