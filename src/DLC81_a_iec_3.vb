@@ -12,7 +12,7 @@ Module DLC81_a_iec_3
         Dim tx_pj As String
         Dim tx_in As String
 
-        Dim pathdlc1 As String
+        Dim in_path As String
         Dim initial_culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         ' Forces en-US so that numbers turned into text, such as the TI fractions and radian
         ' angles below, use "." as the decimal mark whatever the machine locale is. The original
@@ -48,8 +48,8 @@ Module DLC81_a_iec_3
             ' Swaps the last three characters of the project path for "IN". For example, "base.$PJ" (8
             ' chars) keeps "base." and becomes "base.IN". The project path must therefore end in a
             ' three-character extension.
-            pathdlc1 = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
-            tx_in = System.IO.File.ReadAllText(pathdlc1)
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
+            tx_in = System.IO.File.ReadAllText(in_path)
             tx_in_out = tx_in
 
             '2.1 Calculation type

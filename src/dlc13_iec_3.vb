@@ -25,15 +25,15 @@ Module dlc13_iec_3
             worksheet0 = workbook.Sheets("DLC13")
 
             'Read PJ template
-            Dim modelFileDir As String
-            Dim tmp_pj_string As String = IO.File.ReadAllText(pj_go)
-            Dim tmp_pj_string_out As String = tmp_pj_string
+            Dim in_path As String
+            Dim pj_text As String = IO.File.ReadAllText(pj_go)
+            Dim tmp_pj_string_out As String = pj_text
             ' The .IN template sits next to the project file with the same name, so the last three
             ' characters of the path are swapped for "IN". For example, "C:\m\case.$PJ" becomes
             ' "C:\m\case.IN".
-            modelFileDir = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
-            Dim tmp_in_string As String = IO.File.ReadAllText(modelFileDir)
-            Dim tmp_in_string_ws As String = tmp_in_string
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
+            Dim in_text As String = IO.File.ReadAllText(in_path)
+            Dim tmp_in_string_ws As String = in_text
 
             '*************Replacement starts
             '*************Simulating part replacement
@@ -68,8 +68,8 @@ Module dlc13_iec_3
             process_n4_off_in(tmp_in_string_ws)
             '*************Replacement ends
 
-            tmp_pj_string = tmp_pj_string_out
-            tmp_in_string = tmp_in_string_ws
+            pj_text = tmp_pj_string_out
+            in_text = tmp_in_string_ws
 
 
             '*************Simulate file generation#####################################
@@ -83,10 +83,10 @@ Module dlc13_iec_3
                 run_name_value = workbook.Sheets("DLC13").cells(simu_i, 3).value
                 '***************PJ file replacement
 
-                tmp_pj_string_out = tmp_pj_string
+                tmp_pj_string_out = pj_text
                 ' Each run restarts from the shared templates, so no value from the previous run
                 ' carries over into this one.
-                tmp_in_string_ws = tmp_in_string
+                tmp_in_string_ws = in_text
                 process_run_name(tmp_pj_string_out, run_name_value)
                 process_run_name(tmp_in_string_ws, run_name_value)
                 If run_name_value <> "" Then

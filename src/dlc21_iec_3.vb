@@ -5,8 +5,8 @@ Module dlc21_iec_3
         ' the end.
         Dim ci As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
-        Dim out_pj, out_in, pj_p, in_p As String
-        Dim pj_file, in_file As String
+        Dim out_pj, out_in, pj_text, in_text As String
+        Dim in_path As String
 
         '-----------------read excel--------------------------------------------------
 
@@ -16,13 +16,13 @@ Module dlc21_iec_3
             Dim book_ex As Microsoft.Office.Interop.Excel.Workbook = app_ex.Workbooks.Open(excel_go)
             Dim sheet21 As Microsoft.Office.Interop.Excel.Worksheet = book_ex.Sheets("DLC21")
 
-            pj_p = System.IO.File.ReadAllText(pj_go)
-            out_pj = pj_p
+            pj_text = System.IO.File.ReadAllText(pj_go)
+            out_pj = pj_text
             ' The controller input path is the project path with its last three characters replaced by
             ' "IN", e.g. "model.$PJ" becomes "model.IN". This assumes a three-character extension.
-            pj_file = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
-            in_p = System.IO.File.ReadAllText(pj_file)
-            out_in = in_p
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
+            in_text = System.IO.File.ReadAllText(in_path)
+            out_in = in_text
             Dim pj_para, pj_value As String
             pj_para = "CALCULATION" 'CALCULATION TYPE
             pj_value = "10"
@@ -43,8 +43,8 @@ Module dlc21_iec_3
             process_tide_model_in(out_in)
             ' These lines freeze the settings shared by all rows as the baseline. Each row restarts
             ' from this baseline, so one run's edits never carry into the next.
-            pj_p = out_pj
-            in_p = out_in
+            pj_text = out_pj
+            in_text = out_in
 
             '------------------------------------------------------
             Dim row_loop As Integer = 15
@@ -53,8 +53,8 @@ Module dlc21_iec_3
             ' A blank run name in the middle of the sheet ends the whole batch.
             While run_name <> ""
                 run_name = book_ex.Sheets("DLC21").cells(row_loop, 3).value
-                out_pj = pj_p
-                out_in = in_p
+                out_pj = pj_text
+                out_in = in_text
                 process_run_name(out_pj, run_name)
                 process_run_name(out_in, run_name)
                 If run_name <> "" Then

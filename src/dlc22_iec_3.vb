@@ -14,7 +14,7 @@ Module dlc22_iec_3
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
 
         Dim temp As String
-        Dim pj_in_temp, pj_temp As String
+        Dim pj_in_temp, pj_text As String
         Dim oldsource As String
         Dim newtext As String
         Dim tempstr As String
@@ -35,8 +35,8 @@ Module dlc22_iec_3
             objSheets = objWB.Sheets.Item("DLC22")
 
             'Read blade_template.$PJ
-            pj_temp = System.IO.File.ReadAllText(pj_go)
-            pj_in_temp = pj_temp
+            pj_text = System.IO.File.ReadAllText(pj_go)
+            pj_in_temp = pj_text
 
             'Read Dtbladed.IN
             oldsource = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
@@ -46,8 +46,8 @@ Module dlc22_iec_3
             'Set calculation type
             tempstr = "CALCULATION"
             tempstr1 = "10"
-            process_replace_para(pj_temp, tempstr, tempstr1, 1)
-            process_calculation_type(pj_temp, tempstr1)
+            process_replace_para(pj_text, tempstr, tempstr1, 1)
+            process_calculation_type(pj_text, tempstr1)
             tempstr = "CALCN"
             tempstr1 = "10"
             process_replace_para(newtext, tempstr, tempstr1, 1)
@@ -56,10 +56,10 @@ Module dlc22_iec_3
 
             'Set wind, wave, current, tide
             tempstr = 3
-            process_wind_model(pj_temp, tempstr)
-            process_wave_model(pj_temp, 0)
-            process_current_model(pj_temp)
-            process_tide_model(pj_temp)
+            process_wind_model(pj_text, tempstr)
+            process_wave_model(pj_text, 0)
+            process_current_model(pj_text)
+            process_tide_model(pj_text)
             'For dtbladed.in
             process_wind_model_in(newtext, tempstr)
             process_wave_model_in(newtext, 0)
@@ -80,7 +80,7 @@ Module dlc22_iec_3
 
                 ' Each run starts from fresh copies of the prepared texts, so one row's replacements
                 ' never carry into the next row.
-                pj_in_temp = pj_temp
+                pj_in_temp = pj_text
                 newtext = oldsource
                 process_run_name(pj_in_temp, temp_run_name)
                 process_run_name(newtext, temp_run_name)

@@ -23,7 +23,7 @@ Module dlc42_iec_3
 
 
         '----------------decleration of variable-------------------------
-        Dim gl_go As String
+        Dim pj_text As String
         Dim wind_string As String
         Dim in_go As String
         Dim in_string As String
@@ -47,8 +47,8 @@ Module dlc42_iec_3
             Dim run_number As Integer
             '----------------------------------------------------------------------    
 
-            gl_go = System.IO.File.ReadAllText(pj_go)
-            pj_full = gl_go
+            pj_text = System.IO.File.ReadAllText(pj_go)
+            pj_full = pj_text
             ' The IN template sits beside the PJ template, with the last three characters of the path
             ' swapped for "IN", e.g. "C:\m\model.$PJ" becomes "C:\m\model.IN".
             in_go = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
@@ -82,8 +82,8 @@ Module dlc42_iec_3
             Call dlc_p.process_nstop_model(pj_full)
             Call dlc_p.process_nstop_model_in(in_full)
 
-            ' gl_go and in_string now hold the prepared templates that every row starts from.
-            gl_go = pj_full
+            ' pj_text and in_string now hold the prepared templates that every row starts from.
+            pj_text = pj_full
             in_string = in_full
 
             '-------------------------------------------------------------------
@@ -99,7 +99,7 @@ Module dlc42_iec_3
 
                 ' Each row starts from a fresh copy of the templates, so values set for one run never
                 ' carry into the next.
-                pj_full = gl_go
+                pj_full = pj_text
                 in_full = in_string
 
                 Call dlc_p.process_run_name(pj_full, run_name)

@@ -10,11 +10,11 @@ Module dlc62a_iec_3
         ' scaled cell values, use '.' as the decimal separator whatever the system locale is. The
         ' original culture is put back at the end.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
-        Dim xlAppSht_get As String
+        Dim para_value As String
         Dim pj_new, in_new As String
         '===================================================
 
-        Dim pj_dlc_para, in_dlc_para, paraname, paraname_2 As String
+        Dim pj_text, in_text, paraname, paraname_2 As String
         Dim run_name As String
 
         Dim irow_new As Integer
@@ -27,29 +27,29 @@ Module dlc62a_iec_3
             xlSht_get = xlwb_get.Sheets("DLC62a")
 
             pj_name_cp = pj_go
-            pj_dlc_para = IO.File.ReadAllText(pj_name_cp)
-            pj_new = pj_dlc_para
+            pj_text = IO.File.ReadAllText(pj_name_cp)
+            pj_new = pj_text
 
 
             ' The .IN file is found by dropping the last three characters of the project path, e.g.
             ' "D:\t\base.$PJ" becomes "D:\t\base." + "IN" = "D:\t\base.IN". It must sit beside the
             ' template.
             in_name_cp = pj_name_cp.Substring(0, Len(pj_name_cp) - 3) + "IN"
-            in_dlc_para = IO.File.ReadAllText(in_name_cp)
-            in_new = in_dlc_para
+            in_text = IO.File.ReadAllText(in_name_cp)
+            in_new = in_text
 
             '  ==========改为湍流========
             paraname = "CALCULATION"
             ' The project file and the input file get the same calculation value so the two stay
             ' consistent.
-            xlAppSht_get = "14"
-            dlc_p.process_replace_para(pj_new, paraname, xlAppSht_get, 1)
-            process_calculation_type(pj_new, xlAppSht_get)
+            para_value = "14"
+            dlc_p.process_replace_para(pj_new, paraname, para_value, 1)
+            process_calculation_type(pj_new, para_value)
 
             paraname = "CALCN"
-            xlAppSht_get = "14"
-            dlc_p.process_replace_para(in_new, paraname, xlAppSht_get, 1)
-            process_calculation_type(in_new, xlAppSht_get)
+            para_value = "14"
+            dlc_p.process_replace_para(in_new, paraname, para_value, 1)
+            process_calculation_type(in_new, para_value)
 
 
             '  ==========依次修改====================
@@ -71,8 +71,8 @@ Module dlc62a_iec_3
             process_bladedamping_nearshore(pj_new, excel_go)
             process_bladedamping_nearshore(in_new, excel_go)
             ' 修改 run 名及各工况参数(从excel读入), PATH(生成文件夹)
-            pj_dlc_para = pj_new
-            in_dlc_para = in_new
+            pj_text = pj_new
+            in_text = in_new
        
             ' Run data starts at row 15. Column 3 holds the run name.
             irow_new = 15
@@ -82,8 +82,8 @@ Module dlc62a_iec_3
             Do Until run_name = ""
                 run_name = xlwb_get.Sheets("DLC62a").cells(irow_new, 3).value 'run_name
                 ' Reset to the snapshot so one row's values never carry into the next row.
-                pj_new = pj_dlc_para
-                in_new = in_dlc_para
+                pj_new = pj_text
+                in_new = in_text
 
                 process_run_name(pj_new, run_name)
                 process_run_name(in_new, run_name)

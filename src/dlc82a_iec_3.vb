@@ -5,7 +5,7 @@ Module dlc82a_iec_3
     ''' and a dtbladed.IN file made from the pj_go template and its companion .IN file.
     ''' </summary>
     Sub process_dlc82a_iec_3(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
-        Dim Belg1, Belg2 As String
+        Dim in_path, in_text As String
 
         Dim old_culture As System.Globalization.CultureInfo = _
 System.Threading.Thread.CurrentThread.CurrentCulture
@@ -29,9 +29,9 @@ System.Threading.Thread.CurrentThread.CurrentCulture
             x = pj_str
 
             'process outside file
-            Belg1 = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
-            Belg2 = System.IO.File.ReadAllText(Belg1)
-            y = Belg2
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
+            in_text = System.IO.File.ReadAllText(in_path)
+            y = in_text
 
             type_loa = "CALCULATION"
             para_value = "15"
@@ -67,9 +67,9 @@ System.Threading.Thread.CurrentThread.CurrentCulture
             dlc_p.process_current_model_in(y)
 
             dlc_p.process_tide_model_in(y)
-            ' From here pj_str and Belg2 hold the edited templates that every run starts from.
+            ' From here pj_str and in_text hold the edited templates that every run starts from.
             pj_str = x
-            Belg2 = y
+            in_text = y
             n = 15
             run_name = "run_name"
 
@@ -83,7 +83,7 @@ System.Threading.Thread.CurrentThread.CurrentCulture
                 ' Each run starts again from the templates, so values from the previous row never
                 ' carry over.
                 x = pj_str
-                y = Belg2
+                y = in_text
                 dlc_p.process_run_name(x, run_name)
                 dlc_p.process_run_name(y, run_name)
 
