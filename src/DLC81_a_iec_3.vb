@@ -22,7 +22,6 @@ Module DLC81_a_iec_3
         '1.2 initiate excel recall
 
         Dim run_name As String
-        Dim excel_para As String
         Dim cell_row As Integer
         Dim tx_pj_out As String
         Dim tx_in_out As String

@@ -6,7 +6,7 @@ Module dlc15_iec_3
         Dim old_culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
         Dim pj_in As String, t_in As String, pj_out As String, t_out As String
-        Dim row_number As Integer, run_name As String, run_type As String, external_conditions As String
+        Dim row_number As Integer, run_name As String
         ' Excel runs hidden through COM. Closing it at the end relies on Quit followed by
         ' releasing the object.
         Dim xlApp As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application")

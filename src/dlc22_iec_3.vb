@@ -19,7 +19,6 @@ Module dlc22_iec_3
         Dim newtext As String
         Dim tempstr As String
         Dim tempstr1 As String
-        Dim tempstr2 As String
         Dim num As Integer
         Dim temp_run_name As String
 

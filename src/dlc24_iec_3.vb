@@ -1,15 +1,15 @@
 Module dlc24_iec_3
     Public Sub process_dlc24_iec_3(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
 
-        Dim file_fullname_IN, file_fullname_PJ As String
+        Dim file_fullname_IN As String
         ' Doubles computed below are turned into strings using the thread culture. Forcing en-US
         ' keeps a dot as the decimal separator, e.g. 0.12 rather than 0,12. The old culture is put
         ' back at the end.
         Dim old_culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
-        Dim pj_template_content, pj_content, IN_template_content, IN_content, run_name, name_chg, value_chg, caltype, iec(), wind As String
-        Dim line, para As Integer
+        Dim pj_template_content, pj_content, IN_template_content, IN_content, run_name, name_chg, value_chg, wind As String
+        Dim line As Integer
 
         '--------open execl, get the input para
         Dim xlapp As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application")

@@ -7,7 +7,7 @@ Module dlc24_iec_3_swt
         ' Forces '.' as the decimal separator when the numeric cell values below are turned into
         ' text, then restored at the end.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
-        Dim run_name, replace_str, replace_num, replace_file As String
+        Dim run_name, replace_str, replace_num As String
         Dim line_num As Integer
         Dim wind_model As String
         Dim excelApp As Excel.Application = CreateObject("Excel.Application")

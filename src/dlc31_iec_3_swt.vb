@@ -10,7 +10,7 @@ Module dlc31_iec_3_swt
         ' separator. The saved culture is put back at the end.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
-        Dim text As String, run_name As String, para_name As String, para_value As String, row As Integer, col As String
+        Dim text As String, run_name As String, para_name As String, para_value As String, row As Integer
         Dim excelapp As Microsoft.Office.Interop.Excel.Application, excelbook As Microsoft.Office.Interop.Excel.Workbook
         Dim dlc31 As Microsoft.Office.Interop.Excel.Worksheet
 

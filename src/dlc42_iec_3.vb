@@ -24,7 +24,6 @@ Module dlc42_iec_3
 
         '----------------decleration of variable-------------------------
         Dim pj_text As String
-        Dim wind_string As String
         Dim in_go As String
         Dim in_string As String
 
@@ -44,7 +43,6 @@ Module dlc42_iec_3
             Dim run_name As String
             Dim para1 As String
             Dim para2 As String
-            Dim run_number As Integer
             '----------------------------------------------------------------------    
 
             pj_text = System.IO.File.ReadAllText(pj_go)

@@ -4,15 +4,14 @@ Module dlc64_iec_3
     Sub process_dlc64_iec_3(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
 
         Dim dtbladed_IN_T As String
-        Dim pj_t As String
         Dim old_culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         ' Fixes the culture to en-US so that numbers computed below turn into strings with a "."
         ' decimal separator in both files. The caller's culture, saved in old_culture, is restored at the
         ' end.
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
 
-        Dim pj, pj_o, Run_name, parameter, value, simcon_path, dtbladed_IN, dtbladed_IN_o As String
-        Dim pj_n, n As Integer
+        Dim pj, pj_o, Run_name, parameter, value, dtbladed_IN, dtbladed_IN_o As String
+        Dim pj_n As Integer
 
         Dim oExcel As Excel.Application
         oExcel = CreateObject("Excel.Application")
