@@ -122,10 +122,9 @@ Module dlc13_iec_3
 
                     '*************Replace in different columns in WS
                     my_para = "WINDF"
-                    Dim wind_go_change As String = wind_go & "\DLC12(13_72)\"
                     ' Column 4 picks the subfolder and column 10 the file name. For example, 12 and
                     ' "s1" give wind_go\DLC12(13_72)\12\s1.wnd.
-                    my_value = wind_go_change & workbook.Sheets("DLC13").cells(simu_i, 4).value & "\" & workbook.Sheets("DLC13").cells(simu_i, 10).value & ".wnd"
+                    my_value = wind_go & "\DLC12(13_72)\" & workbook.Sheets("DLC13").cells(simu_i, 4).value & "\" & workbook.Sheets("DLC13").cells(simu_i, 10).value & ".wnd"
                     'This part of parameter is only replaced between WINDSEL above
                     process_replace_para(tmp_pj_string_out, my_para, my_value, tmp_pj_string_out.IndexOf("MSTART WINDSEL"))
                     process_replace_para(tmp_in_string_ws, my_para, my_value, tmp_in_string_ws.IndexOf("MSTART WINDSEL"))

@@ -5,7 +5,7 @@ Module dlc22_iec_3
     ''' uses fault case d. wind_go is the root of the .wnd files and out_go the root for output.
     ''' </summary>
     Public Sub process_dlc22_iec_3(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
-        dim tempstr4,tempstr5 as string
+        dim tempstr4 as string
 
         Dim oldCulture = Threading.Thread.CurrentThread.CurrentCulture
         ' Numbers read from Excel become text when assigned to the String tempstr1, and that
@@ -13,7 +13,6 @@ Module dlc22_iec_3
         ' written files. The previous culture is restored at the end.
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
 
-        Dim temp As String
         Dim pj_in_temp, pj_text As String
         Dim oldsource As String
         Dim newtext As String
@@ -39,8 +38,7 @@ Module dlc22_iec_3
 
             'Read Dtbladed.IN
             oldsource = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
-            temp = System.IO.File.ReadAllText(oldsource)
-            newtext = temp
+            newtext = System.IO.File.ReadAllText(oldsource)
 
             'Set calculation type
             tempstr = "CALCULATION"
@@ -329,14 +327,12 @@ Module dlc22_iec_3
                         process_replace_para(pj_in_temp, tempstr, tempstr1, pj_in_temp.IndexOf("MSTART GENFAIL"))
 
                         tempstr = "GENSCFILE"
-                        tempstr4 = "'"
                         ' Wraps the file name in single quotes; for example, sc01 becomes 'sc01'.
-                        tempstr1 = tempstr4 & objWB.Sheets("DLC22").cells(num, 28).value & "'"
+                        tempstr1 = "'" & objWB.Sheets("DLC22").cells(num, 28).value & "'"
                         process_replace_para(pj_in_temp, tempstr, tempstr1, pj_in_temp.IndexOf("MSTART GENFAIL"))
 
                         tempstr4 = objWB.Sheets("DLC22").cells(num, 25).value
-                        tempstr5 = "'"
-                        tempstr1 = tempstr5 & objWB.Sheets("DLC22").cells(num, 28).value & "'"
+                        tempstr1 = "'" & objWB.Sheets("DLC22").cells(num, 28).value & "'"
                         process_SC_in(newtext,tempstr4,tempstr1)
 
                         ' tempstr is reused here to hold the row's OUTSTR value rather than a keyword.

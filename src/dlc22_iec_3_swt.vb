@@ -38,7 +38,7 @@ Module dlc22_iec_3_swt
             '####################################################################################################################################################################
             ' WINDMODEL 
             ' change WINDMODEL to 3
-            dlc_p.process_wind_model(para_group, CStr(3))
+            dlc_p.process_wind_model(para_group, 3)
 
             ' WAVEMODEL
             dlc_p.process_wave_model(para_group, 0)

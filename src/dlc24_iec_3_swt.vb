@@ -68,10 +68,9 @@ Module dlc24_iec_3_swt
                     replace_num = excelBook.Sheets("DLC24").cells(line_num, 9).value * 0.01745327777777778
                     process_replace_para(new_pj_lines, replace_str, replace_num, new_pj_lines.IndexOf("MSTART WINDSEL"))
                     replace_str = "WINDF"
-                    Dim wind_path As String = wind_go + "\DLC16(21_22_24_51)\"
                     ' Column 4 picks the subfolder and column 10 the file name, e.g. 12 and "s1" give
                     ' "<wind_go>\DLC16(21_22_24_51)\12\s1.wnd".
-                    replace_num = wind_path & excelBook.Sheets("DLC24").cells(line_num, 4).value & "\" & excelBook.Sheets("DLC24").cells(line_num, 10).value & ".wnd"
+                    replace_num = wind_go + "\DLC16(21_22_24_51)\" & excelBook.Sheets("DLC24").cells(line_num, 4).value & "\" & excelBook.Sheets("DLC24").cells(line_num, 10).value & ".wnd"
                     process_replace_para(new_pj_lines, replace_str, replace_num, new_pj_lines.IndexOf("MSTART WINDSEL"))
                     replace_str = "WSHEAR"
                     replace_num = excelBook.Sheets("DLC24").cells(line_num, 11).value

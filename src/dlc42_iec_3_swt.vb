@@ -10,7 +10,6 @@ Module dlc42_iec_3_swt
 
 
 
-        Dim myFile As String
         Dim run_name As String
         Dim pj_str As String
         Dim pattern_str As String
@@ -26,10 +25,9 @@ Module dlc42_iec_3_swt
             ExcelSht = ExcelBk.Sheets("DLC42")
 
             '为了保证能更改，使用字符串
-            myFile = System.IO.File.ReadAllText(pj_go)
             ' One string is edited in place for every row, so values carry over from row to row. Each
             ' row must set every parameter below, or it keeps the previous row's value.
-            pj_str = myFile
+            pj_str = System.IO.File.ReadAllText(pj_go)
 
             '操作pj文件
 
@@ -87,11 +85,9 @@ Module dlc42_iec_3_swt
 
                     'WINDF
                     pattern_str = "WINDF"
-                    Dim WINDF As String
-                    WINDF = wind_go & "\DLC16(21_22_24_42_51)\"
                     ' The path is built from the wind speed in column 4 and the file name in column
                     ' 10. With 10 and "s1" it is wind_go\DLC16(21_22_24_42_51)\10\s1.wnd.
-                    new_str = WINDF & ExcelBk.Sheets("DLC42").cells(count, 4).value & "\" & ExcelBk.Sheets("DLC42").cells(count, 10).value & ".wnd"
+                    new_str = wind_go & "\DLC16(21_22_24_42_51)\" & ExcelBk.Sheets("DLC42").cells(count, 4).value & "\" & ExcelBk.Sheets("DLC42").cells(count, 10).value & ".wnd"
                     Call process_replace_para(pj_str, pattern_str, new_str, pj_str.IndexOf("MSTART WINDSEL"))
 
                     'WSHEAR

@@ -3,7 +3,7 @@ Imports Microsoft.Office.Interop
 Module dlc62a_iec_3
     Sub process_dlc62a_iec_3(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
         '  ==========读模板=============
-        Dim pj_name_cp, in_name_cp As String
+        Dim in_name_cp As String
         'change Decimal Separator of System to '.'
         Dim cul As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         ' Switch the thread to en-US so numbers written into the text, such as the divided and
@@ -26,15 +26,14 @@ Module dlc62a_iec_3
             Dim xlSht_get As Excel.Worksheet
             xlSht_get = xlwb_get.Sheets("DLC62a")
 
-            pj_name_cp = pj_go
-            pj_text = IO.File.ReadAllText(pj_name_cp)
+            pj_text = IO.File.ReadAllText(pj_go)
             pj_new = pj_text
 
 
             ' The .IN file is found by dropping the last three characters of the project path, e.g.
             ' "D:\t\base.$PJ" becomes "D:\t\base." + "IN" = "D:\t\base.IN". It must sit beside the
             ' template.
-            in_name_cp = pj_name_cp.Substring(0, Len(pj_name_cp) - 3) + "IN"
+            in_name_cp = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
             in_text = IO.File.ReadAllText(in_name_cp)
             in_new = in_text
 

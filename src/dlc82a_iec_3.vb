@@ -49,7 +49,7 @@ System.Threading.Thread.CurrentThread.CurrentCulture
             dlc_p.process_calculation_type(y, para_value)
 
             ' Wind model 3 is applied to both files before the run loop, so every run shares it.
-            wind_type = CStr(3)
+            wind_type = 3
 
 
             dlc_p.process_wind_model(x, wind_type)
