@@ -5,9 +5,6 @@ Module DLC81_a_iec_3
     ''' the base project pj_go and its matching .IN file.
     ''' </summary>
     Sub process_dlc81_a_iec_3(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
-        '-----------Step 1 initiation------------------------
-
-        '1.1 import basic model
 
         Dim tx_pj As String
         Dim tx_in As String
@@ -18,8 +15,6 @@ Module DLC81_a_iec_3
         ' angles below, use "." as the decimal mark whatever the machine locale is. The original
         ' culture is put back at the end.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
-
-        '1.2 initiate excel recall
 
         Dim run_name As String
         Dim cell_row As Integer
@@ -100,7 +95,6 @@ Module DLC81_a_iec_3
                 Call process_run_name(tx_pj_out, run_name)
                 Call process_run_name(tx_in_out, run_name)
 
-                '2.2 run name
                 If run_name <> "" Then
                     '2.3 Wind
                     '2.3.1 wind speed 

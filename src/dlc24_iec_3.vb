@@ -285,7 +285,6 @@ Module dlc24_iec_3
                 line += 1
             End While
         Finally
-            '-----第一个while完毕 =============================================END
             xlapp.DisplayAlerts = False
             xlapp.Quit()
             ' Releasing the COM object and then collecting lets the hidden Excel process exit once

@@ -18,7 +18,6 @@ Module dlc41_iec_3_swt
         Dim parameter_string, parameter_new As String
         Dim parameter As String
 
-        '2. apply pj to multiple excel
         Dim i_excel As Excel.Application = CreateObject("Excel.Application")
         Dim i_book As Excel.Workbook
         Dim i_sheet As Excel.Worksheet
@@ -43,8 +42,6 @@ Module dlc41_iec_3_swt
 
             dlc_p.process_current_model(parameter_string)
             dlc_p.process_tide_model(parameter_string)
-
-            'apply value hase dash - start ---------------------------
 
 
             'load run name

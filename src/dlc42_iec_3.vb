@@ -84,9 +84,6 @@ Module dlc42_iec_3
             pj_text = pj_full
             in_string = in_full
 
-            '-------------------------------------------------------------------
-            '                          step1 collect run_name
-            '-------------------------------------------------------------------
             iRow = 15
             run_name = "run_name"
             ' run_name starts non-empty only so the loop is entered. Rows are read from row 15 down,
