@@ -11,7 +11,7 @@ Module dlc64_iec_3
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
 
         Dim pj, pj_o, Run_name, parameter, value, dtbladed_IN, dtbladed_IN_o As String
-        Dim pj_n As Integer
+        Dim row As Integer
 
         Dim oExcel As Excel.Application
         oExcel = CreateObject("Excel.Application")
@@ -59,13 +59,13 @@ Module dlc64_iec_3
             ' one row's values never carry over into the next.
             dtbladed_IN_o = dtbladed_IN_T
 
-            pj_n = 15
+            row = 15
             Run_name = "run_name"
             ' Rows are read from row 15 downward. The first row with an empty run name in column 3
             ' ends the loop.
             While Run_name <> ""
 
-                Run_name = pj_sheet.Cells(pj_n, 3).value
+                Run_name = pj_sheet.Cells(row, 3).value
                 pj = pj_o
                 dtbladed_IN_T = dtbladed_IN_o
 
@@ -75,7 +75,7 @@ Module dlc64_iec_3
                 If Run_name <> "" Then
 
                     parameter = "UBAR"
-                    value = pj_sheet.Cells(pj_n, 4).value
+                    value = pj_sheet.Cells(row, 4).value
                     ' The search for each parameter starts at its section marker, so only the copy of
                     ' the name inside that section is replaced.
                     process_replace_para(pj, parameter, value, pj.IndexOf("MSTART WINDSEL"))
@@ -83,83 +83,83 @@ Module dlc64_iec_3
 
                     parameter = "TI"
                     ' The sheet holds turbulence as a percentage, e.g. 12 becomes 0.12.
-                    value = pj_sheet.Cells(pj_n, 6).value / 100
+                    value = pj_sheet.Cells(row, 6).value / 100
                     process_replace_para(pj, parameter, value, pj.IndexOf("MSTART WINDSEL"))
                     process_replace_para(dtbladed_IN_T, parameter, value, dtbladed_IN_T.IndexOf("MSTART WINDSEL"))
 
                     parameter = "TI_V"
-                    value = pj_sheet.Cells(pj_n, 7).value / 100
+                    value = pj_sheet.Cells(row, 7).value / 100
                     process_replace_para(pj, parameter, value, pj.IndexOf("MSTART WINDSEL"))
                     process_replace_para(dtbladed_IN_T, parameter, value, dtbladed_IN_T.IndexOf("MSTART WINDSEL"))
 
                     parameter = "TI_W"
-                    value = pj_sheet.Cells(pj_n, 8).value / 100
+                    value = pj_sheet.Cells(row, 8).value / 100
                     process_replace_para(pj, parameter, value, pj.IndexOf("MSTART WINDSEL"))
                     process_replace_para(dtbladed_IN_T, parameter, value, dtbladed_IN_T.IndexOf("MSTART WINDSEL"))
 
                     parameter = "FLINC"
                     ' Converts degrees to radians, e.g. 8 * (3.14159 / 180) gives about 0.1396.
-                    value = pj_sheet.Cells(pj_n, 9).value * (3.14159 / 180)
+                    value = pj_sheet.Cells(row, 9).value * (3.14159 / 180)
                     process_replace_para(pj, parameter, value, pj.IndexOf("MSTART WINDSEL"))
                     process_replace_para(dtbladed_IN_T, parameter, value, dtbladed_IN_T.IndexOf("MSTART WINDSEL"))
 
                     parameter = "WINDF"
                     ' The wind file path is built from the mean speed and a file name, e.g.
                     ' wind_go\DLC64\10\seed1.wnd.
-                    value = wind_go + "\DLC64\" & pj_sheet.Cells(pj_n, 4).value & "\" & pj_sheet.Cells(pj_n, 10).value & ".wnd"
+                    value = wind_go + "\DLC64\" & pj_sheet.Cells(row, 4).value & "\" & pj_sheet.Cells(row, 10).value & ".wnd"
                     process_replace_para(pj, parameter, value, pj.IndexOf("MSTART WINDSEL"))
                     process_replace_para(dtbladed_IN_T, parameter, value, dtbladed_IN_T.IndexOf("MSTART WINDSEL"))
 
 
                     parameter = "WSHEAR"
-                    value = pj_sheet.Cells(pj_n, 11).value
+                    value = pj_sheet.Cells(row, 11).value
                     process_replace_para(pj, parameter, value, pj.IndexOf("MSTART WINDV"))
                     process_replace_para(dtbladed_IN_T, parameter, value, dtbladed_IN_T.IndexOf("MSTART WINDV"))
 
                     parameter = "IDUM"
-                    value = pj_sheet.Cells(pj_n, 12).value
+                    value = pj_sheet.Cells(row, 12).value
                     process_replace_para(pj, parameter, value, pj.IndexOf("MSTART WAVE"))
                     process_replace_para(dtbladed_IN_T, parameter, value, dtbladed_IN_T.IndexOf("MSTART WAVE"))
 
                     parameter = "HS"
-                    value = pj_sheet.Cells(pj_n, 13).value
+                    value = pj_sheet.Cells(row, 13).value
                     process_replace_para(pj, parameter, value, pj.IndexOf("MSTART WAVE"))
                     process_replace_para(dtbladed_IN_T, parameter, value, dtbladed_IN_T.IndexOf("MSTART WAVE"))
 
                     parameter = "TP"
-                    value = pj_sheet.Cells(pj_n, 14).value
+                    value = pj_sheet.Cells(row, 14).value
                     process_replace_para(pj, parameter, value, pj.IndexOf("MSTART WAVE"))
                     process_replace_para(dtbladed_IN_T, parameter, value, dtbladed_IN_T.IndexOf("MSTART WAVE"))
 
                     parameter = "GAMMA"
-                    value = pj_sheet.Cells(pj_n, 15).value
+                    value = pj_sheet.Cells(row, 15).value
                     process_replace_para(pj, parameter, value, pj.IndexOf("MSTART WAVE"))
                     process_replace_para(dtbladed_IN_T, parameter, value, dtbladed_IN_T.IndexOf("MSTART WAVE"))
 
                     parameter = "TIDE"
-                    value = pj_sheet.Cells(pj_n, 16).value
+                    value = pj_sheet.Cells(row, 16).value
                     process_tide_update(pj, parameter, value)
                     process_tide_update_in(dtbladed_IN_T, parameter, value)
 
 
 
                     parameter = "WDIR"
-                    value = pj_sheet.Cells(pj_n, 18).value * (3.14159 / 180)
+                    value = pj_sheet.Cells(row, 18).value * (3.14159 / 180)
                     process_replace_para(pj, parameter, value, pj.IndexOf("MSTART WINDSEL"))
                     process_replace_para(dtbladed_IN_T, parameter, value, dtbladed_IN_T.IndexOf("MSTART WINDSEL"))
 
                     parameter = "MUW"
-                    value = pj_sheet.Cells(pj_n, 19).value * (3.14159 / 180)
+                    value = pj_sheet.Cells(row, 19).value * (3.14159 / 180)
                     process_replace_para(pj, parameter, value, pj.IndexOf("MSTART WAVE"))
                     process_replace_para(dtbladed_IN_T, parameter, value, dtbladed_IN_T.IndexOf("MSTART WAVE"))
 
                     parameter = "OUTSTR"
-                    value = pj_sheet.Cells(pj_n, 20).value
+                    value = pj_sheet.Cells(row, 20).value
                     process_replace_para(pj, parameter, value, pj.IndexOf("MSTART SIMCON"))
                     process_replace_para(dtbladed_IN_T, parameter, value, dtbladed_IN_T.IndexOf("MSTART SIMCON"))
 
                     parameter = "ENDT"
-                    value = pj_sheet.Cells(pj_n, 21).value
+                    value = pj_sheet.Cells(row, 21).value
                     process_replace_para(pj, parameter, value, pj.IndexOf("MSTART SIMCON"))
                     process_replace_para(dtbladed_IN_T, parameter, value, dtbladed_IN_T.IndexOf("MSTART SIMCON"))
 
@@ -175,7 +175,7 @@ Module dlc64_iec_3
 
                 End If
 
-                pj_n = pj_n + 1
+                row = row + 1
             End While
         Finally
             ' Turns off alerts first, so Quit closes Excel without stopping on a prompt.
