@@ -24,7 +24,7 @@ Module dlc14_iec_3
         ' culture is put back at the end of the sub.
         Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
 
-        Dim formerdata As String
+        Dim in_run As String
         Dim data As String
         Dim run_name As String
         Dim tablename As String
@@ -48,7 +48,7 @@ Module dlc14_iec_3
             ' "C:\p\base.$PJ" becomes "C:\p\base.IN".
             in_file = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
             in_text = System.IO.File.ReadAllText(in_file)
-            formerdata = in_text
+            in_run = in_text
 
             ' The same fixed settings are applied to both texts, because the project file and its
             ' input file must agree.
@@ -59,21 +59,21 @@ Module dlc14_iec_3
 
             tablename = "CALCN"
             tablevalue = "10"
-            Call process_replace_para(formerdata, tablename, tablevalue, 1)
-            Call process_calculation_type(formerdata, tablevalue)
+            Call process_replace_para(in_run, tablename, tablevalue, 1)
+            Call process_calculation_type(in_run, tablevalue)
 
             wind_model = 4
             Call process_wind_model(data, wind_model)
-            Call process_wind_model_in(formerdata, wind_model)
+            Call process_wind_model_in(in_run, wind_model)
             Call process_wave_model(data, 0)
-            Call process_wave_model_in(formerdata, 0)
+            Call process_wave_model_in(in_run, 0)
             Call process_current_model(data)
-            Call process_current_model_in(formerdata)
+            Call process_current_model_in(in_run)
             Call process_tide_model(data)
-            Call process_tide_model_in(formerdata)
+            Call process_tide_model_in(in_run)
             ' These copies are the per-run templates that every loop pass restores.
             pj_text = data
-            in_text = formerdata
+            in_text = in_run
 
             ' Runs are read from row 15 down, with column 3 holding the run name. The loop stops at
             ' the first row whose name cell is blank. run_name starts non-empty only so that the first
@@ -86,10 +86,10 @@ Module dlc14_iec_3
                 ' Each run starts again from the fixed-settings text saved above, so a value written
                 ' for one run cannot carry into the next.
                 data = pj_text
-                formerdata = in_text
+                in_run = in_text
 
                 Call process_run_name(data, run_name)
-                Call process_run_name(formerdata, run_name)
+                Call process_run_name(in_run, run_name)
 
                 If run_name <> "" Then
                     tablename = "WSSTRT"
@@ -97,163 +97,163 @@ Module dlc14_iec_3
                     ' Searching from the section marker makes the replacement land on the key inside
                     ' that section, not on a same-named key earlier in the file.
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WINDSEL"))
 
                     tablename = "WSAMP"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 5).value
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WINDSEL"))
 
                     tablename = "DIRAMP"
                     ' Degree values from the sheet are scaled to radians before writing. For example,
                     ' 30 becomes about 0.5236.
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 6).value * 0.01745327777777777777777777777778
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WINDSEL"))
 
                     tablename = "WSTYPE"
                     tablevalue = "H"
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WINDSEL"))
 
                     tablename = "DIRTYPE"
                     tablevalue = "H"
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WINDSEL"))
 
                     tablename = "WSTIMEP"
                     ' Column 8 feeds both WSTIMEP and DIRTIMEP, so wind speed and direction always
                     ' share the same period.
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 8).value
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WINDSEL"))
 
                     tablename = "DIRTIMEP"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 8).value
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WINDSEL"))
 
                     tablename = "WSSTIME"
                     ' Column 9 likewise sets the start time for both speed and direction.
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 9).value
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WINDSEL"))
 
                     tablename = "DIRSTIME"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 9).value
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WINDSEL"))
 
                     tablename = "FLINC"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 10).value * 0.01745327777777777777777777777778
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WINDSEL"))
 
                     tablename = "WSHEAR"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 11).value
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDV"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDV"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WINDV"))
 
                     ' The initial azimuth from column 12 is also converted to radians.
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 12).value * 0.01745327777777777777777777777778
                     Call process_azimuth_initial(data, tablevalue)
-                    Call process_azimuth_initial_in(formerdata, tablevalue)
+                    Call process_azimuth_initial_in(in_run, tablevalue)
 
                     tablename = "IDUM"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 13).value
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WAVE"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WAVE"))
 
                     tablename = "HS"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 14).value
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WAVE"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WAVE"))
 
                     tablename = "TP"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 15).value
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WAVE"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WAVE"))
 
                     tablename = "GAMMA"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 16).value
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WAVE"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WAVE"))
 
                     tablename = "ICURRW"
                     tablevalue = "1"
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART CURRENT"))
 
                     tablename = "NSVEL"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 17).value
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART CURRENT"))
 
                     tablename = "NSDEPTH"
                     ' Depth comes from the fixed cell at row 10, column 13, not from the run's row, so
                     ' every run gets the same depth.
                     tablevalue = Mbook.Sheets("DLC14").cells(10, 13).value
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART CURRENT"))
 
                     tablename = "ICURRN"
                     tablevalue = "1"
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART CURRENT"))
 
                     tablename = "NSCURRN"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 18).value
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART CURRENT"))
 
                     tablename = "TIDE"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 19).value
                     ' Tide is written through its own update routines rather than a plain key
                     ' replacement.
                     Call process_tide_update(data, tablename, tablevalue)
-                    Call process_tide_update_in(formerdata, tablename, tablevalue)
+                    Call process_tide_update_in(in_run, tablename, tablevalue)
 
                     tablename = "DIRSTRT"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 21).value * 0.01745327777777777777777777777778
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WINDSEL"))
 
                     tablename = "MUW"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 22).value * 0.01745327777777777777777777777778
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART WAVE"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART WAVE"))
 
                     tablename = "MUCW"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 23).value * 0.01745327777777777777777777777778
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART CURRENT"))
 
                     tablename = "MUCN"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 24).value * 0.01745327777777777777777777777778
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART CURRENT"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART CURRENT"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART CURRENT"))
 
                     tablename = "OUTSTR"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 25).value
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART SIMCON"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART SIMCON"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART SIMCON"))
 
                     tablename = "ENDT"
                     tablevalue = Mbook.Sheets("DLC14").cells(sim_number, 26).value
                     Call process_replace_para(data, tablename, tablevalue, data.IndexOf("MSTART SIMCON"))
-                    Call process_replace_para(formerdata, tablename, tablevalue, formerdata.IndexOf("MSTART SIMCON"))
+                    Call process_replace_para(in_run, tablename, tablevalue, in_run.IndexOf("MSTART SIMCON"))
 
                     ' PATH and RUNNAME are set only in the companion input text. The project text gets
                     ' the run name through process_run_name.
-                    Call process_replace_para(formerdata, "PATH", out_go & "\run\DLC14\" & run_name, 1)
-                    Call process_replace_para(formerdata, "RUNNAME", run_name, 1)
+                    Call process_replace_para(in_run, "PATH", out_go & "\run\DLC14\" & run_name, 1)
+                    Call process_replace_para(in_run, "RUNNAME", run_name, 1)
 
                     ' The folder is created first because WriteAllText does not create missing
                     ' directories. Two rows with the same name write to the same folder, and the later
                     ' row overwrites the earlier one's files.
                     System.IO.Directory.CreateDirectory(out_go & "\run\DLC14\" & run_name)
                     System.IO.File.WriteAllText(out_go & "\run\DLC14\" & run_name & "\" & run_name & ".$PJ", data)
-                    System.IO.File.WriteAllText(out_go & "\run\DLC14\" & run_name & "\" & "dtbladed.IN", formerdata)
+                    System.IO.File.WriteAllText(out_go & "\run\DLC14\" & run_name & "\" & "dtbladed.IN", in_run)
                 End If
                 sim_number = sim_number + 1
             Loop
