@@ -12,8 +12,8 @@ Module dlc12_iec_3
         Dim f_name As String
         Dim PJ_txt_new As String
         Dim IN_txt_new As String
-        Dim CPARAA As String
-        Dim CPARAC As String
+        Dim para_name As String
+        Dim para_value As String
         Dim wind_model As String
         Dim num As Integer
         Dim ex As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application") '--open the application
@@ -28,14 +28,14 @@ Module dlc12_iec_3
             in_go = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
             IN_txt = System.IO.File.ReadAllText(in_go)
             IN_txt_new = IN_txt
-            CPARAA = "CALCULATION"
-            CPARAC = "10"
-            Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, 1)
-            Call process_calculation_type(PJ_txt_new, CPARAC)
-            CPARAA = "CALCN"
-            CPARAC = "10"
-            Call process_replace_para(IN_txt_new, CPARAA, CPARAC, 1)
-            Call process_calculation_type(IN_txt_new, CPARAC)
+            para_name = "CALCULATION"
+            para_value = "10"
+            Call process_replace_para(PJ_txt_new, para_name, para_value, 1)
+            Call process_calculation_type(PJ_txt_new, para_value)
+            para_name = "CALCN"
+            para_value = "10"
+            Call process_replace_para(IN_txt_new, para_name, para_value, 1)
+            Call process_calculation_type(IN_txt_new, para_value)
             wind_model = 3
             Call process_wind_model(PJ_txt_new, wind_model)
             Call process_wind_model_in(IN_txt_new, wind_model)
@@ -64,93 +64,93 @@ Module dlc12_iec_3
                 Call process_run_name(PJ_txt_new, f_name)
                 Call process_run_name(IN_txt_new, f_name)
                 If Not f_name = "" Then
-                    CPARAA = "UBAR"
-                    CPARAC = wb.Sheets("DLC12").cells(num, 4).value
+                    para_name = "UBAR"
+                    para_value = wb.Sheets("DLC12").cells(num, 4).value
                     ' The search starts at the block header, so the key found and replaced is the one
                     ' inside that block rather than an earlier key of the same name.
-                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(PJ_txt_new, para_name, para_value, PJ_txt_new.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(IN_txt_new, para_name, para_value, IN_txt_new.IndexOf("MSTART WINDSEL"))
 
-                    CPARAA = "TI"
+                    para_name = "TI"
                     ' The sheet gives turbulence intensity in percent, and the file takes a fraction.
                     ' For example, 12 becomes 0.12.
-                    CPARAC = wb.Sheets("DLC12").cells(num, 6).value / 100
-                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
+                    para_value = wb.Sheets("DLC12").cells(num, 6).value / 100
+                    Call process_replace_para(PJ_txt_new, para_name, para_value, PJ_txt_new.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(IN_txt_new, para_name, para_value, IN_txt_new.IndexOf("MSTART WINDSEL"))
 
-                    CPARAA = "TI_V"
-                    CPARAC = wb.Sheets("DLC12").cells(num, 7).value / 100
-                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
+                    para_name = "TI_V"
+                    para_value = wb.Sheets("DLC12").cells(num, 7).value / 100
+                    Call process_replace_para(PJ_txt_new, para_name, para_value, PJ_txt_new.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(IN_txt_new, para_name, para_value, IN_txt_new.IndexOf("MSTART WINDSEL"))
 
-                    CPARAA = "TI_W"
-                    CPARAC = wb.Sheets("DLC12").cells(num, 8).value / 100
-                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
+                    para_name = "TI_W"
+                    para_value = wb.Sheets("DLC12").cells(num, 8).value / 100
+                    Call process_replace_para(PJ_txt_new, para_name, para_value, PJ_txt_new.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(IN_txt_new, para_name, para_value, IN_txt_new.IndexOf("MSTART WINDSEL"))
 
-                    CPARAA = "FLINC"
+                    para_name = "FLINC"
                     ' Angles in the sheet are in degrees, and the file takes radians. For example, 8 *
                     ' 3.14159 / 180 is about 0.1396.
-                    CPARAC = wb.Sheets("DLC12").cells(num, 9).value * (3.14159 / 180)
-                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
+                    para_value = wb.Sheets("DLC12").cells(num, 9).value * (3.14159 / 180)
+                    Call process_replace_para(PJ_txt_new, para_name, para_value, PJ_txt_new.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(IN_txt_new, para_name, para_value, IN_txt_new.IndexOf("MSTART WINDSEL"))
 
-                    CPARAA = "WINDF"
+                    para_name = "WINDF"
                     ' The wind file is found in a subfolder named by the mean wind speed in column 4,
                     ' using the file name in column 10.
-                    CPARAC = wind_go & "\DLC12(13_72)\" & wb.Sheets("DLC12").cells(num, 4).value & "\" & wb.Sheets("DLC12").cells(num, 10).value & ".wnd"
-                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
+                    para_value = wind_go & "\DLC12(13_72)\" & wb.Sheets("DLC12").cells(num, 4).value & "\" & wb.Sheets("DLC12").cells(num, 10).value & ".wnd"
+                    Call process_replace_para(PJ_txt_new, para_name, para_value, PJ_txt_new.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(IN_txt_new, para_name, para_value, IN_txt_new.IndexOf("MSTART WINDSEL"))
 
-                    CPARAA = "WSHEAR"
-                    CPARAC = wb.Sheets("DLC12").cells(num, 11).value
-                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDV"))
-                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDV"))
+                    para_name = "WSHEAR"
+                    para_value = wb.Sheets("DLC12").cells(num, 11).value
+                    Call process_replace_para(PJ_txt_new, para_name, para_value, PJ_txt_new.IndexOf("MSTART WINDV"))
+                    Call process_replace_para(IN_txt_new, para_name, para_value, IN_txt_new.IndexOf("MSTART WINDV"))
 
-                    CPARAA = "IDUM"
-                    CPARAC = wb.Sheets("DLC12").cells(num, 12).value
-                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WAVE"))
-                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WAVE"))
+                    para_name = "IDUM"
+                    para_value = wb.Sheets("DLC12").cells(num, 12).value
+                    Call process_replace_para(PJ_txt_new, para_name, para_value, PJ_txt_new.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(IN_txt_new, para_name, para_value, IN_txt_new.IndexOf("MSTART WAVE"))
 
-                    CPARAA = "HS"
-                    CPARAC = wb.Sheets("DLC12").cells(num, 13).value
-                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WAVE"))
-                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WAVE"))
+                    para_name = "HS"
+                    para_value = wb.Sheets("DLC12").cells(num, 13).value
+                    Call process_replace_para(PJ_txt_new, para_name, para_value, PJ_txt_new.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(IN_txt_new, para_name, para_value, IN_txt_new.IndexOf("MSTART WAVE"))
 
-                    CPARAA = "TP"
-                    CPARAC = wb.Sheets("DLC12").cells(num, 14).value
-                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WAVE"))
-                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WAVE"))
+                    para_name = "TP"
+                    para_value = wb.Sheets("DLC12").cells(num, 14).value
+                    Call process_replace_para(PJ_txt_new, para_name, para_value, PJ_txt_new.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(IN_txt_new, para_name, para_value, IN_txt_new.IndexOf("MSTART WAVE"))
 
-                    CPARAA = "GAMMA"
-                    CPARAC = wb.Sheets("DLC12").cells(num, 15).value
-                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WAVE"))
-                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WAVE"))
+                    para_name = "GAMMA"
+                    para_value = wb.Sheets("DLC12").cells(num, 15).value
+                    Call process_replace_para(PJ_txt_new, para_name, para_value, PJ_txt_new.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(IN_txt_new, para_name, para_value, IN_txt_new.IndexOf("MSTART WAVE"))
 
-                    CPARAA = "TIDE"
-                    CPARAC = wb.Sheets("DLC12").cells(num, 16).value
-                    Call process_tide_update(PJ_txt_new, CPARAA, CPARAC)
-                    Call process_tide_update_in(IN_txt_new, CPARAA, CPARAC)
+                    para_name = "TIDE"
+                    para_value = wb.Sheets("DLC12").cells(num, 16).value
+                    Call process_tide_update(PJ_txt_new, para_name, para_value)
+                    Call process_tide_update_in(IN_txt_new, para_name, para_value)
 
-                    CPARAA = "WDIR"
-                    CPARAC = wb.Sheets("DLC12").cells(num, 18).value * (3.14159 / 180)
-                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WINDSEL"))
-                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WINDSEL"))
+                    para_name = "WDIR"
+                    para_value = wb.Sheets("DLC12").cells(num, 18).value * (3.14159 / 180)
+                    Call process_replace_para(PJ_txt_new, para_name, para_value, PJ_txt_new.IndexOf("MSTART WINDSEL"))
+                    Call process_replace_para(IN_txt_new, para_name, para_value, IN_txt_new.IndexOf("MSTART WINDSEL"))
 
-                    CPARAA = "MUW"
-                    CPARAC = wb.Sheets("DLC12").cells(num, 19).value * (3.14159 / 180)
-                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART WAVE"))
-                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART WAVE"))
+                    para_name = "MUW"
+                    para_value = wb.Sheets("DLC12").cells(num, 19).value * (3.14159 / 180)
+                    Call process_replace_para(PJ_txt_new, para_name, para_value, PJ_txt_new.IndexOf("MSTART WAVE"))
+                    Call process_replace_para(IN_txt_new, para_name, para_value, IN_txt_new.IndexOf("MSTART WAVE"))
 
-                    CPARAA = "OUTSTR"
-                    CPARAC = wb.Sheets("DLC12").cells(num, 20).value
-                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART SIMCON"))
-                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART SIMCON"))
+                    para_name = "OUTSTR"
+                    para_value = wb.Sheets("DLC12").cells(num, 20).value
+                    Call process_replace_para(PJ_txt_new, para_name, para_value, PJ_txt_new.IndexOf("MSTART SIMCON"))
+                    Call process_replace_para(IN_txt_new, para_name, para_value, IN_txt_new.IndexOf("MSTART SIMCON"))
 
-                    CPARAA = "ENDT"
-                    CPARAC = wb.Sheets("DLC12").cells(num, 21).value
-                    Call process_replace_para(PJ_txt_new, CPARAA, CPARAC, PJ_txt_new.IndexOf("MSTART SIMCON"))
-                    Call process_replace_para(IN_txt_new, CPARAA, CPARAC, IN_txt_new.IndexOf("MSTART SIMCON"))
+                    para_name = "ENDT"
+                    para_value = wb.Sheets("DLC12").cells(num, 21).value
+                    Call process_replace_para(PJ_txt_new, para_name, para_value, PJ_txt_new.IndexOf("MSTART SIMCON"))
+                    Call process_replace_para(IN_txt_new, para_name, para_value, IN_txt_new.IndexOf("MSTART SIMCON"))
 
                     ' The output path and run name are set only in the input file.
                     Call process_replace_para(IN_txt_new, "PATH", out_go & "\run\DLC12\" & f_name, 1)
