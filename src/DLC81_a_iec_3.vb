@@ -5,30 +5,24 @@ Module DLC81_a_iec_3
     ''' the base project pj_go and its matching .IN file.
     ''' </summary>
     Sub process_dlc81_a_iec_3(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
-        '-----------Step 1 initiation------------------------
-
-        '1.1 import basic model
 
         Dim tx_pj As String
         Dim tx_in As String
 
-        Dim pathdlc1 As String
+        Dim in_path As String
         Dim initial_culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         ' Forces en-US so that numbers turned into text, such as the TI fractions and radian
         ' angles below, use "." as the decimal mark whatever the machine locale is. The original
         ' culture is put back at the end.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
-        '1.2 initiate excel recall
-
         Dim run_name As String
-        Dim excel_para As String
         Dim cell_row As Integer
         Dim tx_pj_out As String
         Dim tx_in_out As String
         Dim para_name As String
         Dim para_value As String
-        Dim wind_model_i As String
+        Dim wind_model As String
 
         Dim xlApp1 As Microsoft.Office.Interop.Excel.Application 'activate excel
         xlApp1 = CreateObject("Excel.Application")
@@ -48,8 +42,8 @@ Module DLC81_a_iec_3
             ' Swaps the last three characters of the project path for "IN". For example, "base.$PJ" (8
             ' chars) keeps "base." and becomes "base.IN". The project path must therefore end in a
             ' three-character extension.
-            pathdlc1 = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
-            tx_in = System.IO.File.ReadAllText(pathdlc1)
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
+            tx_in = System.IO.File.ReadAllText(in_path)
             tx_in_out = tx_in
 
             '2.1 Calculation type
@@ -64,15 +58,15 @@ Module DLC81_a_iec_3
             Call process_replace_para(tx_in_out, para_name, para_value, 1)
             Call process_calculation_type(tx_in_out, para_value)
 
-            ' wind_model_i is a String, so this stores "3". The same value goes to both the .$PJ and
+            ' wind_model is a String, so this stores "3". The same value goes to both the .$PJ and
             ' the .IN model setup.
-            wind_model_i = 3
-            Call process_wind_model(tx_pj_out, wind_model_i)
+            wind_model = 3
+            Call process_wind_model(tx_pj_out, wind_model)
             Call process_wave_model(tx_pj_out, 0)
             Call process_current_model(tx_pj_out)
             Call process_tide_model(tx_pj_out)
 
-            Call process_wind_model_in(tx_in_out, wind_model_i)
+            Call process_wind_model_in(tx_in_out, wind_model)
             Call process_wave_model_in(tx_in_out, 0)
             Call process_current_model_in(tx_in_out)
             Call process_tide_model_in(tx_in_out)
@@ -101,7 +95,6 @@ Module DLC81_a_iec_3
                 Call process_run_name(tx_pj_out, run_name)
                 Call process_run_name(tx_in_out, run_name)
 
-                '2.2 run name
                 If run_name <> "" Then
                     '2.3 Wind
                     '2.3.1 wind speed 

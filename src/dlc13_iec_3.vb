@@ -25,15 +25,15 @@ Module dlc13_iec_3
             worksheet0 = workbook.Sheets("DLC13")
 
             'Read PJ template
-            Dim modelFileDir As String
-            Dim tmp_pj_string As String = IO.File.ReadAllText(pj_go)
-            Dim tmp_pj_string_out As String = tmp_pj_string
+            Dim in_path As String
+            Dim pj_text As String = IO.File.ReadAllText(pj_go)
+            Dim tmp_pj_string_out As String = pj_text
             ' The .IN template sits next to the project file with the same name, so the last three
             ' characters of the path are swapped for "IN". For example, "C:\m\case.$PJ" becomes
             ' "C:\m\case.IN".
-            modelFileDir = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
-            Dim tmp_in_string As String = IO.File.ReadAllText(modelFileDir)
-            Dim tmp_in_string_ws As String = tmp_in_string
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
+            Dim in_text As String = IO.File.ReadAllText(in_path)
+            Dim tmp_in_string_ws As String = in_text
 
             '*************Replacement starts
             '*************Simulating part replacement
@@ -68,8 +68,8 @@ Module dlc13_iec_3
             process_n4_off_in(tmp_in_string_ws)
             '*************Replacement ends
 
-            tmp_pj_string = tmp_pj_string_out
-            tmp_in_string = tmp_in_string_ws
+            pj_text = tmp_pj_string_out
+            in_text = tmp_in_string_ws
 
 
             '*************Simulate file generation#####################################
@@ -83,10 +83,10 @@ Module dlc13_iec_3
                 run_name_value = workbook.Sheets("DLC13").cells(simu_i, 3).value
                 '***************PJ file replacement
 
-                tmp_pj_string_out = tmp_pj_string
+                tmp_pj_string_out = pj_text
                 ' Each run restarts from the shared templates, so no value from the previous run
                 ' carries over into this one.
-                tmp_in_string_ws = tmp_in_string
+                tmp_in_string_ws = in_text
                 process_run_name(tmp_pj_string_out, run_name_value)
                 process_run_name(tmp_in_string_ws, run_name_value)
                 If run_name_value <> "" Then
@@ -122,10 +122,9 @@ Module dlc13_iec_3
 
                     '*************Replace in different columns in WS
                     my_para = "WINDF"
-                    Dim wind_go_change As String = wind_go & "\DLC12(13_72)\"
                     ' Column 4 picks the subfolder and column 10 the file name. For example, 12 and
                     ' "s1" give wind_go\DLC12(13_72)\12\s1.wnd.
-                    my_value = wind_go_change & workbook.Sheets("DLC13").cells(simu_i, 4).value & "\" & workbook.Sheets("DLC13").cells(simu_i, 10).value & ".wnd"
+                    my_value = wind_go & "\DLC12(13_72)\" & workbook.Sheets("DLC13").cells(simu_i, 4).value & "\" & workbook.Sheets("DLC13").cells(simu_i, 10).value & ".wnd"
                     'This part of parameter is only replaced between WINDSEL above
                     process_replace_para(tmp_pj_string_out, my_para, my_value, tmp_pj_string_out.IndexOf("MSTART WINDSEL"))
                     process_replace_para(tmp_in_string_ws, my_para, my_value, tmp_in_string_ws.IndexOf("MSTART WINDSEL"))

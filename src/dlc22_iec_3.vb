@@ -5,7 +5,7 @@ Module dlc22_iec_3
     ''' uses fault case d. wind_go is the root of the .wnd files and out_go the root for output.
     ''' </summary>
     Public Sub process_dlc22_iec_3(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
-        dim tempstr4,tempstr5 as string
+        dim tempstr4 as string
 
         Dim oldCulture = Threading.Thread.CurrentThread.CurrentCulture
         ' Numbers read from Excel become text when assigned to the String tempstr1, and that
@@ -13,13 +13,11 @@ Module dlc22_iec_3
         ' written files. The previous culture is restored at the end.
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
 
-        Dim temp As String
-        Dim pj_in_temp, pj_temp As String
+        Dim pj_in_temp, pj_text As String
         Dim oldsource As String
         Dim newtext As String
         Dim tempstr As String
         Dim tempstr1 As String
-        Dim tempstr2 As String
         Dim num As Integer
         Dim temp_run_name As String
 
@@ -35,19 +33,18 @@ Module dlc22_iec_3
             objSheets = objWB.Sheets.Item("DLC22")
 
             'Read blade_template.$PJ
-            pj_temp = System.IO.File.ReadAllText(pj_go)
-            pj_in_temp = pj_temp
+            pj_text = System.IO.File.ReadAllText(pj_go)
+            pj_in_temp = pj_text
 
             'Read Dtbladed.IN
             oldsource = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
-            temp = System.IO.File.ReadAllText(oldsource)
-            newtext = temp
+            newtext = System.IO.File.ReadAllText(oldsource)
 
             'Set calculation type
             tempstr = "CALCULATION"
             tempstr1 = "10"
-            process_replace_para(pj_temp, tempstr, tempstr1, 1)
-            process_calculation_type(pj_temp, tempstr1)
+            process_replace_para(pj_text, tempstr, tempstr1, 1)
+            process_calculation_type(pj_text, tempstr1)
             tempstr = "CALCN"
             tempstr1 = "10"
             process_replace_para(newtext, tempstr, tempstr1, 1)
@@ -56,10 +53,10 @@ Module dlc22_iec_3
 
             'Set wind, wave, current, tide
             tempstr = 3
-            process_wind_model(pj_temp, tempstr)
-            process_wave_model(pj_temp, 0)
-            process_current_model(pj_temp)
-            process_tide_model(pj_temp)
+            process_wind_model(pj_text, tempstr)
+            process_wave_model(pj_text, 0)
+            process_current_model(pj_text)
+            process_tide_model(pj_text)
             'For dtbladed.in
             process_wind_model_in(newtext, tempstr)
             process_wave_model_in(newtext, 0)
@@ -80,7 +77,7 @@ Module dlc22_iec_3
 
                 ' Each run starts from fresh copies of the prepared texts, so one row's replacements
                 ' never carry into the next row.
-                pj_in_temp = pj_temp
+                pj_in_temp = pj_text
                 newtext = oldsource
                 process_run_name(pj_in_temp, temp_run_name)
                 process_run_name(newtext, temp_run_name)
@@ -330,14 +327,12 @@ Module dlc22_iec_3
                         process_replace_para(pj_in_temp, tempstr, tempstr1, pj_in_temp.IndexOf("MSTART GENFAIL"))
 
                         tempstr = "GENSCFILE"
-                        tempstr4 = "'"
                         ' Wraps the file name in single quotes; for example, sc01 becomes 'sc01'.
-                        tempstr1 = tempstr4 & objWB.Sheets("DLC22").cells(num, 28).value & "'"
+                        tempstr1 = "'" & objWB.Sheets("DLC22").cells(num, 28).value & "'"
                         process_replace_para(pj_in_temp, tempstr, tempstr1, pj_in_temp.IndexOf("MSTART GENFAIL"))
 
                         tempstr4 = objWB.Sheets("DLC22").cells(num, 25).value
-                        tempstr5 = "'"
-                        tempstr1 = tempstr5 & objWB.Sheets("DLC22").cells(num, 28).value & "'"
+                        tempstr1 = "'" & objWB.Sheets("DLC22").cells(num, 28).value & "'"
                         process_SC_in(newtext,tempstr4,tempstr1)
 
                         ' tempstr is reused here to hold the row's OUTSTR value rather than a keyword.

@@ -7,9 +7,9 @@ Module dlc24_iec_3_swt
         ' Forces '.' as the decimal separator when the numeric cell values below are turned into
         ' text, then restored at the end.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
-        Dim run_name, replace_str, replace_num, replace_file As String
+        Dim run_name, replace_str, replace_num As String
         Dim line_num As Integer
-        Dim dlc_process, dlc_type, dlc_prop As String
+        Dim wind_model As String
         Dim excelApp As Excel.Application = CreateObject("Excel.Application")
         Dim excelBook As Excel.Workbook
         Dim excelSheet As Excel.Worksheet
@@ -32,8 +32,8 @@ Module dlc24_iec_3_swt
             replace_str = "CALCN"
             replace_num = "10"
             process_replace_para(new_pj_IN, replace_str, replace_num, 1)
-            dlc_type = 3
-            process_wind_model(new_pj_lines, dlc_type)
+            wind_model = 3
+            process_wind_model(new_pj_lines, wind_model)
             process_wave_model(new_pj_lines, 0)
             process_current_model(new_pj_lines)
             process_tide_model(new_pj_lines)
@@ -68,10 +68,9 @@ Module dlc24_iec_3_swt
                     replace_num = excelBook.Sheets("DLC24").cells(line_num, 9).value * 0.01745327777777778
                     process_replace_para(new_pj_lines, replace_str, replace_num, new_pj_lines.IndexOf("MSTART WINDSEL"))
                     replace_str = "WINDF"
-                    Dim wind_path As String = wind_go + "\DLC16(21_22_24_51)\"
                     ' Column 4 picks the subfolder and column 10 the file name, e.g. 12 and "s1" give
                     ' "<wind_go>\DLC16(21_22_24_51)\12\s1.wnd".
-                    replace_num = wind_path & excelBook.Sheets("DLC24").cells(line_num, 4).value & "\" & excelBook.Sheets("DLC24").cells(line_num, 10).value & ".wnd"
+                    replace_num = wind_go + "\DLC16(21_22_24_51)\" & excelBook.Sheets("DLC24").cells(line_num, 4).value & "\" & excelBook.Sheets("DLC24").cells(line_num, 10).value & ".wnd"
                     process_replace_para(new_pj_lines, replace_str, replace_num, new_pj_lines.IndexOf("MSTART WINDSEL"))
                     replace_str = "WSHEAR"
                     replace_num = excelBook.Sheets("DLC24").cells(line_num, 11).value

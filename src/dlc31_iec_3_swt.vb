@@ -10,7 +10,7 @@ Module dlc31_iec_3_swt
         ' separator. The saved culture is put back at the end.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
-        Dim text As String, run_name As String, para_name As String, para_value As String, row As Integer, col As String
+        Dim text As String, run_name As String, para_name As String, para_value As String, row As Integer
         Dim excelapp As Microsoft.Office.Interop.Excel.Application, excelbook As Microsoft.Office.Interop.Excel.Workbook
         Dim dlc31 As Microsoft.Office.Interop.Excel.Worksheet
 
@@ -32,8 +32,8 @@ Module dlc31_iec_3_swt
             para_name = "CALCULATION"
             para_value = "10"
             process_replace_para(text_sv, para_name, para_value, 1)
-            Dim c_name As String = 1
-            Call process_wind_model(text_sv, c_name)
+            Dim wind_model As String = 1
+            Call process_wind_model(text_sv, wind_model)
             Call process_wave_model(text_sv, 0)
             Call process_current_model(text_sv)
             Call process_tide_model(text_sv)

@@ -18,7 +18,6 @@ Module dlc41_iec_3_swt
         Dim parameter_string, parameter_new As String
         Dim parameter As String
 
-        '2. apply pj to multiple excel
         Dim i_excel As Excel.Application = CreateObject("Excel.Application")
         Dim i_book As Excel.Workbook
         Dim i_sheet As Excel.Worksheet
@@ -36,15 +35,13 @@ Module dlc41_iec_3_swt
             ' These settings are applied once before the loop, so every run shares them.
             dlc_p.process_replace_para(parameter_string, parameter, parameter_new, 1)
 
-            Dim wind_column As String = 1
-            dlc_p.process_wind_model(parameter_string, wind_column)
+            Dim wind_model As String = 1
+            dlc_p.process_wind_model(parameter_string, wind_model)
 
             dlc_p.process_wave_model(parameter_string, 0)
 
             dlc_p.process_current_model(parameter_string)
             dlc_p.process_tide_model(parameter_string)
-
-            'apply value hase dash - start ---------------------------
 
 
             'load run name

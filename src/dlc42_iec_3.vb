@@ -18,13 +18,12 @@ Module dlc42_iec_3
         ' Numbers read from the sheet become strings in para2. Switching to en-US makes them use
         ' "." as the decimal separator whatever the user's locale. The original culture is
         ' restored at the end.
-        Dim CurrentCulture As CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
+        Dim old_culture As CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         System.Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
 
 
         '----------------decleration of variable-------------------------
-        Dim gl_go As String
-        Dim wind_string As String
+        Dim pj_text As String
         Dim in_go As String
         Dim in_string As String
 
@@ -44,11 +43,10 @@ Module dlc42_iec_3
             Dim run_name As String
             Dim para1 As String
             Dim para2 As String
-            Dim run_number As Integer
             '----------------------------------------------------------------------    
 
-            gl_go = System.IO.File.ReadAllText(pj_go)
-            pj_full = gl_go
+            pj_text = System.IO.File.ReadAllText(pj_go)
+            pj_full = pj_text
             ' The IN template sits beside the PJ template, with the last three characters of the path
             ' swapped for "IN", e.g. "C:\m\model.$PJ" becomes "C:\m\model.IN".
             in_go = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
@@ -82,13 +80,10 @@ Module dlc42_iec_3
             Call dlc_p.process_nstop_model(pj_full)
             Call dlc_p.process_nstop_model_in(in_full)
 
-            ' gl_go and in_string now hold the prepared templates that every row starts from.
-            gl_go = pj_full
+            ' pj_text and in_string now hold the prepared templates that every row starts from.
+            pj_text = pj_full
             in_string = in_full
 
-            '-------------------------------------------------------------------
-            '                          step1 collect run_name
-            '-------------------------------------------------------------------
             iRow = 15
             run_name = "run_name"
             ' run_name starts non-empty only so the loop is entered. Rows are read from row 15 down,
@@ -99,7 +94,7 @@ Module dlc42_iec_3
 
                 ' Each row starts from a fresh copy of the templates, so values set for one run never
                 ' carry into the next.
-                pj_full = gl_go
+                pj_full = pj_text
                 in_full = in_string
 
                 Call dlc_p.process_run_name(pj_full, run_name)
@@ -286,7 +281,7 @@ Module dlc42_iec_3
             ' staying in memory.
             Runtime.InteropServices.Marshal.ReleaseComObject(excelApp)
             GC.Collect()
-            System.Threading.Thread.CurrentThread.CurrentCulture = CurrentCulture
+            System.Threading.Thread.CurrentThread.CurrentCulture = old_culture
         End Try
 
     End Sub
