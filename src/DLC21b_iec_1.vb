@@ -6,14 +6,14 @@ Module DLC21b_iec_1
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
         Dim pj As String
         Dim pj_backup As String
-        Dim file_pj_back As String
+        Dim in_path As String
         Dim in_file As String
         Dim in_file_back As String
         Dim para_name_str As String
         Dim para_value_str As String
-        Dim windftvoach As String
+        Dim wind_model As String
         Dim row As Integer
-        Dim str_wind_file As String
+        Dim run_name As String
 
         Dim xlApp As Excel.Application = CreateObject("Excel.Application")
         Try
@@ -25,8 +25,8 @@ Module DLC21b_iec_1
             pj = pj_backup
             ' Drops the last three characters and appends "IN", so "C:\p\job.$PJ" gives "C:\p\job.IN"
             ' beside the project file.
-            file_pj_back = pj_go.Substring(0, Len(pj_go) - 3) & "IN" 'process dtbladed.IN
-            in_file = IO.File.ReadAllText(file_pj_back)
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) & "IN" 'process dtbladed.IN
+            in_file = IO.File.ReadAllText(in_path)
             in_file_back = in_file
             para_name_str = "CALCULATION"
             para_value_str = "10"
@@ -34,22 +34,22 @@ Module DLC21b_iec_1
             para_name_str = "CALCN"
             para_value_str = "10"
             process_replace_para(in_file_back, para_name_str, para_value_str, 1)
-            windftvoach = 3
-            process_wind_model(pj, windftvoach)
-            process_wind_model_in(in_file_back, windftvoach)
+            wind_model = 3
+            process_wind_model(pj, wind_model)
+            process_wind_model_in(in_file_back, wind_model)
             row = 11
-            str_wind_file = "run_name"
+            run_name = "run_name"
             ' Snapshot of both templates after the edits shared by all runs; each row starts again
             ' from this copy, so one row's values never carry into the next.
             pj_backup = pj
             in_file = in_file_back
             ' Rows are read from 11 downward and stop at the first row whose column 3 is empty; the
             ' non-empty start value lets the loop run at least once.
-            Do While str_wind_file <> ""
-                str_wind_file = xlWorkBook.Sheets("DLC21b").cells(row, 3).value
+            Do While run_name <> ""
+                run_name = xlWorkBook.Sheets("DLC21b").cells(row, 3).value
                 pj = pj_backup
                 in_file_back = in_file
-                If str_wind_file <> "" Then
+                If run_name <> "" Then
                     '!设置桨叶的不平衡载荷
                     para_name_str = "UBAR"
                     para_value_str = xlWorkBook.Sheets("DLC21b").cells(row, 4).value
@@ -88,10 +88,9 @@ Module DLC21b_iec_1
                     process_replace_para(in_file_back, para_name_str, para_value_str, in_file_back.IndexOf("MSTART WINDSEL"))
                     '!设置风文件的名称
                     para_name_str = "WINDF"
-                    windftvoach = wind_go & "\DLC13(21_22_24_51)\"
                     ' Column 4 is also the subfolder, so UBAR 12 with column 11 "s1" gives
                     ' wind_go\DLC13(21_22_24_51)\12\s1.wnd.
-                    para_value_str = windftvoach & xlWorkBook.Sheets("DLC21b").cells(row, 4).value & "\" & xlWorkBook.Sheets("DLC21b").cells(row, 11).value & ".wnd"
+                    para_value_str = wind_go & "\DLC13(21_22_24_51)\" & xlWorkBook.Sheets("DLC21b").cells(row, 4).value & "\" & xlWorkBook.Sheets("DLC21b").cells(row, 11).value & ".wnd"
                     process_replace_para(pj, para_name_str, para_value_str, pj.IndexOf("MSTART WINDSEL"))
                     process_replace_para(in_file_back, para_name_str, para_value_str, in_file_back.IndexOf("MSTART WINDSEL"))
                     '!设置切边风速
@@ -125,13 +124,13 @@ Module DLC21b_iec_1
                     ' In the input file the search starts at the RTOL block, not at PITCHFAIL.
                     process_replace_para(in_file_back, para_name_str, para_value_str, in_file_back.IndexOf("MSTART RTOL"))
                     '!设置生成的路径名称
-                    process_replace_para(in_file_back, "PATH", out_go & "\run\DLC21b\" & str_wind_file, 1)
-                    process_replace_para(in_file_back, "RUNNAME", str_wind_file, 1)
+                    process_replace_para(in_file_back, "PATH", out_go & "\run\DLC21b\" & run_name, 1)
+                    process_replace_para(in_file_back, "RUNNAME", run_name, 1)
                     ' A repeated run name reuses the folder, and WriteAllText overwrites the earlier
                     ' files.
-                    IO.Directory.CreateDirectory(out_go & "\run\DLC21b\" & str_wind_file)
-                    IO.File.WriteAllText(out_go & "\run\DLC21b\" & str_wind_file & "\" & str_wind_file & ".$PJ", pj)
-                    IO.File.WriteAllText(out_go & "\run\DLC21b\" & str_wind_file & "\" & "dtbladed.IN", in_file_back)
+                    IO.Directory.CreateDirectory(out_go & "\run\DLC21b\" & run_name)
+                    IO.File.WriteAllText(out_go & "\run\DLC21b\" & run_name & "\" & run_name & ".$PJ", pj)
+                    IO.File.WriteAllText(out_go & "\run\DLC21b\" & run_name & "\" & "dtbladed.IN", in_file_back)
                 End If
                 row = row + 1
             Loop
