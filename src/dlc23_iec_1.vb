@@ -4,11 +4,11 @@ Module dlc23_iec_1
 
 Public Sub process_dlc23_iec_1(pj_go As String, excel_go As String, out_go As String)
     Dim pj As String, pj_run_t As String
-    Dim pj_in As String, pj_in_path As String
+    Dim in_text As String, in_path As String
     Dim txt_mes As String
     Dim run_name As String
     Dim para_repl As String, value_repl As String
-    Dim column_i As Integer
+    Dim row As Integer
     Dim wind_type As String
 
     'Change global CurrentCulture for the application in Visual Basic NET
@@ -31,9 +31,9 @@ Public Sub process_dlc23_iec_1(pj_go As String, excel_go As String, out_go As St
         pj_run_t = pj
         ' Swaps the last three characters of the project path for "IN", e.g. "C:\base.$PJ" becomes
         ' "C:\base.IN".
-        pj_in_path = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
-        pj_in = IO.File.ReadAllText(pj_in_path)
-        txt_mes = pj_in
+        in_path = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
+        in_text = IO.File.ReadAllText(in_path)
+        txt_mes = in_text
 
         para_repl = "CALCULATION"
         value_repl = "10"
@@ -48,31 +48,31 @@ Public Sub process_dlc23_iec_1(pj_go As String, excel_go As String, out_go As St
         process_wind_model_in(txt_mes, wind_type)
 
         'Read _EXCEL sheet_ row by row, starting at row 11
-        column_i = 11
+        row = 11
         run_name = "run_name"
-        ' pj and pj_in now hold the edits shared by all runs. Each run starts again from these copies,
+        ' pj and in_text now hold the edits shared by all runs. Each run starts again from these copies,
         ' so one row's values never carry over into the next.
         pj = pj_run_t
-        pj_in = txt_mes
+        in_text = txt_mes
         ' The placeholder name only lets the loop start. The loop stops at the first row whose column
         ' 3 is empty. An empty cell gives Nothing, which VB compares equal to "".
         Do While run_name <> ""
-            ' column_i is used as the row number here, and columns 3 to 18 hold one run's values.
-            run_name = xlWorkBook.Sheets("DLC23").cells(column_i, 3).value
+            ' Columns 3 to 18 of this row hold one run's values.
+            run_name = xlWorkBook.Sheets("DLC23").cells(row, 3).value
 
             pj_run_t = pj
-            txt_mes = pj_in
+            txt_mes = in_text
 
             If run_name <> "" Then
                 para_repl = "WSSTRT"
-                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 4).value
+                value_repl = xlWorkBook.Sheets("DLC23").cells(row, 4).value
                 ' The search starts at the section marker, so the key inside that block is the one
                 ' replaced, not an earlier key with the same name.
                 process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
                 process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
 
                 para_repl = "WSAMP"
-                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 8).value
+                value_repl = xlWorkBook.Sheets("DLC23").cells(row, 8).value
                 process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
                 process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
 
@@ -82,32 +82,32 @@ Public Sub process_dlc23_iec_1(pj_go As String, excel_go As String, out_go As St
                 process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
 
                 para_repl = "WSTIMEP"
-                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 10).value
+                value_repl = xlWorkBook.Sheets("DLC23").cells(row, 10).value
                 process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
                 process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
 
                 para_repl = "WSSTIME"
-                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 11).value
+                value_repl = xlWorkBook.Sheets("DLC23").cells(row, 11).value
                 process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
                 process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
 
                 para_repl = "FLINC"
                 ' The sheet value is scaled before writing, e.g. 30 gives about 0.523598.
-                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 12).value * 0.01745327777777778
+                value_repl = xlWorkBook.Sheets("DLC23").cells(row, 12).value * 0.01745327777777778
                 process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
                 process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
 
                 para_repl = "DIRSTRT"
-                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 13).value * 0.01745327777777778
+                value_repl = xlWorkBook.Sheets("DLC23").cells(row, 13).value * 0.01745327777777778
                 process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDSEL"))
                 process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDSEL"))
 
                 para_repl = "WSHEAR"
-                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 14).value
+                value_repl = xlWorkBook.Sheets("DLC23").cells(row, 14).value
                 process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART WINDV"))
                 process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART WINDV"))
 
-                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 15).value * 0.01745327777777778
+                value_repl = xlWorkBook.Sheets("DLC23").cells(row, 15).value * 0.01745327777777778
                 process_azimuth_initial(pj_run_t, value_repl)
                 process_azimuth_initial_in(txt_mes, value_repl)
 
@@ -118,17 +118,17 @@ Public Sub process_dlc23_iec_1(pj_go As String, excel_go As String, out_go As St
                 process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART SAFETYSYSTEM"))
 
                 para_repl = "TIMEVAL"
-                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 16).value
+                value_repl = xlWorkBook.Sheets("DLC23").cells(row, 16).value
                 process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART SAFETYSYSTEM"))
                 process_estop_in(txt_mes, value_repl)
 
                 para_repl = "OUTSTR"
-                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 17).value
+                value_repl = xlWorkBook.Sheets("DLC23").cells(row, 17).value
                 process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART SIMCON"))
                 process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART SIMCON"))
 
                 para_repl = "ENDT"
-                value_repl = xlWorkBook.Sheets("DLC23").cells(column_i, 18).value
+                value_repl = xlWorkBook.Sheets("DLC23").cells(row, 18).value
                 process_replace_para(pj_run_t, para_repl, value_repl, pj_run_t.IndexOf("MSTART SIMCON"))
                 process_replace_para(txt_mes, para_repl, value_repl, txt_mes.IndexOf("MSTART SIMCON"))
 
@@ -143,7 +143,7 @@ Public Sub process_dlc23_iec_1(pj_go As String, excel_go As String, out_go As St
                 IO.File.WriteAllText(out_go & "\run\DLC23\" & run_name & "\dtbladed.IN", txt_mes)
 
             End If
-            column_i = column_i + 1
+            row = row + 1
 
         Loop
 
