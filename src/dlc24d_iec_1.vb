@@ -2,7 +2,7 @@ Imports Microsoft.Office.Interop
 
 Module dlc24d_iec_1
     Sub process_dlc24d_iec_1(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
-        Dim pj_in As String
+        Dim in_path As String
         Dim strs_i As String
 
         Dim cultureinfo As System.Globalization.CultureInfo
@@ -19,7 +19,7 @@ Module dlc24d_iec_1
         Dim para_name As String
         Dim para_value As String
         Dim wind_model As String
-        Dim sheetindex As Integer
+        Dim row As Integer
 
         Dim xlApp As Excel.Application
         xlApp = CreateObject("Excel.Application")
@@ -36,8 +36,8 @@ Module dlc24d_iec_1
             strtmp = strs
             ' The input file sits beside the project file. The last three characters are swapped for
             ' "IN", so "C:\p\a.$PJ" becomes "C:\p\a.IN".
-            pj_in = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
-            strs_i = System.IO.File.ReadAllText(pj_in)
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
+            strs_i = System.IO.File.ReadAllText(in_path)
             strtmp_i = strs_i
 
             para_name = "CALCULATION"
@@ -53,7 +53,7 @@ Module dlc24d_iec_1
             process_statemachinetime(strtmp)
             process_statemachinetime(strtmp_i)
 
-            sheetindex = 11
+            row = 11
 
             run_name = "run_name"
             ' These edited texts are the base for every row. Each row starts again from them, so
@@ -63,13 +63,13 @@ Module dlc24d_iec_1
             ' Rows are read from row 11 down. The loop stops at the first row whose column 3 is empty.
             While run_name <> ""
 
-                run_name = xlBook.Sheets("DLC24d").cells(sheetindex, 3).value
+                run_name = xlBook.Sheets("DLC24d").cells(row, 3).value
                 strtmp = strs
                 strtmp_i = strs_i
                 If run_name <> "" Then
 
                     para_name = "UBAR"
-                    para_value = xlBook.Sheets("DLC24d").cells(sheetindex, 4).value
+                    para_value = xlBook.Sheets("DLC24d").cells(row, 4).value
                     ' Each search starts at its section header, so a same-named parameter earlier in
                     ' the file is left unchanged.
                     process_replace_para(strtmp, para_name, para_value, strtmp.IndexOf("MSTART WINDSEL"))
@@ -77,60 +77,60 @@ Module dlc24d_iec_1
 
                     para_name = "TI"
                     ' Sheet percentages become fractions, e.g. 16 becomes 0.16.
-                    para_value = xlBook.Sheets("DLC24d").cells(sheetindex, 6).value / 100
+                    para_value = xlBook.Sheets("DLC24d").cells(row, 6).value / 100
                     process_replace_para(strtmp, para_name, para_value, strtmp.IndexOf("MSTART WINDSEL"))
                     process_replace_para(strtmp_i, para_name, para_value, strtmp_i.IndexOf("MSTART WINDSEL"))
 
                     para_name = "TI_V"
-                    para_value = xlBook.Sheets("DLC24d").cells(sheetindex, 7).value / 100
+                    para_value = xlBook.Sheets("DLC24d").cells(row, 7).value / 100
                     process_replace_para(strtmp, para_name, para_value, strtmp.IndexOf("MSTART WINDSEL"))
                     process_replace_para(strtmp_i, para_name, para_value, strtmp_i.IndexOf("MSTART WINDSEL"))
 
                     para_name = "TI_W"
-                    para_value = xlBook.Sheets("DLC24d").cells(sheetindex, 8).value / 100
+                    para_value = xlBook.Sheets("DLC24d").cells(row, 8).value / 100
                     process_replace_para(strtmp, para_name, para_value, strtmp.IndexOf("MSTART WINDSEL"))
                     process_replace_para(strtmp_i, para_name, para_value, strtmp_i.IndexOf("MSTART WINDSEL"))
 
                     para_name = "FLINC"
                     ' Columns 9, 10, 13 and 16 are scaled by the same factor, e.g. 8 becomes about
                     ' 0.1396.
-                    para_value = xlBook.Sheets("DLC24d").cells(sheetindex, 9).value * 0.01745327777777778
+                    para_value = xlBook.Sheets("DLC24d").cells(row, 9).value * 0.01745327777777778
                     process_replace_para(strtmp, para_name, para_value, strtmp.IndexOf("MSTART WINDSEL"))
                     process_replace_para(strtmp_i, para_name, para_value, strtmp_i.IndexOf("MSTART WINDSEL"))
 
                     para_name = "WDIR"
-                    para_value = xlBook.Sheets("DLC24d").cells(sheetindex, 10).value * 0.01745327777777778
+                    para_value = xlBook.Sheets("DLC24d").cells(row, 10).value * 0.01745327777777778
                     process_replace_para(strtmp, para_name, para_value, strtmp.IndexOf("MSTART WINDSEL"))
                     process_replace_para(strtmp_i, para_name, para_value, strtmp_i.IndexOf("MSTART WINDSEL"))
 
                     para_name = "WINDF"
                     ' Column 4 is reused as a folder name. For example, 12 and "s1" give
                     ' wind_go\DLC13(21_22_24_51)\12\s1.wnd.
-                    para_value = wind_go & "\DLC13(21_22_24_51)\" & xlBook.Sheets("DLC24d").cells(sheetindex, 4).value & "\" & xlBook.Sheets("DLC24d").cells(sheetindex, 11).value & ".wnd"
+                    para_value = wind_go & "\DLC13(21_22_24_51)\" & xlBook.Sheets("DLC24d").cells(row, 4).value & "\" & xlBook.Sheets("DLC24d").cells(row, 11).value & ".wnd"
                     process_replace_para(strtmp, para_name, para_value, strtmp.IndexOf("MSTART WINDSEL"))
                     process_replace_para(strtmp_i, para_name, para_value, strtmp_i.IndexOf("MSTART WINDSEL"))
 
                     para_name = "WSHEAR"
-                    para_value = xlBook.Sheets("DLC24d").cells(sheetindex, 12).value
+                    para_value = xlBook.Sheets("DLC24d").cells(row, 12).value
                     process_replace_para(strtmp, para_name, para_value, strtmp.IndexOf("MSTART WINDV"))
                     process_replace_para(strtmp_i, para_name, para_value, strtmp_i.IndexOf("MSTART WINDV"))
 
-                    para_value = xlBook.Sheets("DLC24d").cells(sheetindex, 13).value * 0.01745327777777778
+                    para_value = xlBook.Sheets("DLC24d").cells(row, 13).value * 0.01745327777777778
                     process_azimuth_initial(strtmp, para_value)
                     process_azimuth_initial_in(strtmp_i, para_value)
 
                     para_name = "OUTSTR"
-                    para_value = xlBook.Sheets("DLC24d").cells(sheetindex, 14).value
+                    para_value = xlBook.Sheets("DLC24d").cells(row, 14).value
                     process_replace_para(strtmp, para_name, para_value, strtmp.IndexOf("MSTART SIMCON"))
                     process_replace_para(strtmp_i, para_name, para_value, strtmp_i.IndexOf("MSTART SIMCON"))
 
                     para_name = "ENDT"
-                    para_value = xlBook.Sheets("DLC24d").cells(sheetindex, 15).value
+                    para_value = xlBook.Sheets("DLC24d").cells(row, 15).value
                     process_replace_para(strtmp, para_name, para_value, strtmp.IndexOf("MSTART SIMCON"))
                     process_replace_para(strtmp_i, para_name, para_value, strtmp_i.IndexOf("MSTART SIMCON"))
 
                     para_name = "ATOLB"
-                    para_value = xlBook.Sheets("DLC24d").cells(sheetindex, 16).value * 0.01745327777777778
+                    para_value = xlBook.Sheets("DLC24d").cells(row, 16).value * 0.01745327777777778
                     process_replace_para_before_comma(strtmp, para_name, para_value, strtmp.IndexOf("MSTART RTOL"))
                     process_replace_para_before_comma(strtmp_i, para_name, para_value, strtmp_i.IndexOf("MSTART RTOL"))
 
@@ -144,7 +144,7 @@ Module dlc24d_iec_1
                     System.IO.File.WriteAllText(out_go + "\run\DLC24d\" + run_name + "\dtbladed.IN", strtmp_i)
                 End If
 
-                sheetindex = sheetindex + 1
+                row = row + 1
             End While
 
         Finally
