@@ -15,7 +15,7 @@ Module dlc24_iec_1_swt
         Dim xlApp As Microsoft.Office.Interop.Excel.Application
         Dim xlBook As Microsoft.Office.Interop.Excel.Workbook
         Dim xlWkSheet As Microsoft.Office.Interop.Excel.Worksheet
-        Dim myValue As String
+        Dim run_name As String
         Dim pj_text As String
         Dim pj_text_copy As String
         Dim para_name As String
@@ -57,19 +57,19 @@ Module dlc24_iec_1_swt
             '*********************************************************************************************
             ' start row
             row = 11
-            myValue = "run_name"
+            run_name = "run_name"
             ' Keep the file with the shared edits as the template. Each row below starts again from
             ' it, so one row's values never carry into the next row's file.
             pj_text = pj_text_copy
             ' Rows are read from row 11 down, and the first blank case name in column 3 stops the
             ' loop, so rows after a gap are never processed. An empty cell also ends it, since Nothing
             ' equals "" in a VB string comparison.
-            Do Until myValue = ""
+            Do Until run_name = ""
                 ' running case name
-                myValue = xlBook.Sheets("DLC24").cells(row, 3).value
+                run_name = xlBook.Sheets("DLC24").cells(row, 3).value
                 pj_text_copy = pj_text
 
-                If (myValue <> "") Then
+                If (run_name <> "") Then
                     ' ubar
                     para_name = "UBAR"
                     para_value = xlBook.Sheets("DLC24").cells(row, 4).value
@@ -166,10 +166,10 @@ Module dlc24_iec_1_swt
                     '*      write the output data                                                       *
                     '*                                                                                  *
                     '************************************************************************************
-                    System.IO.Directory.CreateDirectory(out_go + "\run\DLC24\" + myValue)
+                    System.IO.Directory.CreateDirectory(out_go + "\run\DLC24\" + run_name)
                     ' CreateDirectory does nothing if the folder exists and WriteAllText overwrites,
                     ' so two rows with the same case name leave only the later row's file.
-                    System.IO.File.WriteAllText(out_go + "\run\DLC24\" + myValue + "\" + myValue + ".$PJ", pj_text_copy)
+                    System.IO.File.WriteAllText(out_go + "\run\DLC24\" + run_name + "\" + run_name + ".$PJ", pj_text_copy)
                 End If
 
                 row += 1
