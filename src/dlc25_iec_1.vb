@@ -9,9 +9,9 @@ Module dlc25_iec_1
 
 
     Public Sub process_dlc25_iec_1(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
-        Dim i As Integer, j As String
-        Dim dir_p, dir_i, str As String
-        Dim run_name, uspd, flinc, wdir, wshear, azi_start, emd, vtt As String
+        Dim i As Integer, wind_model As String
+        Dim pj_template, in_template, in_path As String
+        Dim run_name, uspd, flinc, wdir, wshear, azi_start, para_value, volttime As String
         Dim pj_text, in_text As String
         Dim replace_para, replace_para_new As String
 
@@ -29,15 +29,15 @@ Module dlc25_iec_1
             '---执行DLC25
             xlSheet = xlBook.Sheets("DLC25")
 
-            dir_p = System.IO.File.ReadAllText(pj_go) '文本的形式进行读取不容易出错
-            pj_text = dir_p
+            pj_template = System.IO.File.ReadAllText(pj_go) '文本的形式进行读取不容易出错
+            pj_text = pj_template
 
             ' The companion input file sits next to the project file: drop the last three characters
             ' and add "IN", so "case.$PJ" becomes "case.IN". This assumes a three-character extension.
-            str = pj_go.Substring(0, Len(pj_go) - 3)
-            str = str + "IN"
-            dir_i = File.ReadAllText(str)
-            in_text = dir_i
+            in_path = pj_go.Substring(0, Len(pj_go) - 3)
+            in_path = in_path + "IN"
+            in_template = File.ReadAllText(in_path)
+            in_text = in_template
 
 
             '====================程序信息
@@ -51,9 +51,9 @@ Module dlc25_iec_1
             Call dlc_p.process_replace_para(in_text, replace_para, replace_para_new, 1)
 
             '=====================风信息
-            j = 1
-            Call dlc_p.process_wind_model(pj_text, j)
-            Call dlc_p.process_wind_model_in(in_text, j)
+            wind_model = 1
+            Call dlc_p.process_wind_model(pj_text, wind_model)
+            Call dlc_p.process_wind_model_in(in_text, wind_model)
 
             '=====================控制保护信息
             Call dlc_p.process_genfail_model(pj_text)
@@ -65,8 +65,8 @@ Module dlc25_iec_1
             run_name = "run_name"
 
             ' Keep the prepared templates so each row starts from an unmodified copy.
-            dir_p = pj_text
-            dir_i = in_text
+            pj_template = pj_text
+            in_template = in_text
 
             '-----每个工况的书写（EXCEL中的第i行)
             While run_name <> ""
@@ -75,8 +75,8 @@ Module dlc25_iec_1
                 ' are never read.
                 run_name = xlBook.Sheets("DLC25").cells(i, 3).value
 
-                pj_text = dir_p
-                in_text = dir_i
+                pj_text = pj_template
+                in_text = in_template
 
                 If run_name <> "" Then
                     replace_para = "USPD"
@@ -109,27 +109,27 @@ Module dlc25_iec_1
                     Call dlc_p.process_azimuth_initial_in(in_text, azi_start)
 
                     replace_para = "OUTSTR"
-                    emd = xlBook.Sheets("DLC25").cells(i, 10).value
-                    Call dlc_p.process_replace_para(pj_text, replace_para, emd, pj_text.IndexOf("MSTART SIMCON"))
-                    Call dlc_p.process_replace_para(in_text, replace_para, emd, in_text.IndexOf("MSTART SIMCON"))
+                    para_value = xlBook.Sheets("DLC25").cells(i, 10).value
+                    Call dlc_p.process_replace_para(pj_text, replace_para, para_value, pj_text.IndexOf("MSTART SIMCON"))
+                    Call dlc_p.process_replace_para(in_text, replace_para, para_value, in_text.IndexOf("MSTART SIMCON"))
 
                     replace_para = "ENDT"
-                    emd = xlBook.Sheets("DLC25").cells(i, 11).value
-                    Call dlc_p.process_replace_para(pj_text, replace_para, emd, pj_text.IndexOf("MSTART SIMCON"))
-                    Call dlc_p.process_replace_para(in_text, replace_para, emd, in_text.IndexOf("MSTART SIMCON"))
+                    para_value = xlBook.Sheets("DLC25").cells(i, 11).value
+                    Call dlc_p.process_replace_para(pj_text, replace_para, para_value, pj_text.IndexOf("MSTART SIMCON"))
+                    Call dlc_p.process_replace_para(in_text, replace_para, para_value, in_text.IndexOf("MSTART SIMCON"))
 
 
-                    emd = xlBook.Sheets("DLC25").cells(i, 10).value
-                    Call dlc_p.process_supervisor_on(pj_text, emd)
+                    para_value = xlBook.Sheets("DLC25").cells(i, 10).value
+                    Call dlc_p.process_supervisor_on(pj_text, para_value)
 
 
                     '----------控保----------
                     replace_para = "VOLTTIME"
-                    vtt = xlBook.Sheets("DLC25").cells(i, 9).value
-                    Call dlc_p.process_replace_para(pj_text, replace_para, vtt, pj_text.IndexOf("MSTART GENFAIL"))
+                    volttime = xlBook.Sheets("DLC25").cells(i, 9).value
+                    Call dlc_p.process_replace_para(pj_text, replace_para, volttime, pj_text.IndexOf("MSTART GENFAIL"))
                     ' The same setting is found under GENFAIL in the project file but under GENER in
                     ' the input file.
-                    Call dlc_p.process_replace_para(in_text, replace_para, vtt, in_text.IndexOf("MSTART GENER"))
+                    Call dlc_p.process_replace_para(in_text, replace_para, volttime, in_text.IndexOf("MSTART GENER"))
 
 
                     '-----------write file
