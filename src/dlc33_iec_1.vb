@@ -15,10 +15,10 @@ Module dlc33_iec_1
         Dim excelobj As Excel.Application
         Dim excelworkbook As Excel.Workbook
         Dim excelworksheet As Excel.Worksheet
-        Dim i_para, content As String
+        Dim wind_model, content As String
         Dim new_p, new_p_in As String
         Dim new_row As Integer
-        Dim content_in, new_para, new_para_in, new_dlc, new_dlc_in, run_name_in, run_name As String
+        Dim content_in, new_para, in_path, run_name As String
 
         Dim para_value As String
 
@@ -34,8 +34,8 @@ Module dlc33_iec_1
 
             ' Dropping the last three characters and adding "IN" turns e.g. "case.$PJ" into "case.IN",
             ' which must exist beside the project file.
-            run_name_in = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
-            content_in = File.ReadAllText(run_name_in)
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
+            content_in = File.ReadAllText(in_path)
             new_p_in = content_in
 
             'add calculation informaiton
@@ -48,9 +48,9 @@ Module dlc33_iec_1
 
             'add wind model information
             If 1 = 1 Then
-                i_para = 4
-                process_wind_model(new_p, i_para)
-                process_wind_model_in(new_p_in, i_para)
+                wind_model = 4
+                process_wind_model(new_p, wind_model)
+                process_wind_model_in(new_p_in, wind_model)
             End If
 
             'add startup model information
