@@ -1,13 +1,13 @@
 Module DLC21a_iec_1
     Sub process_dlc21a_iec_1(ByVal pj_go As String, ByVal excel_go As String, ByVal wind_go As String, ByVal out_go As String)
-        Dim IN_NAME As String
-        Dim IN_PATH As String
+        Dim in_path As String
+        Dim in_text As String
         Dim original_culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         ' Force en-US so numbers written into the files use "." as the decimal separator. The
         ' original culture is restored at the end of the sub.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
         'Declare Variables
-        Dim PJ_PATH As String
+        Dim pj_text As String
         Dim RUN_NAME As String
         Dim dtblade_o As String
         Dim dtblade_i As String
@@ -23,13 +23,13 @@ Module DLC21a_iec_1
             book_e = app_e.Workbooks.Open(excel_go)
             Dim sheet_e As Microsoft.Office.Interop.Excel.Worksheet
             sheet_e = book_e.Sheets("DLC21a") '''''''''''''''''''ATTENTION TO THE NOTIONS''''''''''''''''''''''
-            PJ_PATH = System.IO.File.ReadAllText(pj_go)
-            dtblade_o = PJ_PATH
+            pj_text = System.IO.File.ReadAllText(pj_go)
+            dtblade_o = pj_text
             ' Derives the input file from the project file by dropping the last three characters. For
             ' example, "case.$PJ" becomes "case.IN".
-            IN_NAME = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
-            IN_PATH = System.IO.File.ReadAllText(IN_NAME)
-            dtblade_i = IN_PATH
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
+            in_text = System.IO.File.ReadAllText(in_path)
+            dtblade_i = in_text
             ''''''''''''''''''
             C_PAR_O = "CALCULATION"
             C_PAR_V = "10"
@@ -46,15 +46,15 @@ Module DLC21a_iec_1
             ' A non-empty seed value makes the loop read its first row.
             RUN_NAME = "run_name"
             ' Snapshot the edited templates, so each row can start from them again.
-            PJ_PATH = dtblade_o
-            IN_PATH = dtblade_i
+            pj_text = dtblade_o
+            in_text = dtblade_i
             Do While RUN_NAME <> "" 'Attention: run anem wind cannot define the wind file path after modelling. Choose original model wind.
                 ' An empty cell gives Nothing, which VB treats as equal to "", so the first blank run
                 ' name ends the loop.
                 RUN_NAME = book_e.Sheets("DLC21a").cells(row_k, 3).value
                 ' Reset to the template, so edits from the previous row never carry into this one.
-                dtblade_o = PJ_PATH
-                dtblade_i = IN_PATH
+                dtblade_o = pj_text
+                dtblade_i = in_text
                 If RUN_NAME <> "" Then
                     '''''''''''''''''''''''''''process wind_spectral_model
                     C_PAR_O = "UBAR"
