@@ -30,10 +30,10 @@ Module dlc22d_iec_1
             inall = File.ReadAllText(inf)
             ino = inall
             j = "CALCULATION"
-            k = CStr(10)
+            k = 10
             process_replace_para(pj, j, k, 1)
             j = "CALCN"
-            k = CStr(10)
+            k = 10
             process_replace_para(ino, j, k, 1)
             Dim windmodel As String = 3
             process_wind_model(pj, windmodel)
@@ -116,12 +116,12 @@ Module dlc22d_iec_1
                     j = "GENSCFILE"
                     k = "'" & xlWB.Sheets("DLC22d").cells(i, 17).value & "'"
                     process_replace_para(pj, j, k, pj.IndexOf("MSTART GENFAIL"))
-                    Dim scpath As String
-                    ' Column 15 gives both SCFAILTIME above and the path passed here.
-                    scpath = xlWB.Sheets("DLC22d").cells(i, 15).value
+                    Dim sc_fail_time As String
+                    ' Column 15 gives both SCFAILTIME above and the fault time passed here.
+                    sc_fail_time = xlWB.Sheets("DLC22d").cells(i, 15).value
                     Dim scname As String
                     scname = "'" & xlWB.Sheets("DLC22d").cells(i, 17).value & "'"
-                    process_SC_in(ino, scpath, scname)
+                    process_SC_in(ino, sc_fail_time, scname)
                     k = xlWB.Sheets("DLC22d").cells(i, 14).value
                     process_supervisor_on(pj, k)
                     process_supervisor_on(ino, k)
