@@ -5,7 +5,7 @@ Module DLC21c_iec_1
         ' Doubles are turned into text when assigned to para_value, so en-US is forced to get "."
         ' as the decimal mark. It is put back only at the end of a normal run.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
-        Dim run_name, para_name, para_value, wm As String
+        Dim run_name, para_name, para_value, wind_model As String
 
         Dim Ex As Microsoft.Office.Interop.Excel.Application
         Ex = CreateObject("Excel.Application")
@@ -27,9 +27,9 @@ Module DLC21c_iec_1
             para_name = "CALCN" : para_value = "10"
             process_replace_para(in_path_string, para_name, para_value, 1)
 
-            wm = 3
-            process_wind_model(path_string, wm)
-            process_wind_model_in(in_path_string, wm)
+            wind_model = 3
+            process_wind_model(path_string, wind_model)
+            process_wind_model_in(in_path_string, wind_model)
 
             Dim i As Integer = 11
             ' These two strings hold the template after the edits shared by every run. Each row starts

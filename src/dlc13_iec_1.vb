@@ -44,7 +44,7 @@ Module dlc13_iec_1
 
             Dim this_para As String
             Dim this_pow As String
-            Dim this_version As String
+            Dim wind_model As String
 
             Dim run_name As String
             Dim windf_path As String
@@ -57,11 +57,11 @@ Module dlc13_iec_1
             this_pow = "10"
             process_replace_para(in_data, this_para, this_pow, 1)
 
-            'version
-            this_version = 3
+            'wind model
+            wind_model = 3
 
-            process_wind_model(pj_file, this_version)
-            process_wind_model_in(in_data, this_version)
+            process_wind_model(pj_file, wind_model)
+            process_wind_model_in(in_data, wind_model)
 
             process_statemachinetime(pj_file)
             process_statemachinetime(in_data)

@@ -12,11 +12,11 @@ Module dlc14_iec_1
         Dim PJ As String
         Dim IN_dtbladed As String
         Dim run_name As String
-        Dim para_go As String
+        Dim in_path As String
         Dim PJ_out As String
         Dim IN_out As String
         Dim last_row As Integer
-        Dim dt As String
+        Dim wind_model As String
 
         Dim xlApp As Microsoft.Office.Interop.Excel.Application
         Dim xlworkbook As Microsoft.Office.Interop.Excel.Workbook
@@ -34,8 +34,8 @@ Module dlc14_iec_1
             PJ_out = PJ
             ' Drops the last three characters of the project path and appends "IN", so "base.$PJ"
             ' becomes "base.IN". The extension must be exactly three characters.
-            para_go = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
-            IN_dtbladed = System.IO.File.ReadAllText(para_go)
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) & "IN"
+            IN_dtbladed = System.IO.File.ReadAllText(in_path)
             IN_out = IN_dtbladed
 
             ' calculation 
@@ -43,9 +43,9 @@ Module dlc14_iec_1
             Call process_replace_para(IN_out, "CALCN", "10", 1)
 
             ' wind model
-            dt = 4
-            Call process_wind_model(PJ_out, dt)
-            Call process_wind_model_in(IN_out, dt)
+            wind_model = 4
+            Call process_wind_model(PJ_out, wind_model)
+            Call process_wind_model_in(IN_out, wind_model)
 
             ' The edited text becomes the template. Each row starts again from it, so no value from
             ' one row carries into the next.

@@ -18,7 +18,7 @@ Module dlc15_iec_1
         Dim keyword As String
         Dim value As String
         Dim row_i As Integer
-        Dim dgt_dir As String
+        Dim wind_model As String
         ' read the excel file
         Dim ExcelApp As Excel.Application = CreateObject("Excel.Application")
         Try
@@ -42,9 +42,9 @@ Module dlc15_iec_1
             value = "10"
             process_replace_para(in_new, keyword, value, 1)
             '---------wind model setting---------------
-            dgt_dir = 4
-            process_wind_model(pj_new, dgt_dir)
-            process_wind_model_in(in_new, dgt_dir)
+            wind_model = 4
+            process_wind_model(pj_new, wind_model)
+            process_wind_model_in(in_new, wind_model)
 
             '======================================
 

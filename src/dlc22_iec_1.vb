@@ -11,7 +11,7 @@ Module dlc22_iec_1
         Dim run_name As String
         Dim pj_output As String
         Dim keyword, para As String
-        Dim wmc As String
+        Dim wind_model As String
         Dim row As Integer
 
         ' Excel runs hidden and is only read. Nothing in the workbook is saved.
@@ -30,8 +30,8 @@ Module dlc22_iec_1
 
             '*-----------------------------------------------------------
             '* Wind Model control and other settings follow by
-            wmc = 3 'SET Wind Model control option to 3
-            process_wind_model(pj_output, wmc)
+            wind_model = 3 'SET Wind Model control option to 3
+            process_wind_model(pj_output, wind_model)
             '*-----------------------------------------------------------
 
             row = 11
