@@ -8,13 +8,13 @@ Module dlc21_iec_1
     ''' </summary>
     Public Sub process_dlc21_iec_1(pj_go As String, excel_go As String, wind_go As String, out_go As String)
 
-        Dim ca_cult As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
+        Dim old_culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         ' Numbers are turned into text below, for example by dividing by 100 or multiplying by the
         ' scale constant. en-US makes them use "." as the decimal separator. The caller's culture
         ' is restored at the end.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
-        Dim al As String, run_name As String, head As String, match_text As String, replace_text As String, wind_m As String, i As Integer
+        Dim pj_text As String, run_name As String, head As String, match_text As String, replace_text As String, wind_m As String, i As Integer
 
         Dim oApp As Excel.Application
         oApp = CreateObject("Excel.Application")
@@ -25,9 +25,9 @@ Module dlc21_iec_1
             Dim oSheet As Excel.Worksheet = oBook.Sheets("DLC21")
 
 
-            al = IO.File.ReadAllText(pj_go)
+            pj_text = IO.File.ReadAllText(pj_go)
 
-            head = al
+            head = pj_text
             match_text = "CALCULATION"
             replace_text = "10"
             process_replace_para(head, match_text, replace_text, 1)
@@ -42,14 +42,14 @@ Module dlc21_iec_1
             i = 11
             ' Any non-empty start value makes the loop run at least once.
             run_name = "run_name"
-            ' al now holds the template with the settings shared by every case already applied.
-            al = head
+            ' pj_text now holds the template with the settings shared by every case already applied.
+            pj_text = head
             Do While run_name <> ""
 
                 run_name = oBook.Sheets("DLC21").cells(i, 3).value
                 ' Every case starts again from that shared text, so one row's fault settings never
                 ' carry over into the next file.
-                head = al
+                head = pj_text
 
                 If run_name <> "" Then
                     match_text = "UBAR"
@@ -187,11 +187,11 @@ Module dlc21_iec_1
             oApp.DisplayAlerts = False
             oApp.Quit()
             ' Releases the COM reference and forces a collection so the hidden Excel process can exit.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(oApp, Object))
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(oApp)
 
             GC.Collect()
 
-            System.Threading.Thread.CurrentThread.CurrentCulture = ca_cult
+            System.Threading.Thread.CurrentThread.CurrentCulture = old_culture
         End Try
 
     End Sub
