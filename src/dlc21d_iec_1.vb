@@ -105,8 +105,7 @@ Module dlc21d_iec_1
                     process_replace_para(in_case, para, para_real, in_case.IndexOf("MSTART WINDSEL"))
                     'write wind file
                     para = "WINDF"
-                    Dim windmodel_path As String = wind_go & "\DLC13(21_22_24_51)\"
-                    para_real = windmodel_path & xlWorkBook.Sheets("DLC21d").cells(i, 4).value & "\" & xlWorkBook.Sheets("DLC21d").cells(i, 11).value & ".wnd"
+                    para_real = wind_go & "\DLC13(21_22_24_51)\" & xlWorkBook.Sheets("DLC21d").cells(i, 4).value & "\" & xlWorkBook.Sheets("DLC21d").cells(i, 11).value & ".wnd"
                     process_replace_para(pj_case, para, para_real, pj_case.IndexOf("MSTART WINDSEL"))
                     process_replace_para(in_case, para, para_real, in_case.IndexOf("MSTART WINDSEL"))
                     'write wind shear

@@ -9,7 +9,7 @@ Module dlc22a_iec_1
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
         'preparatory tasks
         Dim run_name As String, para_name As String, para_value As String, pj_mid As String, in_mid As String
-        Dim jrow As Integer, ii As Integer
+        Dim jrow As Integer
         Dim obj_Excel As Microsoft.Office.Interop.Excel.Application, obj_Book As Microsoft.Office.Interop.Excel.Workbook, obj_Sheet As Microsoft.Office.Interop.Excel.Worksheet
         obj_Excel = CreateObject("Excel.Application")
         Try
@@ -80,10 +80,9 @@ Module dlc22a_iec_1
                     dlc_p.process_replace_para(in_mid, para_name, para_value, in_mid.IndexOf("MSTART WINDSEL"))
                     ' location of  external wind file
                     para_name = "WINDF"
-                    Dim Str1 As String = wind_go & "\DLC13(21_22_24_51)\"
                     ' The wind file path is keyed by mean wind speed (column 4) and file name (column
                     ' 11). For example, 12 and "s1" give "…\DLC13(21_22_24_51)\12\s1.wnd".
-                    para_value = Str1 & obj_Book.Sheets("DLC22a").cells(jrow, 4).value & "\" & obj_Book.Sheets("DLC22a").cells(jrow, 11).value & ".wnd"
+                    para_value = wind_go & "\DLC13(21_22_24_51)\" & obj_Book.Sheets("DLC22a").cells(jrow, 4).value & "\" & obj_Book.Sheets("DLC22a").cells(jrow, 11).value & ".wnd"
                     dlc_p.process_replace_para(pj_mid, para_name, para_value, pj_mid.IndexOf("MSTART WINDSEL"))  'the string to be redefined is the pj_mid string
                     dlc_p.process_replace_para(in_mid, para_name, para_value, in_mid.IndexOf("MSTART WINDSEL"))
                     para_name = "WSHEAR"

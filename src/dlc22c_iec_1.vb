@@ -101,11 +101,9 @@ Module dlc22c_iec_1
                     process_replace_para(str_in_dlc, para_name, para_value, str_in_dlc.IndexOf("MSTART WINDSEL"))
 
                     para_name = "WINDF"
-                    Dim str_wind As String
-                    str_wind = wind_go & "\DLC13(21_22_24_51)\"
                     ' E.g. wind_go "W", UBAR 12 and column 11 "s1" give
                     ' "W\DLC13(21_22_24_51)\12\s1.wnd".
-                    para_value = str_wind & xlWorkbook.Sheets("DLC22c").cells(row_num, 4).value & "\" _
+                    para_value = wind_go & "\DLC13(21_22_24_51)\" & xlWorkbook.Sheets("DLC22c").cells(row_num, 4).value & "\" _
                             & xlWorkbook.Sheets("DLC22c").cells(row_num, 11).value & ".wnd"
 
                     process_replace_para(str_pj_dlc, para_name, para_value, str_pj_dlc.IndexOf("MSTART WINDSEL"))

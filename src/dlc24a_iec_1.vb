@@ -159,11 +159,10 @@ Module dlc24a_iec_1
                     dlc_p.process_replace_para(IN_temporary, "RUNNAME", run_name, 1)
 
                     'creating DLC24a files in run folder
-                    Dim value_run As String = out_go + "\run\DLC24a\" + run_name
 
                     ' CreateDirectory accepts an existing folder, and WriteAllText overwrites earlier
                     ' files of the same run.
-                    System.IO.Directory.CreateDirectory(value_run)
+                    System.IO.Directory.CreateDirectory(out_go + "\run\DLC24a\" + run_name)
                     System.IO.File.WriteAllText(out_go + "\run\DLC24a\" + run_name + "\" + run_name + ".$PJ", pj_temporary)
                     System.IO.File.WriteAllText(out_go + "\run\DLC24a\" + run_name + "\" + "dtbladed.IN", IN_temporary)
 
