@@ -12,7 +12,7 @@ Module dlc12_iec_1
         System.Threading.Thread.CurrentThread.CurrentCulture = _
         New System.Globalization.CultureInfo("en-US")
 
-        Dim run_name, pj_file, in_file, in_go, tmp1, tmp2, tmp_file As String
+        Dim run_name, pj_file, in_file, tmp1, tmp2, tmp_file As String
         Dim cell_start As Integer
 
         Dim apl As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application")
