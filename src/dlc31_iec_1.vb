@@ -17,8 +17,8 @@ Module dlc31_iec_1
         Dim excel_workbook As Microsoft.Office.Interop.Excel.Workbook
         Dim excel_worksheet As Microsoft.Office.Interop.Excel.Worksheet
         Dim sr_pj_text, sr_IN_text, sr_pj_text_tmp, sr_IN_text_tmp As String
-        Dim para_rf_pj As String
-        Dim para_rf_IN As String
+        Dim para_name As String
+        Dim para_value As String
         Dim cell_i As Integer
         Dim run_name As String
         app_excel = CreateObject("Excel.Application")
@@ -33,12 +33,12 @@ Module dlc31_iec_1
             file_name_IN = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
             sr_IN_text = System.IO.File.ReadAllText(file_name_IN)
             sr_IN_text_tmp = sr_IN_text
-            para_rf_pj = "CALCULATION"
-            para_rf_IN = "13"
-            call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, 1)
-            para_rf_pj = "CALCN"
-            para_rf_IN = "13"
-            call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, 1)
+            para_name = "CALCULATION"
+            para_value = "13"
+            call process_replace_para(sr_pj_text_tmp, para_name, para_value, 1)
+            para_name = "CALCN"
+            para_value = "13"
+            call process_replace_para(sr_IN_text_tmp, para_name, para_value, 1)
             dim wind_model as String
             wind_model = 1
             call process_wind_model(sr_pj_text_tmp, wind_model)
@@ -66,42 +66,42 @@ Module dlc31_iec_1
                 sr_IN_text_tmp = sr_IN_text
 
                 If run_name <> "" Then
-                    para_rf_pj = "USPD"
-                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 4).value
+                    para_name = "USPD"
+                    para_value = excel_workbook.Sheets("DLC31").cells(cell_i, 4).value
                     ' The search starts at the index of the MSTART marker of the section that holds
                     ' the key.
-                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
-                    call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART WINDSEL"))
+                    call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
+                    call process_replace_para(sr_IN_text_tmp, para_name, para_value, sr_IN_text_tmp.IndexOf("MSTART WINDSEL"))
 
-                    para_rf_pj = "FLINC"
+                    para_name = "FLINC"
                     ' Inclination and direction are entered in degrees and written in radians.
-                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 5).value * (3.14159 / 180)
-                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
-                    call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART WINDSEL"))
+                    para_value = excel_workbook.Sheets("DLC31").cells(cell_i, 5).value * (3.14159 / 180)
+                    call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
+                    call process_replace_para(sr_IN_text_tmp, para_name, para_value, sr_IN_text_tmp.IndexOf("MSTART WINDSEL"))
 
-                    para_rf_pj = "WDIR"
-                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 6).value * (3.14159 / 180)
-                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
-                    call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART WINDSEL"))
+                    para_name = "WDIR"
+                    para_value = excel_workbook.Sheets("DLC31").cells(cell_i, 6).value * (3.14159 / 180)
+                    call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
+                    call process_replace_para(sr_IN_text_tmp, para_name, para_value, sr_IN_text_tmp.IndexOf("MSTART WINDSEL"))
 
-                    para_rf_pj = "WSHEAR"
-                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 7).value
-                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDV"))
-                    call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART WINDV"))
+                    para_name = "WSHEAR"
+                    para_value = excel_workbook.Sheets("DLC31").cells(cell_i, 7).value
+                    call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("MSTART WINDV"))
+                    call process_replace_para(sr_IN_text_tmp, para_name, para_value, sr_IN_text_tmp.IndexOf("MSTART WINDV"))
 
-                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 8).value
-                    call process_supervisor_on(sr_pj_text_tmp, para_rf_IN)
-                    call process_supervisor_on(sr_IN_text_tmp, para_rf_IN)
+                    para_value = excel_workbook.Sheets("DLC31").cells(cell_i, 8).value
+                    call process_supervisor_on(sr_pj_text_tmp, para_value)
+                    call process_supervisor_on(sr_IN_text_tmp, para_value)
 
-                    para_rf_pj = "OUTSTR"
-                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 9).value
-                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
-                    call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART SIMCON"))
+                    para_name = "OUTSTR"
+                    para_value = excel_workbook.Sheets("DLC31").cells(cell_i, 9).value
+                    call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
+                    call process_replace_para(sr_IN_text_tmp, para_name, para_value, sr_IN_text_tmp.IndexOf("MSTART SIMCON"))
 
-                    para_rf_pj = "ENDT"
-                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 10).value
-                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
-                    call process_replace_para(sr_IN_text_tmp, para_rf_pj, para_rf_IN, sr_IN_text_tmp.IndexOf("MSTART SIMCON"))
+                    para_name = "ENDT"
+                    para_value = excel_workbook.Sheets("DLC31").cells(cell_i, 10).value
+                    call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
+                    call process_replace_para(sr_IN_text_tmp, para_name, para_value, sr_IN_text_tmp.IndexOf("MSTART SIMCON"))
 
                     ' Only the .IN file gets the output path and run name.
                     call process_replace_para(sr_IN_text_tmp, "PATH", out_go + "\run\DLC31\" + run_name, 1)

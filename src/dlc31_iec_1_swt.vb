@@ -9,8 +9,8 @@ Module dlc31_iec_1_swt
     Public Sub process_dlc31_iec_1_swt(ByVal pj_go As String, ByVal excel_go As String, ByVal out_go As String)
         Dim current As System.Globalization.CultureInfo
         Dim sr_pj_text, sr_pj_text_tmp As String
-        Dim para_rf_pj As String
-        Dim para_rf_IN As String
+        Dim para_name As String
+        Dim para_value As String
         Dim cell_i As Integer
         Dim run_name As String
         Dim app_excel As Microsoft.Office.Interop.Excel.Application
@@ -29,31 +29,31 @@ Module dlc31_iec_1_swt
             sr_pj_text = System.IO.File.ReadAllText(pj_go)
             sr_pj_text_tmp = sr_pj_text
 
-            para_rf_pj = "CALCULATION"
-            para_rf_IN = "10"
-            call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, 1)
+            para_name = "CALCULATION"
+            para_value = "10"
+            call process_replace_para(sr_pj_text_tmp, para_name, para_value, 1)
 
             wind_model = 1
             call process_wind_model(sr_pj_text_tmp, wind_model)
 
             ' The timer settings are written once, before the loop, so every run gets them.
-            para_rf_pj = "TIMER1::Threshold"
-            para_rf_IN = "60"
-            call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
+            para_name = "TIMER1::Threshold"
+            para_value = "60"
+            call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
 
-            para_rf_pj = "TIMER1::Output"
+            para_name = "TIMER1::Output"
             ' The CR LF pair makes this value span two lines: TIMER1's output, then a new
             ' TIMER2::Input line.
-            para_rf_IN = "StopCommand=50" + Chr(13) + Chr(10) + "TIMER2::Input                               SimulationPhase"
-            call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
+            para_value = "StopCommand=50" + Chr(13) + Chr(10) + "TIMER2::Input                               SimulationPhase"
+            call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
 
-            para_rf_pj = "TIMER2::Threshold"
-            para_rf_IN = "2.0"
-            call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
+            para_name = "TIMER2::Threshold"
+            para_value = "2.0"
+            call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
 
-            para_rf_pj = "TIMER2::Output"
-            para_rf_IN = "StopCommand=0"
-            call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
+            para_name = "TIMER2::Output"
+            para_value = "StopCommand=0"
+            call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("Subcomponent parameters"))
 
             cell_i = 11
             run_name = "run_name"
@@ -64,30 +64,30 @@ Module dlc31_iec_1_swt
                 ' The loop stops at the first row from 11 on whose column C is empty.
                 run_name = excel_workbook.Sheets("DLC31").cells(cell_i, 3).value
                 If run_name <> "" Then
-                    para_rf_pj = "USPD"
-                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 4).value
-                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
+                    para_name = "USPD"
+                    para_value = excel_workbook.Sheets("DLC31").cells(cell_i, 4).value
+                    call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
 
-                    para_rf_pj = "FLINC"
+                    para_name = "FLINC"
                     ' Degrees to radians, e.g. 8 gives about 0.13963.
-                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 5).value * (3.14159 / 180)
-                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
+                    para_value = excel_workbook.Sheets("DLC31").cells(cell_i, 5).value * (3.14159 / 180)
+                    call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
 
-                    para_rf_pj = "WDIR"
-                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 6).value * (3.14159 / 180)
-                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
+                    para_name = "WDIR"
+                    para_value = excel_workbook.Sheets("DLC31").cells(cell_i, 6).value * (3.14159 / 180)
+                    call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("MSTART WINDSEL"))
 
-                    para_rf_pj = "WSHEAR"
-                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 7).value
-                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART WINDV"))
+                    para_name = "WSHEAR"
+                    para_value = excel_workbook.Sheets("DLC31").cells(cell_i, 7).value
+                    call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("MSTART WINDV"))
 
-                    para_rf_pj = "OUTSTR"
-                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 9).value
-                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
+                    para_name = "OUTSTR"
+                    para_value = excel_workbook.Sheets("DLC31").cells(cell_i, 9).value
+                    call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
 
-                    para_rf_pj = "ENDT"
-                    para_rf_IN = excel_workbook.Sheets("DLC31").cells(cell_i, 10).value
-                    call process_replace_para(sr_pj_text_tmp, para_rf_pj, para_rf_IN, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
+                    para_name = "ENDT"
+                    para_value = excel_workbook.Sheets("DLC31").cells(cell_i, 10).value
+                    call process_replace_para(sr_pj_text_tmp, para_name, para_value, sr_pj_text_tmp.IndexOf("MSTART SIMCON"))
 
                     System.IO.Directory.CreateDirectory(out_go + "\run\DLC31\" + run_name)
                     System.IO.File.WriteAllText(out_go + "\run\DLC31\" + run_name + "\" + run_name + ".$PJ", sr_pj_text_tmp)
