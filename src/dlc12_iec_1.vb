@@ -12,7 +12,7 @@ Module dlc12_iec_1
         System.Threading.Thread.CurrentThread.CurrentCulture = _
         New System.Globalization.CultureInfo("en-US")
 
-        Dim run_name, pj_file, in_file, tmp1, tmp2, tmp_file As String
+        Dim run_name, pj_file, in_file, tmp1, tmp2, in_path, wind_model As String
         Dim cell_start As Integer
 
         Dim apl As Microsoft.Office.Interop.Excel.Application = CreateObject("Excel.Application")
@@ -28,8 +28,8 @@ Module dlc12_iec_1
             tmp1 = pj_file
             ' This cuts the last three characters off the project path, so the path must end in "$PJ".
             ' For example, "a.$PJ" becomes "a.IN".
-            tmp_file = pj_go.Substring(0, Len(pj_go) - 3) & "IN" '--changing $PJ to .IN
-            in_file = IO.File.ReadAllText(tmp_file)
+            in_path = pj_go.Substring(0, Len(pj_go) - 3) & "IN" '--changing $PJ to .IN
+            in_file = IO.File.ReadAllText(in_path)
             tmp2 = in_file
 
             txt_pattern = "CALCULATION"
@@ -41,9 +41,9 @@ Module dlc12_iec_1
 
             ' The integer 3 is stored in a String variable, so the wind model helpers receive the text
             ' "3".
-            tmp_file = 3 'Class III
-            process_wind_model(tmp1, tmp_file)  'write wind model
-            process_wind_model_in(tmp2, tmp_file)
+            wind_model = 3 'Class III
+            process_wind_model(tmp1, wind_model)  'write wind model
+            process_wind_model_in(tmp2, wind_model)
 
             ' These edits apply to every run. Each row starts again from this state, so edits from one
             ' row never carry into the next.
