@@ -129,9 +129,9 @@ Module dlc21_iec_1_swt
 
                             my_para = "TIME"
                             my_value = "2"
-                            ' Starting 4 characters into "TIMEON" skips its own "TIME" prefix, so the
+                            ' Starting the key's length into "TIMEON" skips its own "TIME" prefix, so the
                             ' next "TIME" key after it is replaced.
-                            process_replace_para(my_txt, my_para, my_value, my_txt.IndexOf("TIMEON") + 4)
+                            process_replace_para(my_txt, my_para, my_value, my_txt.IndexOf("TIMEON") + my_para.Length)
 
                             my_para = "TIMEVAL"
                             ' By precedence this is column 14 + (2 / |column 17|). For example, a
@@ -157,7 +157,7 @@ Module dlc21_iec_1_swt
 
                                 my_para = "TIME"
                                 my_value = "2"
-                                process_replace_para(my_txt, my_para, my_value, my_txt.IndexOf("TIMEON") + 4)
+                                process_replace_para(my_txt, my_para, my_value, my_txt.IndexOf("TIMEON") + my_para.Length)
 
                                 my_para = "TIMEVAL"
                                 my_value = EXwb.Sheets("DLC21").cells(my_count, 14).value + 2 / Math.Abs(EXwb.Sheets("DLC21").cells(my_count, 17).value)
@@ -201,7 +201,7 @@ Module dlc21_iec_1_swt
 
                                     my_para = "TIME"
                                     my_value = "2"
-                                    process_replace_para(my_txt, my_para, my_value, my_txt.IndexOf("TIMEON") + 4)
+                                    process_replace_para(my_txt, my_para, my_value, my_txt.IndexOf("TIMEON") + my_para.Length)
 
                                     my_para = "TIMEVAL"
                                     my_value = EXwb.Sheets("DLC21").cells(my_count, 14).value + 2 / Math.Abs(EXwb.Sheets("DLC21").cells(my_count, 17).value)
