@@ -4,7 +4,7 @@ Module dlct5_iec_1
     Public Sub process_dlct5_iec_1(ByVal pj_go As String, ByVal excel_go As String, ByVal out_go As String)
 #Region "Read excel and pj"
         Dim pj As String 'zeninka
-        Dim seekstr As String 'pj gono name
+        Dim pj_run As String 'pj gono name
         Dim changestr As String 'old name wo kaeru reference parameter
         '-readed Excel
         Dim excelApp As Excel.Application
@@ -31,13 +31,13 @@ Module dlct5_iec_1
     #Region "Preprocess pj keisan"
             ' The base project is read only once. Each row edits the text left by the previous row, so
             ' every case builds on the same accumulated string.
-            seekstr = pj
+            pj_run = pj
             changestr = "CALCULATION"
-            Dim star As String
-            star = "14"
-            process_replace_para(seekstr, changestr, star, 1)
+            Dim para_value As String
+            para_value = "14"
+            process_replace_para(pj_run, changestr, para_value, 1)
             windModel = 4
-            process_wind_model(seekstr, windModel)
+            process_wind_model(pj_run, windModel)
     #End Region
 
     #Region "DLCT5"
@@ -54,73 +54,73 @@ Module dlct5_iec_1
                     '---- parameter change seek hido kaetai
                     changestr = "WSSTRT"
 
-                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 4).value
+                    para_value = EX_Book.Sheets("DLCT5").cells(excelrw, 4).value
                     ' The search starts at the WINDSEL block, so the match is taken from that block.
-                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(pj_run, changestr, para_value, pj_run.IndexOf("MSTART WINDSEL"))
 
                     changestr = "WSAMP"
-                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 5).value
-                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    para_value = EX_Book.Sheets("DLCT5").cells(excelrw, 5).value
+                    process_replace_para(pj_run, changestr, para_value, pj_run.IndexOf("MSTART WINDSEL"))
 
                     changestr = "DIRAMP"
                     ' Degrees are converted to radians here, e.g. 30 × 0.01745327777777778 ≈ 0.5236.
-                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 6).value * 0.01745327777777778 'degree to rad
-                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    para_value = EX_Book.Sheets("DLCT5").cells(excelrw, 6).value * 0.01745327777777778 'degree to rad
+                    process_replace_para(pj_run, changestr, para_value, pj_run.IndexOf("MSTART WINDSEL"))
 
                     changestr = "WSTYPE"
-                    star = "H"
-                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    para_value = "H"
+                    process_replace_para(pj_run, changestr, para_value, pj_run.IndexOf("MSTART WINDSEL"))
 
                     changestr = "DIRTYPE"
-                    star = "H"
-                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    para_value = "H"
+                    process_replace_para(pj_run, changestr, para_value, pj_run.IndexOf("MSTART WINDSEL"))
 
                     changestr = "WSTIMEP"
                     ' Column 8 also feeds DIRTIMEP, so the speed and direction changes share one
                     ' duration.
-                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 8).value
-                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    para_value = EX_Book.Sheets("DLCT5").cells(excelrw, 8).value
+                    process_replace_para(pj_run, changestr, para_value, pj_run.IndexOf("MSTART WINDSEL"))
 
                     changestr = "DIRTIMEP"
-                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 8).value
-                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    para_value = EX_Book.Sheets("DLCT5").cells(excelrw, 8).value
+                    process_replace_para(pj_run, changestr, para_value, pj_run.IndexOf("MSTART WINDSEL"))
 
                     changestr = "WSSTIME"
                     ' Column 9 also feeds DIRSTIME, so the speed and direction changes start together.
-                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 9).value
-                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    para_value = EX_Book.Sheets("DLCT5").cells(excelrw, 9).value
+                    process_replace_para(pj_run, changestr, para_value, pj_run.IndexOf("MSTART WINDSEL"))
 
                     changestr = "DIRSTIME"
-                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 9).value
-                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    para_value = EX_Book.Sheets("DLCT5").cells(excelrw, 9).value
+                    process_replace_para(pj_run, changestr, para_value, pj_run.IndexOf("MSTART WINDSEL"))
 
                     changestr = "FLINC"
-                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 10).value * 0.01745327777777778 'degree to rad
-                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    para_value = EX_Book.Sheets("DLCT5").cells(excelrw, 10).value * 0.01745327777777778 'degree to rad
+                    process_replace_para(pj_run, changestr, para_value, pj_run.IndexOf("MSTART WINDSEL"))
 
                     changestr = "DIRSTRT"
-                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 11).value * 0.01745327777777778
-                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDSEL"))
+                    para_value = EX_Book.Sheets("DLCT5").cells(excelrw, 11).value * 0.01745327777777778
+                    process_replace_para(pj_run, changestr, para_value, pj_run.IndexOf("MSTART WINDSEL"))
 
                     changestr = "WSHEAR"
-                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 12).value
-                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART WINDV"))
+                    para_value = EX_Book.Sheets("DLCT5").cells(excelrw, 12).value
+                    process_replace_para(pj_run, changestr, para_value, pj_run.IndexOf("MSTART WINDV"))
 
-                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 13).value * 0.01745327777777778 'degree to rad
-                    process_azimuth_initial(seekstr, star)
+                    para_value = EX_Book.Sheets("DLCT5").cells(excelrw, 13).value * 0.01745327777777778 'degree to rad
+                    process_azimuth_initial(pj_run, para_value)
 
                     changestr = "OUTSTR"
-                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 14).value
-                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART SIMCON"))
+                    para_value = EX_Book.Sheets("DLCT5").cells(excelrw, 14).value
+                    process_replace_para(pj_run, changestr, para_value, pj_run.IndexOf("MSTART SIMCON"))
 
                     changestr = "ENDT"
-                    star = EX_Book.Sheets("DLCT5").cells(excelrw, 15).value
-                    process_replace_para(seekstr, changestr, star, seekstr.IndexOf("MSTART SIMCON"))
+                    para_value = EX_Book.Sheets("DLCT5").cells(excelrw, 15).value
+                    process_replace_para(pj_run, changestr, para_value, pj_run.IndexOf("MSTART SIMCON"))
 
                     '-save pj
                     System.IO.Directory.CreateDirectory(out_go + "\run\DLCT5\" + Casename)
                     ' A repeated run name overwrites the earlier case's file.
-                    System.IO.File.WriteAllText(out_go + "\run\DLCT5\" + Casename + "\" + Casename + ".$PJ", seekstr)
+                    System.IO.File.WriteAllText(out_go + "\run\DLCT5\" + Casename + "\" + Casename + ".$PJ", pj_run)
                 End If
 
                 excelrw = excelrw + 1
