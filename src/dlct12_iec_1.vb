@@ -4,13 +4,13 @@ Module dlct12_iec_1
 
        
         Dim cult As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
-        ' Numbers below become strings when assigned to ans2. Forcing en-US gives them a "."
+        ' Numbers below become strings when assigned to para_value. Forcing en-US gives them a "."
         ' decimal separator whatever the machine's locale is. The original culture is restored at
         ' the end.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
 
-        Dim run_name As String, pj_box As String, ans1 As String, ans2 As String
+        Dim run_name As String, pj_box As String, para_name As String, para_value As String
         Dim xl_line As Integer
 
         Dim objApp_xl As Microsoft.Office.Interop.Excel.Application = CType(CreateObject("Excel.Application"), Microsoft.Office.Interop.Excel.Application)
@@ -27,9 +27,9 @@ Module dlct12_iec_1
             pj_box = System.IO.File.ReadAllText(pj_go)
 
             'Default spectrum parameters
-            ans1 = "CALCULATION"
-            ans2 = "14"
-            dlc_p.process_replace_para(pj_box, ans1, ans2, 1)
+            para_name = "CALCULATION"
+            para_value = "14"
+            dlc_p.process_replace_para(pj_box, para_name, para_value, 1)
 
             'Default wind sampling method
             dlc_p.process_wind_model(pj_box, 3)
@@ -46,59 +46,59 @@ Module dlct12_iec_1
                 If run_name <> "" Then
 
                     'spectrum parameters 
-                    ans1 = "UBAR"
-                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 4).value
+                    para_name = "UBAR"
+                    para_value = objBook_xl.Sheets("DLCT12").cells(xl_line, 4).value
                     ' The search starts at the WINDSEL section so that UBAR is replaced there rather
                     ' than at an earlier match.
-                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
+                    dlc_p.process_replace_para(pj_box, para_name, para_value, pj_box.IndexOf("MSTART WINDSEL"))
 
-                    ans1 = "TI"
+                    para_name = "TI"
                     ' The sheet holds percent, the project takes a fraction, e.g. 12 becomes 0.12.
-                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 6).value / 100
-                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
+                    para_value = objBook_xl.Sheets("DLCT12").cells(xl_line, 6).value / 100
+                    dlc_p.process_replace_para(pj_box, para_name, para_value, pj_box.IndexOf("MSTART WINDSEL"))
 
-                    ans1 = "TI_V"
-                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 7).value / 100
-                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
+                    para_name = "TI_V"
+                    para_value = objBook_xl.Sheets("DLCT12").cells(xl_line, 7).value / 100
+                    dlc_p.process_replace_para(pj_box, para_name, para_value, pj_box.IndexOf("MSTART WINDSEL"))
 
-                    ans1 = "TI_W"
-                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 8).value / 100
-                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
+                    para_name = "TI_W"
+                    para_value = objBook_xl.Sheets("DLCT12").cells(xl_line, 8).value / 100
+                    dlc_p.process_replace_para(pj_box, para_name, para_value, pj_box.IndexOf("MSTART WINDSEL"))
 
                     'wind direction
-                    ans1 = "FLINC"
+                    para_name = "FLINC"
                     ' Converts degrees to radians, e.g. 90 * 0.0174533 ≈ 1.5708.
-                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 9).value * 0.01745327777777778
-                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
+                    para_value = objBook_xl.Sheets("DLCT12").cells(xl_line, 9).value * 0.01745327777777778
+                    dlc_p.process_replace_para(pj_box, para_name, para_value, pj_box.IndexOf("MSTART WINDSEL"))
 
-                    ans1 = "WDIR"
-                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 10).value * 0.01745327777777778
-                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
+                    para_name = "WDIR"
+                    para_value = objBook_xl.Sheets("DLCT12").cells(xl_line, 10).value * 0.01745327777777778
+                    dlc_p.process_replace_para(pj_box, para_name, para_value, pj_box.IndexOf("MSTART WINDSEL"))
 
                     'wind file name
-                    ans1 = "WINDF"
+                    para_name = "WINDF"
                     ' Wind files are grouped in a folder named by the column 4 wind speed, e.g.
                     ' wind_go\DLCT\11\<column 11>.wnd.
-                    ans2 = wind_go & "\DLCT\" & objBook_xl.Sheets("DLCT12").cells(xl_line, 4).value & "\" & objBook_xl.Sheets("DLCT12").cells(xl_line, 11).value & ".wnd"
-                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDSEL"))
+                    para_value = wind_go & "\DLCT\" & objBook_xl.Sheets("DLCT12").cells(xl_line, 4).value & "\" & objBook_xl.Sheets("DLCT12").cells(xl_line, 11).value & ".wnd"
+                    dlc_p.process_replace_para(pj_box, para_name, para_value, pj_box.IndexOf("MSTART WINDSEL"))
 
 
-                    ans1 = "WSHEAR"
-                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 12).value
-                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART WINDV"))
+                    para_name = "WSHEAR"
+                    para_value = objBook_xl.Sheets("DLCT12").cells(xl_line, 12).value
+                    dlc_p.process_replace_para(pj_box, para_name, para_value, pj_box.IndexOf("MSTART WINDV"))
 
-                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 13).value * 0.01745327777777778 & ", 0, 0"
-                    dlc_p.process_pitch_seizure(pj_box, ans2)
+                    para_value = objBook_xl.Sheets("DLCT12").cells(xl_line, 13).value * 0.01745327777777778 & ", 0, 0"
+                    dlc_p.process_pitch_seizure(pj_box, para_value)
 
                     'output channel
-                    ans1 = "OUTSTR"
-                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 14).value
-                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART SIMCON"))
+                    para_name = "OUTSTR"
+                    para_value = objBook_xl.Sheets("DLCT12").cells(xl_line, 14).value
+                    dlc_p.process_replace_para(pj_box, para_name, para_value, pj_box.IndexOf("MSTART SIMCON"))
 
                     'simulation time
-                    ans1 = "ENDT"
-                    ans2 = objBook_xl.Sheets("DLCT12").cells(xl_line, 15).value
-                    dlc_p.process_replace_para(pj_box, ans1, ans2, pj_box.IndexOf("MSTART SIMCON"))
+                    para_name = "ENDT"
+                    para_value = objBook_xl.Sheets("DLCT12").cells(xl_line, 15).value
+                    dlc_p.process_replace_para(pj_box, para_name, para_value, pj_box.IndexOf("MSTART SIMCON"))
 
                     'create project file for each case
                     IO.Directory.CreateDirectory(out_go & "\run\DLCT12\" & run_name)
