@@ -9,7 +9,7 @@ Module dlc63_iec_1
             Excel.Visible = False
             Dim Workbook As Excel.Workbook = Excel.Workbooks.Open(excel_go)
             Dim insheet As Excel.Worksheet = Workbook.Sheets("DLC63")
-            Dim para_in, para_out, para_in_load, para_out_load, run_name, aa, bb As String
+            Dim para_in, para_out, para_in_load, para_out_load, run_name, para_name, para_value As String
             Dim in_path As String
             Dim row As Integer
             para_in = IO.File.ReadAllText(pj_go)
@@ -19,12 +19,12 @@ Module dlc63_iec_1
             in_path = pj_go.Substring(0, Len(pj_go) - 3) + "IN"
             para_in_load = IO.File.ReadAllText(in_path)
             para_out_load = para_in_load
-            aa = "CALCULATION"
-            bb = "14"
-            process_replace_para(para_out, aa, bb, 1)
-            aa = "CALCN"
-            bb = "14"
-            process_replace_para(para_out_load, aa, bb, 1)
+            para_name = "CALCULATION"
+            para_value = "14"
+            process_replace_para(para_out, para_name, para_value, 1)
+            para_name = "CALCN"
+            para_value = "14"
+            process_replace_para(para_out_load, para_name, para_value, 1)
             Dim wind_mod As String = 3
             process_wind_model(para_out, wind_mod)
             process_wind_model_in(para_out_load, wind_mod)
@@ -44,61 +44,61 @@ Module dlc63_iec_1
                 para_out_load = para_in_load
                 If Not run_name = "" Then
                     'Ubar
-                    aa = "UBAR"
-                    bb = Workbook.Sheets("DLC63").cells(row, 4).value
+                    para_name = "UBAR"
+                    para_value = Workbook.Sheets("DLC63").cells(row, 4).value
                     ' The search starts at the section marker so the key is replaced inside that
                     ' section.
-                    process_replace_para(para_out, aa, bb, para_out.IndexOf("MSTART WINDSEL"))
-                    process_replace_para(para_out_load, aa, bb, para_out_load.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(para_out, para_name, para_value, para_out.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(para_out_load, para_name, para_value, para_out_load.IndexOf("MSTART WINDSEL"))
                     'TI
-                    aa = "TI"
+                    para_name = "TI"
                     ' The sheet holds percent; 16 becomes 0.16.
-                    bb = Workbook.Sheets("DLC63").cells(row, 6).value / 100
-                    process_replace_para(para_out, aa, bb, para_out.IndexOf("MSTART WINDSEL"))
-                    process_replace_para(para_out_load, aa, bb, para_out_load.IndexOf("MSTART WINDSEL"))
+                    para_value = Workbook.Sheets("DLC63").cells(row, 6).value / 100
+                    process_replace_para(para_out, para_name, para_value, para_out.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(para_out_load, para_name, para_value, para_out_load.IndexOf("MSTART WINDSEL"))
                     'TI_V
-                    aa = "TI_V"
-                    bb = Workbook.Sheets("DLC63").cells(row, 7).value / 100
-                    process_replace_para(para_out, aa, bb, para_out.IndexOf("MSTART WINDSEL"))
-                    process_replace_para(para_out_load, aa, bb, para_out_load.IndexOf("MSTART WINDSEL"))
+                    para_name = "TI_V"
+                    para_value = Workbook.Sheets("DLC63").cells(row, 7).value / 100
+                    process_replace_para(para_out, para_name, para_value, para_out.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(para_out_load, para_name, para_value, para_out_load.IndexOf("MSTART WINDSEL"))
                     'TI_W
-                    aa = "TI_W"
-                    bb = Workbook.Sheets("DLC63").cells(row, 8).value / 100
-                    process_replace_para(para_out, aa, bb, para_out.IndexOf("MSTART WINDSEL"))
-                    process_replace_para(para_out_load, aa, bb, para_out_load.IndexOf("MSTART WINDSEL"))
+                    para_name = "TI_W"
+                    para_value = Workbook.Sheets("DLC63").cells(row, 8).value / 100
+                    process_replace_para(para_out, para_name, para_value, para_out.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(para_out_load, para_name, para_value, para_out_load.IndexOf("MSTART WINDSEL"))
                     'FLINC
-                    aa = "FLINC"
+                    para_name = "FLINC"
                     ' Degrees are scaled by about pi/180, e.g. 8 becomes about 0.1396.
-                    bb = Workbook.Sheets("DLC63").cells(row, 9).value * 0.01745327777777778
-                    process_replace_para(para_out, aa, bb, para_out.IndexOf("MSTART WINDSEL"))
-                    process_replace_para(para_out_load, aa, bb, para_out_load.IndexOf("MSTART WINDSEL"))
+                    para_value = Workbook.Sheets("DLC63").cells(row, 9).value * 0.01745327777777778
+                    process_replace_para(para_out, para_name, para_value, para_out.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(para_out_load, para_name, para_value, para_out_load.IndexOf("MSTART WINDSEL"))
                     'WDIR
-                    aa = "WDIR"
-                    bb = Workbook.Sheets("DLC63").cells(row, 10).value * 0.01745327777777778
-                    process_replace_para(para_out, aa, bb, para_out.IndexOf("MSTART WINDSEL"))
-                    process_replace_para(para_out_load, aa, bb, para_out_load.IndexOf("MSTART WINDSEL"))
+                    para_name = "WDIR"
+                    para_value = Workbook.Sheets("DLC63").cells(row, 10).value * 0.01745327777777778
+                    process_replace_para(para_out, para_name, para_value, para_out.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(para_out_load, para_name, para_value, para_out_load.IndexOf("MSTART WINDSEL"))
                     'WINDF
-                    aa = "WINDF"
+                    para_name = "WINDF"
                     ' The wind speed in column 4 is also the subfolder name, e.g.
                     ' wind_go\DLC63(71_82)\42\seed1.wnd.
-                    bb = wind_go + "\DLC63(71_82)\" & Workbook.Sheets("DLC63").cells(row, 4).value & "\" & Workbook.Sheets("DLC63").cells(row, 11).value & ".wnd"
-                    process_replace_para(para_out, aa, bb, para_out.IndexOf("MSTART WINDSEL"))
-                    process_replace_para(para_out_load, aa, bb, para_out_load.IndexOf("MSTART WINDSEL"))
+                    para_value = wind_go + "\DLC63(71_82)\" & Workbook.Sheets("DLC63").cells(row, 4).value & "\" & Workbook.Sheets("DLC63").cells(row, 11).value & ".wnd"
+                    process_replace_para(para_out, para_name, para_value, para_out.IndexOf("MSTART WINDSEL"))
+                    process_replace_para(para_out_load, para_name, para_value, para_out_load.IndexOf("MSTART WINDSEL"))
                     'WSHEAR
-                    aa = "WSHEAR"
-                    bb = Workbook.Sheets("DLC63").cells(row, 12).value
-                    process_replace_para(para_out, aa, bb, para_out.IndexOf("MSTART WINDV"))
-                    process_replace_para(para_out_load, aa, bb, para_out_load.IndexOf("MSTART WINDV"))
+                    para_name = "WSHEAR"
+                    para_value = Workbook.Sheets("DLC63").cells(row, 12).value
+                    process_replace_para(para_out, para_name, para_value, para_out.IndexOf("MSTART WINDV"))
+                    process_replace_para(para_out_load, para_name, para_value, para_out_load.IndexOf("MSTART WINDV"))
                     'OUTSTR
-                    aa = "OUTSTR"
-                    bb = Workbook.Sheets("DLC63").cells(row, 13).value
-                    process_replace_para(para_out, aa, bb, para_out.IndexOf("MSTART SIMCON"))
-                    process_replace_para(para_out_load, aa, bb, para_out_load.IndexOf("MSTART SIMCON"))
+                    para_name = "OUTSTR"
+                    para_value = Workbook.Sheets("DLC63").cells(row, 13).value
+                    process_replace_para(para_out, para_name, para_value, para_out.IndexOf("MSTART SIMCON"))
+                    process_replace_para(para_out_load, para_name, para_value, para_out_load.IndexOf("MSTART SIMCON"))
                     'ENDT
-                    aa = "ENDT"
-                    bb = Workbook.Sheets("DLC63").cells(row, 14).value
-                    process_replace_para(para_out, aa, bb, para_out.IndexOf("MSTART SIMCON"))
-                    process_replace_para(para_out_load, aa, bb, para_out_load.IndexOf("MSTART SIMCON"))
+                    para_name = "ENDT"
+                    para_value = Workbook.Sheets("DLC63").cells(row, 14).value
+                    process_replace_para(para_out, para_name, para_value, para_out.IndexOf("MSTART SIMCON"))
+                    process_replace_para(para_out_load, para_name, para_value, para_out_load.IndexOf("MSTART SIMCON"))
                     'Header
                     process_replace_para(para_out_load, "PATH", out_go + "\run\DLC63\" + run_name, 1)
                     process_replace_para(para_out_load, "RUNNAME", run_name, 1)
