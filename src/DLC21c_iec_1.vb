@@ -3,7 +3,7 @@ Module DLC21c_iec_1
         Dim pj_string, in_string, pj_run, in_run, in_file_string As String
         Dim oldCI As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         ' Doubles are turned into text when assigned to para_value, so en-US is forced to get "."
-        ' as the decimal mark. It is put back only at the end of a normal run.
+        ' as the decimal mark. It is put back at the end, also when the run fails.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
         Dim run_name, para_name, para_value, wind_model As String
 
